@@ -1,0 +1,4 @@
+Partial Public Class ucEvaluacion
+    Inherits System.Windows.Controls.UserControl
+
+End Class
