@@ -1,0 +1,1 @@
+' The data layer of GarlaVan: see README.md.

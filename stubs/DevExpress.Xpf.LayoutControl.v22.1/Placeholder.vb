@@ -1,0 +1,1 @@
+' Stand-in for the DevExpress.Xpf.LayoutControl.v22.1 assembly: see README.md (stubs/).

@@ -1,0 +1,1 @@
+' Stand-in for the WebCameraControl assembly: see README.md (stubs/).

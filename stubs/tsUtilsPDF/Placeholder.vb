@@ -1,0 +1,1 @@
+' Stand-in for the tsUtilsPDF assembly: see README.md (stubs/).

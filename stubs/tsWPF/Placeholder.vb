@@ -1,0 +1,1 @@
+' Stand-in for the tsWPF assembly: see README.md (stubs/).

@@ -1,0 +1,1 @@
+' Stand-in for the tsZIP assembly: see README.md (stubs/).

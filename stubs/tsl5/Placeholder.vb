@@ -1,0 +1,1 @@
+' Stand-in for the tsl5 assembly: see README.md (stubs/).
