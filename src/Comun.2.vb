@@ -6,7 +6,7 @@ Imports tsWPF
 
 Partial Public Class Comun
 
-    Public Shared Function ObtienePermisos(bd As calnoriaEntities, Codigo As String, idUsuario As Integer) As Permisos
+    Public Shared Function ObtienePermisos(bd As m3academiaEntities, Codigo As String, idUsuario As Integer) As Permisos
 
         Dim Permisos As New Permisos
 

@@ -14,7 +14,7 @@ Partial Public Class Comun
             If DevExpress.Xpf.Core.DXMessageBox.Show("Se van a enviar " + Destinatarios.Count.ToString + " mensajes. ¿Desea Continuar?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                 ' Account and sender come from this row. If the row is missing, First throws and
                 ' the error only reaches the message box.
-                Dim it As enumeraciones = (From en In bd.enumeraciones Where en.Codigo = "VAR.CTAAFILNET").First
+                Dim it As bdGarlaVan.enumeraciones = (From en In bd.enumeraciones Where en.Codigo = "VAR.CTAAFILNET").First
                 Dim Numero As String
                 Dim CantidadMensajes As Integer
                 Dim msj As mensajes
@@ -49,7 +49,7 @@ Partial Public Class Comun
         Try
             ' The prompt counts students, so the number of messages generated can be lower.
             If DevExpress.Xpf.Core.DXMessageBox.Show("Se van a enviar " + Alumnos.Count.ToString + " mensajes. ¿Desea Continuar?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                Dim it As enumeraciones = (From en In bd.enumeraciones Where en.Codigo = "VAR.CTAAFILNET").First
+                Dim it As bdGarlaVan.enumeraciones = (From en In bd.enumeraciones Where en.Codigo = "VAR.CTAAFILNET").First
                 Dim Numero, NumerosNulos As String
                 Dim CantidadMensajes As Integer
                 Dim msj As mensajes

@@ -216,12 +216,12 @@ Partial Public Class Comun
 
         r.PorcentajeIVA = 0.0
         r.ImporteIVA = 0.0
-        r.ImportePendiente = r.Importe
 
         r.PorcentajeIRPF = 0.0
         r.IRPF = 0.0
 
         r.Importe = r.BaseImponible + r.ImporteIVA - r.IRPF
+        r.ImportePendiente = r.Importe
 
         Return r
     End Function

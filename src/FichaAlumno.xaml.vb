@@ -17,13 +17,13 @@ Partial Public Class ucAlumno
     ''' Fills every drop-down list of the screen from the context bd. When BackGround is True
     ''' nothing is loaded and no list is touched.
     ''' </summary>
-    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False)
+    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
 
         If Not BackGround Then
 
             ' Runs one query and materialises it with ToList. All grade combos below then share
             ' this same list object and the same item instances.
-            Dim calificaciones = (From en As enumeraciones In bd.enumeraciones Where en.gruposenumeraciones.Grupo = "CALIFICACIONES").ToList()
+            Dim calificaciones = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones Where en.gruposenumeraciones.Grupo = "CALIFICACIONES").ToList()
 
             cbSpeaking.ItemsSource = calificaciones
             cbListening.ItemsSource = calificaciones
@@ -145,7 +145,7 @@ Partial Public Class ucAlumno
 
             ' This query runs again on its own, so cbNota gets a separate list object and does not
             ' share the one used by the other grade combos.
-            cbNota.ItemsSource = (From en As enumeraciones In bd.enumeraciones Where en.gruposenumeraciones.Grupo = "CALIFICACIONES").ToList
+            cbNota.ItemsSource = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones Where en.gruposenumeraciones.Grupo = "CALIFICACIONES").ToList
 
 
             ' Each call builds its own list, so the address and billing town combos never share a
@@ -163,11 +163,11 @@ Partial Public Class ucAlumno
 
             cbCausaBajaMatricula.ItemsSource = causasBaja
 
-            Dim formasPago As List(Of enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "FP").ToList
+            Dim formasPago As List(Of bdGarlaVan.enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "FP").ToList
 
             cbFormaPago.ItemsSource = formasPago
 
-            Dim sexos As List(Of enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "SEXO").ToList
+            Dim sexos As List(Of bdGarlaVan.enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "SEXO").ToList
 
             cbSexo.ItemsSource = sexos
 
@@ -229,7 +229,7 @@ Partial Public Class ucAlumno
 			' throws on an empty list.
 			If l.Count > 0 Then apCL.ContenedorCL.bePlantilla.EditValue = l.First.idPlantilla
 
-			Dim rs As List(Of enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "RESTRI").ToList
+			Dim rs As List(Of bdGarlaVan.enumeraciones) = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "RESTRI").ToList
 
 			' One list of exam results is shared by all six result combos.
 			Me.cbResultadoListening.ItemsSource = rs

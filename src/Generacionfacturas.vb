@@ -16,7 +16,7 @@ Public Class Generacionfacturas
     Public facturasGeneradas As New List(Of facturasSeleccionable)
 
     Friend Property ex As Exception
-    Public Function Cancelar() As Boolean
+    Public Function Cancelar() As Boolean Implements IVentanaProgreso.Cancelar
         'Este proceso no es cancelable
         Return True
 
@@ -298,7 +298,7 @@ Public Class Generacionfacturas
 
     End Sub
 
-    Public Function Iniciar() As Boolean
+    Public Function Iniciar() As Boolean Implements IVentanaProgreso.Iniciar
 
         VentanaProgreso = New VentanaProgreso
         VentanaProgreso.IVentana = Me

@@ -8,26 +8,6 @@ Partial Public Class dxwAgregarAlumnos
     Friend NuevosAlumnos As New List(Of AlumnosUltimaClase)
     Private Cargado As Boolean = False
 
-    Public WithEvents btNuevaFactura As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents grid As System.Windows.Controls.Grid
-    Friend WithEvents lgFiltros As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents tsliIncluirTodos As tsWPF.tsLayoutItem
-    Friend WithEvents cbIncluirTodos As DevExpress.Xpf.Editors.CheckEdit
-    Friend WithEvents gc As DevExpress.Xpf.Grid.GridControl
-    Friend WithEvents gcCodigo As tsWPF.tsGridColumn
-    Friend WithEvents gcClaseActual As tsWPF.tsGridColumn
-    Friend WithEvents gcCentroEscolarActual As tsWPF.tsGridColumn
-    Friend WithEvents gcCursoEscolarActual As tsWPF.tsGridColumn
-    Friend WithEvents gcClaseAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcLibroAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcCentroEscolarAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcCursoEscolarAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcObservaciones As tsWPF.tsGridColumn
-    Friend WithEvents gcProfesorAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcCentro As tsWPF.tsGridColumn
-    Friend WithEvents gcAulaAnterior As tsWPF.tsGridColumn
-    Friend WithEvents tv As DevExpress.Xpf.Grid.TableView
-
     ''' <summary>
     ''' Setting DialogResult to True is how a ShowDialog caller tells a confirmed selection from a
     ''' cancel.
@@ -40,7 +20,7 @@ Partial Public Class dxwAgregarAlumnos
     ''' InitializeComponent must run before any control is touched, because cbIncluirTodos only
     ''' exists after it.
     ''' </summary>
-    Public Sub New(dcn As DatosConexionCliente, AlumnosActuales As List(Of Integer), idCurso As Integer, idCentroAcademico As Integer, Optional idCentroEscolar As Integer? = Nothing, Optional CursoEscolar As String = "", Optional LetraCursoEscolar As String = "", Optional fechaReferencia As Date? = Nothing, Optional FuerzaMostrarFiltros As Boolean = False, Optional SeleccionarTodos As Boolean = False)
+    Public Sub New(dcn As DatosConexionCliente, AlumnosActuales As List(Of Integer), idCurso As Integer, Optional idCentroAcademico As Integer = 0, Optional idCentroEscolar As Integer? = Nothing, Optional CursoEscolar As String = "", Optional LetraCursoEscolar As String = "", Optional fechaReferencia As Date? = Nothing, Optional FuerzaMostrarFiltros As Boolean = False, Optional SeleccionarTodos As Boolean = False)
 
         ' Llamada necesaria para el diseñador.
         InitializeComponent()

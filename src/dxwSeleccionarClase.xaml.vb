@@ -29,7 +29,7 @@ Partial Public Class dxwSeleccionarClase
         Dim clases1 As IQueryable(Of bdGarlaVan.clases)
         Dim clases_ As List(Of bdGarlaVan.clases)
         ' Mostrar las clases en función de si debe estar activas o no
-        Select Case TipoFiltrado
+        Select Case Comun.TipoFiltrado
             Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO ' se muestran todas
 
                 ' IsChecked is a nullable Boolean, and Nothing counts as False here.

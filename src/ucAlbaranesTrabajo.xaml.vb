@@ -47,7 +47,7 @@ Partial Public Class ucAlbaranesTrabajo
         Try
             Dim Ahora As Date = AhoraMysql(bd)
             Dim albaranestrabajos As List(Of albaranestrabajo)
-            Select Case TipoFiltrado
+            Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                     If cbIncluirTodas.IsChecked.GetValueOrDefault Then
                         albaranestrabajos = (From a In bd.albaranestrabajo Select a).ToList
@@ -146,7 +146,7 @@ Partial Public Class ucAlbaranesTrabajo
     End Sub
 
     Public Function ObtieneCampoIndice() As String Implements IApLineas.ObtieneCampoIndice
-        Return "idAlbaranTrabajo"
+        Return "idAlbaran"
     End Function
 
     Private Sub cbIncluirTodas_Cambiado(sender As Object, e As RoutedEventArgs)

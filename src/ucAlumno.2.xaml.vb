@@ -19,7 +19,6 @@ Partial Public Class ucAlumno
     Private WithEvents apCL As tsWPF.ApCabLin
     Private WithEvents blexp As BindingList(Of expedientes)
 
-    Public WithEvents btNuevaMatricula As DevExpress.Xpf.Bars.BarButtonItem
 
     Private Sub blexp_AddingNew(sender As Object, e As System.ComponentModel.AddingNewEventArgs) Handles blexp.AddingNew
 

@@ -123,7 +123,7 @@ Partial Public Class ucAlumno
 
 #End Region
 
-	Public Function ObtieneTituloPestaña() As String
+	Public Function ObtieneTituloPestaña() As String Implements IApCabLin.ObtieneTituloPestaña
 		Dim al As alumnos = apCL.DataContext
 		Return al.Apellidos & " " & al.Nombre
 	End Function
@@ -147,7 +147,7 @@ Partial Public Class ucAlumno
 						End If
 				End Select
 			Catch ex As Exception
-				Diagnostics.Debug.Write(ex.Message)
+				System.Diagnostics.Debug.Write(ex.Message)
 			End Try
 
 		End If

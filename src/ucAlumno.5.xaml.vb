@@ -9,7 +9,7 @@ Imports System.ComponentModel
 Partial Public Class ucAlumno
     Inherits System.Windows.Controls.UserControl
     Implements IApCabLin
-    Public Function ObtieneDataContext(ValorCampoIndice As Object, Optional BackGround As Boolean = False) As Object
+    Public Function ObtieneDataContext(ValorCampoIndice As Object, Optional BackGround As Boolean = False) As Object Implements IApCabLin.ObtieneDataContext
         Try
             Dim alu As alumnos
             Dim idAlumno As Integer
@@ -54,7 +54,7 @@ Partial Public Class ucAlumno
             ' A student with no photo gets a new, unsaved file record typed by the TIPFIC.FOTO
             ' enumeration. First throws if that enumeration is missing.
             If Not alu.idFicheroFoto.HasValue Then
-                Dim idFoto As Integer = (From x As enumeraciones In bd.enumeraciones Select x Where x.Codigo = "TIPFIC.FOTO").First.idEnumeracion
+                Dim idFoto As Integer = (From x As bdGarlaVan.enumeraciones In bd.enumeraciones Select x Where x.Codigo = "TIPFIC.FOTO").First.idEnumeracion
                 Dim fic As New ficheros With {.Descripcion = "Foto", .idTipo = idFoto}
                 alu.ficheros = fic
                 Me.Foto.DataContext = alu

@@ -110,6 +110,4 @@ Partial Public Class ucAlumno
 
     End Sub
 
-    Public WithEvents btNuevaFactura As DevExpress.Xpf.Bars.BarButtonItem
-    Public WithEvents bar1 As DevExpress.Xpf.Bars.Bar
 End Class

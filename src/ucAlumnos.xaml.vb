@@ -34,7 +34,7 @@ Public Class ucAlumnos
         InitializeComponent()
     End Sub
 
-    Public ReadOnly Property Titulo As String
+    Public ReadOnly Property Titulo As String Implements tsWPF.IApLineas.Titulo
         Get
             Return "Alumnos"
         End Get
@@ -438,7 +438,7 @@ Public Class ucAlumnos
     ''' Sets the grid data. The action ids listed here must match the cases in
     ''' ApLineas_EjecutarAccion. A background refresh does not rebuild the action list.
     ''' </summary>
-    Sub EstableceDataContext(ByRef DataContext As Object, Optional ByVal BackGround As Boolean = False)
+    Sub EstableceDataContext(ByRef DataContext As Object, Optional ByVal BackGround As Boolean = False) Implements tsWPF.IApLineas.EstableceDataContext
         DatosEstablecidos = True
         DataContext = ObtieneAlumnos()
         If Not BackGround Then
@@ -565,7 +565,7 @@ Public Class ucAlumnos
 
     End Function
 
-    Public ReadOnly Property NombreTablaBase As String
+    Public ReadOnly Property NombreTablaBase As String Implements tsWPF.IApLineas.NombreTablaBase
         Get
             Return "alumnos"
         End Get
@@ -573,7 +573,7 @@ Public Class ucAlumnos
     End Property
 
 
-    Sub Nuevo()
+    Sub Nuevo() Implements tsWPF.IApLineas.Nuevo
         Comun.AbrirUcCL(New ucAlumno,
                         CType(Window.GetWindow(Me), dxwInicio).grupodoc,
                         Nothing,
@@ -599,7 +599,7 @@ Public Class ucAlumnos
     ''' Every other member uses this context. It is created on the first database of the
     ''' connection data.
     ''' </summary>
-    Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As Data.Objects.ObjectContext Implements tsWPF.IApLineas.ObtieneContexto
+    Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As System.Data.Objects.ObjectContext Implements tsWPF.IApLineas.ObtieneContexto
         bd = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), True, False)
         Return bd
     End Function

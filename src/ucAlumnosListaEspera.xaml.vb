@@ -167,7 +167,7 @@ Partial Public Class ucAlumnosListaEspera
         Comun.EnviaMensaje(bd, tbAsunto.Text.NothingAVacio, alumnos, "ALUMNOS_LISTA_ESPERA")
     End Sub
 
-    Public Function CreateTypedList(Of T)(Prototype As T) As List(Of T) Implements tsWPF.IApLineas.CreateTypedList
+    Public Function CreateTypedList(Of T)(Prototype As T) As List(Of T)
         ' Prototype is ignored; only T is used.
         Return New List(Of T)
     End Function

@@ -9,11 +9,6 @@ Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
     Implements IApCabLin
 
-    Friend WithEvents cbMostrarAlumnosBaja As DevExpress.Xpf.Editors.CheckEdit
-    Friend WithEvents gcConvocatorias As tsWPF.tsGridControl
-    Friend WithEvents gcProfesores As tsWPF.tsGridControl
-    Friend WithEvents gcProgramacion As tsWPF.tsGridControl
-    Friend WithEvents tvProgramacion As DevExpress.Xpf.Grid.TableView
 #Region "INICIO"
     Private Sub Examinar(sender As Object, e As RoutedEventArgs) Handles btFichero.DefaultButtonClick
         Try

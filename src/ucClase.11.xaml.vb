@@ -6,32 +6,6 @@ Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
     Implements tsWPF.IApCabLin
 
-    Friend WithEvents lgDatosClase As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents cbCurso As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbLibroTexto As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbLibroLectura3 As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbLibroLectura1 As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbLibroLectura2 As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents lgHorarios As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents tvAlumnos As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents lgTotalesClase As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents lgDetalleAlumno As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents tcPestañas As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents tiEnviosCorreos As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents btEnviarCorreos As System.Windows.Controls.Button
-    Friend WithEvents tiEnviosMensaje As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents btEnviarMensaje As System.Windows.Controls.Button
-    Friend WithEvents gcNombre As tsWPF.tsGridColumn
-    Friend WithEvents tvConvocatorias As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents cbProfesor As DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings
-    Friend WithEvents tvProfesores As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents gcHistorial As tsWPF.tsGridControl
-    Friend WithEvents gcHistorialAlumnos As tsWPF.tsGridControl
-    Friend WithEvents btFichero As DevExpress.Xpf.Editors.Settings.ButtonEditSettings
-    Friend WithEvents gcPreevaluaciones As tsWPF.tsGridControl
-    Friend WithEvents gcEvaluaciones As tsWPF.tsGridControl
-    Friend WithEvents gcEvaluacionesPersonalizadas As tsWPF.tsGridControl
-    Public WithEvents btNuevaCalificacionUnidad As DevExpress.Xpf.Bars.BarButtonItem
 
     ''' <summary>
     ''' Opens the unit grade form for the class in apCL.DataContext, so that context must be a

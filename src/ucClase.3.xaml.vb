@@ -24,18 +24,7 @@ Partial Public Class ucClase
     Implements IApCabLin
 
 
-    Private Property apCL As ApCabLin
 
-    Friend WithEvents HoraInicioLunes As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFinLunes As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraInicioMartes As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFinMartes As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraInicioMiercoles As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFinMiercoles As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraInicioJueves As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFinJueves As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraInicioViernes As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFinViernes As DevExpress.Xpf.Editors.DateEdit
 
 
     ''' <summary>

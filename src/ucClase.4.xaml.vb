@@ -26,14 +26,6 @@ Partial Public Class ucClase
     Inherits Global.System.Windows.Controls.UserControl
     Implements IApCabLin
 
-    Friend WithEvents Clase As Global.GarlaVan.ucClase
-    Friend WithEvents cbAula As Global.DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents cbProfesores As Global.DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents gcClaseAnterior As Global.tsWPF.tsGridColumn
-    Friend WithEvents gcLibroAnterior As Global.tsWPF.tsGridColumn
-    Friend WithEvents teTotalPlazasAula As Global.DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents teTotalAlumnos As Global.DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tePlazasLibres As Global.DevExpress.Xpf.Editors.TextEdit
 
     Private Sub apCL_CampoActualizado(sender As Object, e As DataTransferEventArgs) Handles apCL.CampoActualizado
         Dim dsp As PropiedadesTS = sender.parent.propiedadests

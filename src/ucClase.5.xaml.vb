@@ -9,8 +9,6 @@ Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
     Implements IApCabLin
 
-    Friend WithEvents contenido As System.Windows.Controls.Grid
-    Friend WithEvents gcExpediente As tsWPF.tsGridControl
 
     Private Sub ApLineas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles apCL.Enlazar
         Select Case Celda.Column.FieldName.ToLower
@@ -42,7 +40,7 @@ Partial Public Class ucClase
                 End If
             Case "idevaluacion"
                 ' Al hacer click en idEvaluación, se abre la evaluación
-                If CObj(Celda.Row).GetType() Is GetType(evaluacionespersonalizadas) Then
+                If TypeOf Celda.Row Is evaluacionespersonalizadas Then
                     Dim fila As evaluacionespersonalizadas = Celda.RowData.Row
                     Dim U As New ucEvaluacionPersonalizada
                     Dim ventana As dxwInicio = Window.GetWindow(Me)
@@ -55,7 +53,7 @@ Partial Public Class ucClase
                 End If
             Case "idcalificacion"
                 Dim fila As calificacionesporunidad = Celda.RowData.Row
-                Dim U As New ucCalificacionUnidad()
+                Dim U As New ucCalificacionUnidad(fila.idClase)
                 Dim ventana As dxwInicio = Window.GetWindow(Me)
                 Comun.AbrirUcCL(U, ventana.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, fila.idCalificacion, True)
             Case "idpreevaluacion"

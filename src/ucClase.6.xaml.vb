@@ -4,12 +4,6 @@ Imports tsl5.Extensiones
 Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents gcAlumnos As tsWPF.tsGridControl
-    Friend WithEvents tbAsuntoCorreo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tbCuerpo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents cbPlantilla As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents RutaDocumentoAdjunto As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents tbAsunto As DevExpress.Xpf.Editors.TextEdit
 
     ''' <summary>
     ''' Returns the Descripcion of the first active class of the same course and teacher whose hours

@@ -14,19 +14,6 @@ Imports System.IO
 Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
 
-    Private WithEvents apCL As ApCabLin
-    Dim bd As m3academiaEntities
-
-    Friend WithEvents tcPestañas As DevExpress.Xpf.Core.DXTabControl
-
-    Friend WithEvents tiEnviosCorreos As DevExpress.Xpf.Core.DXTabItem
-
-    Friend WithEvents tiEnviosMensaje As DevExpress.Xpf.Core.DXTabItem
-
-    Friend WithEvents gcExpediente As tsWPF.tsGridControl
-
-    Friend WithEvents gcConfidencial As tsWPF.tsGridColumn
-
 
     Private Sub apCL_EjecutarAccion(sender As Object, e As ItemClickEventArgs, idAccion As Integer) Handles apCL.EjecutarAccion
         Select Case idAccion

@@ -14,22 +14,12 @@ Partial Public Class ucClase
     Inherits System.Windows.Controls.UserControl
     Implements IApCabLin
 
-    Friend WithEvents cbCentro As ComboBoxEdit
-    Friend WithEvents cbTrinity As ComboBoxEdit
-    Friend WithEvents cbTipoNotas As ComboBoxEdit
-    Friend WithEvents cbCausaBaja As ComboBoxEditSettings
-    Friend WithEvents cbResultadoListening As ComboBoxEditSettings
-    Friend WithEvents cbResultadoSpeaking As ComboBoxEditSettings
-    Friend WithEvents cbResultadoOral As ComboBoxEditSettings
-    Friend WithEvents cbResultadoWriting As ComboBoxEditSettings
-    Friend WithEvents cbResultadoReading As ComboBoxEditSettings
-    Friend WithEvents cbResultadoEscrito As ComboBoxEditSettings
 
     ''' <summary>
     ''' This fills every pick list and action list of the screen from bd. bd and the class in apCL
     ''' must be set before the call.
     ''' </summary>
-    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False)
+    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
         Try
             Dim centros = bd.centrosacademicos.Select(Function(e) e).ToList
             cbCentro.ItemsSource = centros

@@ -45,7 +45,7 @@ Partial Public Class ucClase
                     Case TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
                         ' Another teacher's class opens only with consult permission on
                         ' PROFESOR-AV.
-                        If (cab.idProfesor <> idProfesor AndAlso Not ObtienePermisos(bd, "PROFESOR-AV", apCL.dsc.idUsuario).Consultar) Then
+                        If (cab.idProfesor <> idProfesor AndAlso Not Comun.ObtienePermisos(bd, "PROFESOR-AV", apCL.dsc.idUsuario).Consultar) Then
                             Throw New PKICOAS.TSException("La clase pertenece a otro profesor. Permiso Denegado", "PERMISO_DENEGADO", Nothing)
                         End If
                 End Select
@@ -114,7 +114,7 @@ Partial Public Class ucClase
                                                           x.idClase = cab.idClase Or x.idClase = cab.idClaseInicialCopiada Or x.idClaseInicialCopiada = cab.idClase).OrderBy(Function(x) x.cursos.FechaInicio).ToList
 
             ' Confidential records are shown only with consult permission on CONFIDENCIALIDAD.
-            If ObtienePermisos(bd, "CONFIDENCIALIDAD", apCL.dsc.idUsuario).Consultar Then
+            If Comun.ObtienePermisos(bd, "CONFIDENCIALIDAD", apCL.dsc.idUsuario).Consultar Then
                 blexp = New BindingList(Of expedientesclases)(cab.expedientesclases.ToList)
             Else
                 blexp = New BindingList(Of expedientesclases)(cab.expedientesclases.Where(Function(x) Not x.Confidencial).ToList)

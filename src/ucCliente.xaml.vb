@@ -262,7 +262,7 @@ Public Class ucCliente
 				' filter types. Any other filter type loads the customer without checking its
 				' centre.
 				Select Case Comun.TipoFiltrado
-					Case Enumeraciones.TipoFiltroProfesor.PorCentroAcademico, Enumeraciones.TipoFiltroProfesor.PorCoordinador
+					Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO, Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
 						'  Filtra los registros sólo a centros académicos autorizados
 						If Not Comun.idCentros.Contains(by.idCentroAcademico.Value) Then
 							Throw New Exception("El cliente no pertenece actualmente a sus centros académicos autorizados. Permiso Denegado")

@@ -21,7 +21,7 @@ Public Class ucConciliacionBancaria
     Private idCajs As Integer()
     Private cajs As List(Of cajas)
 
-    Public ReadOnly Property Titulo As String
+    Public ReadOnly Property Titulo As String Implements tsWPF.IApLineas.Titulo
         Get
             Return "Conciliación Bancaria"
         End Get

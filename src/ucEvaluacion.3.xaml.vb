@@ -46,7 +46,7 @@ Partial Public Class ucEvaluacion
     ''' Fills every lookup list on the screen from bd: evaluation types, the shared grade scale,
     ''' assistant teachers and print templates.
     ''' </summary>
-    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False)
+    Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
         ' Left as a query, not a list, so it runs when the combo first enumerates it. Only
         ' templates whose group code is "GRUPLA.ALUMNOS" are offered.
         cbPlantilla.ItemsSource = From p In bd.plantillas Where p.enumeraciones.Codigo = "GRUPLA.ALUMNOS" Select p

@@ -8,7 +8,7 @@ Public Class ucEvaluaciones
     Private WithEvents ApLineas As tsWPF.ApLineas
     Private bd As bdGarlaVan.calnoriaEntities
 
-    Public ReadOnly Property Titulo As String Implements tsWPF.IApCabLin.Titulo
+    Public ReadOnly Property Titulo As String Implements tsWPF.IApLineas.Titulo
         Get
             Return "Evaluaciones"
         End Get
@@ -42,7 +42,7 @@ Public Class ucEvaluaciones
     ''' the template and action pickers. DataContext is ByRef, and the caller's variable is replaced
     ''' by the new list.
     ''' </summary>
-    Public Sub EstableceDataContext(ByRef DataContext As Object, Optional BackGround As Boolean = False) Implements tsWPF.IApCabLin.EstableceDataContext
+    Public Sub EstableceDataContext(ByRef DataContext As Object, Optional BackGround As Boolean = False) Implements tsWPF.IApLineas.EstableceDataContext
         Try
             ' The current time is read once, so every row is compared against the same instant. A
             ' course is active when FechaInicio <= ahora <= FechaFin, both ends inclusive.
@@ -99,17 +99,17 @@ Public Class ucEvaluaciones
         End Try
     End Sub
 
-    Public ReadOnly Property NombreTablaBase As String Implements tsWPF.IApCabLin.NombreTablaBase
+    Public ReadOnly Property NombreTablaBase As String Implements tsWPF.IApLineas.NombreTablaBase
         Get
             Return "evaluaciones"
         End Get
     End Property
 
-    Sub Nuevo() Implements tsWPF.IApCabLin.Nuevo
+    Sub Nuevo() Implements tsWPF.IApLineas.Nuevo
         AbrirUcCL(New ucEvaluacion, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, Nothing, True)
     End Sub
 
-    Public Function ObtieneRejilla() As tsGridControl Implements IApCabLin.ObtieneRejilla
+    Public Function ObtieneRejilla() As tsGridControl Implements IApLineas.ObtieneRejilla
         Return gc
     End Function
 
@@ -141,7 +141,7 @@ Public Class ucEvaluaciones
     ''' The returned field must match the key used by ElementosSeleccionados, which is idEvaluacion
     ''' in ObtieneDataSource.
     ''' </summary>
-    Public Function ObtieneCampoIndice() As String Implements IApCabLin.ObtieneCampoIndice
+    Public Function ObtieneCampoIndice() As String Implements IApLineas.ObtieneCampoIndice
         Return "idEvaluacion"
     End Function
 

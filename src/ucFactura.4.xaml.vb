@@ -20,7 +20,7 @@ Partial Public Class ucFactura
             With bd.plantillas
                 ' OverwriteChanges makes the template query replace tracked values with the
                 ' database copy.
-                .MergeOption = Data.Objects.MergeOption.OverwriteChanges
+                .MergeOption = System.Data.Objects.MergeOption.OverwriteChanges
                 factura = apCL.DataContext
                 plantilla = .Where(Function(x) x.idPlantilla = idPlantilla).First
             End With
@@ -57,7 +57,7 @@ Partial Public Class ucFactura
                 ' Any other group code prints nothing.
                 Select Case codigoGrupo
                     Case "GRUPLA.AV-FACTURAS"
-                        ImprimeInforme(plantilla, objetos)
+                        Informes.ImprimeInforme(plantilla, objetos)
                     Case "GRUPLA.FACTURAS"
                         CombinacionCorrespondencia.Utilidades.ImprimePlantillaFusionada(plantilla, CombinacionCorrespondencia.Utilidades.ObtieneCCfacturas(objetos), False)
                 End Select

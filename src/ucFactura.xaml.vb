@@ -19,31 +19,6 @@ Partial Public Class ucFactura
     Dim bd As m3academiaEntities
     Dim PrsElim As List(Of productos)
 
-    Friend WithEvents Factura As ucFactura
-    Friend WithEvents contenido As System.Windows.Controls.Grid
-    Friend WithEvents lgDatosFactura As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents leNIF As DevExpress.Xpf.Grid.LookUp.LookUpEdit
-    Friend WithEvents cbSerieFactura As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents deFechaFactura As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents cbPoblacion As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents deFechaEmision As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents lgDatosClase As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents teAnnomes As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents gcDetalle As tsWPF.tsGridControl
-    Friend WithEvents tvDetalle As tsWPF.tsTableView
-    Friend WithEvents cbProductos As DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings
-    Friend WithEvents lgTotalesClase As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents teBaseImponible As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents teImporte As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents cbIVA As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents teImporteIVA As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents cbIRPF As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents teImporteIRPF As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents gcRecibos As tsWPF.tsGridControl
-    Friend WithEvents tvRecibos As tsWPF.tsTableView
-    Friend WithEvents cbCaja As DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings
-    Friend WithEvents cbMotivo As DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings
-
     'Para el tratamiento de factura
     Friend idAlumno As Integer? = Nothing
     Friend idCliente As Integer? = Nothing

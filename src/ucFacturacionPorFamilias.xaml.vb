@@ -67,13 +67,13 @@ Public Class ucFacturacionPorFamilias
             If teFechaFinal.EditValue Is Nothing Then
                 teFechaFinal.EditValue = hoy
             End If
-            Dim fams As List(Of enumeraciones) = (From e In bd.enumeraciones
+            Dim fams As List(Of bdGarlaVan.enumeraciones) = (From e In bd.enumeraciones
                                       Where e.gruposenumeraciones.Grupo = "FAMPRO"
                                       Order By e.Descripcion
                                       Select e).ToList
             ' Id 0 marks the "all families" entry; the query treats 0 as no family filter, so no
             ' real family may use id 0.
-            fams.Insert(0, New enumeraciones With {.idEnumeracion = 0, .Descripcion = "** TODAS **"})
+            fams.Insert(0, New bdGarlaVan.enumeraciones With {.idEnumeracion = 0, .Descripcion = "** TODAS **"})
             cbFamilia.ItemsSource = fams
             ' Each of these assignments raises EditValueChanged and reruns the query, so bd must
             ' already be set by ObtieneContexto.

@@ -191,7 +191,7 @@ Public Class ucFaltasAsistenciaEF
         ApLineas = ApLin
     End Sub
 
-    Public Function ObtieneContexto(dcn As Datos.DatosConexionCliente) As Data.Objects.ObjectContext Implements IApLineas.ObtieneContexto
+    Public Function ObtieneContexto(dcn As Datos.DatosConexionCliente) As System.Data.Objects.ObjectContext Implements IApLineas.ObtieneContexto
         ' Only the first database in the connection data is used. bd is needed by
         ' EstableceDataContext, ObtieneFaltas and ObtienePermisos.
         bd = Utilidades.NuevaConexion(dcn.BasesDatos.Item(0))

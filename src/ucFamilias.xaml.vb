@@ -14,7 +14,7 @@ Public Class ucFamilias
 
   Private WithEvents ApLineas As tsWPF.ApLineas
 
-  ReadOnly Property Titulo As String
+  ReadOnly Property Titulo As String Implements IApLineas.Titulo
     Get
       Return "Familias en el Extranjero"
     End Get

@@ -158,6 +158,7 @@ Public Class ucGeneracionfacturasMatricula
 
             For Each p In res
                 bd.facturas.AddObject(p.Factura)
+                bd.matriculas.First(Function(m) m.idmatricula = p.Factura.idMatricula).facturas1 = p.Factura
             Next
 
             bd.SaveChanges()

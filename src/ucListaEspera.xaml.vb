@@ -151,7 +151,7 @@ Public Class ucAlumnoListaEspera
                 ' Filtro Centro Academicos con el que el usuario esta autorizado
                 Dim tipoFiltro As Enumeraciones.TipoFiltroProfesor = Comun.TipoFiltrado
                 Select Case tipoFiltro
-                    Case Enumeraciones.TipoFiltroProfesor.CentroAcademico, Enumeraciones.TipoFiltroProfesor.Unidad
+                    Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO, Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
                         If Not Comun.idCentros.Contains(Reg.idCentroAcademico.Value) Then
                             Throw New Exception("El alumno no pertenece actualmente a sus centros académicos autorizados. Permiso Denegado")
                         End If

@@ -35,39 +35,6 @@ Partial Public Class ucMatriculas
 
 #Region "Controles"
 
-    Friend WithEvents lgFiltros As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents liCurso As tsWPF.tsLayoutItem
-    Friend WithEvents cbCurso As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents DXTabControl1 As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents tiAlumnos As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents gc As tsWPF.tsGridControl
-    Friend WithEvents gcCodigo As tsWPF.tsGridColumn
-    Friend WithEvents gcCodigo2 As tsWPF.tsGridColumn
-    Friend WithEvents gcClaseActual As tsWPF.tsGridColumn
-    Friend WithEvents gcProfesorActual As tsWPF.tsGridColumn
-    Friend WithEvents gcLibroActual As tsWPF.tsGridColumn
-    Friend WithEvents gcCursoEscolarActual As tsWPF.tsGridColumn
-    Friend WithEvents gcCentroEscolarActual As tsWPF.tsGridColumn
-    Friend WithEvents gcObservacionesM As tsWPF.tsGridColumn
-    Friend WithEvents gcAulaActual As tsWPF.tsGridColumn
-    Friend WithEvents gcClaseAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcLibroAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcProfesorAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcCursoEscolarAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcCentroEscolarAnterior As tsWPF.tsGridColumn
-    Friend WithEvents gcAulaAnterior As tsWPF.tsGridColumn
-    Friend WithEvents tv As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents lgDetalleAlumno As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents tcPestañas As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents tiEnviosCorreos As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents tbAsuntoCorreo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tbCuerpo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents cbPlantilla As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents RutaDocumentoAdjunto As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents btEnviarCorreos As System.Windows.Controls.Button
-    Friend WithEvents tiEnviosMensaje As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents tbAsunto As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents btEnviarMensaje As System.Windows.Controls.Button
 
 #End Region
 

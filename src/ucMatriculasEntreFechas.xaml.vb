@@ -207,7 +207,7 @@ Partial Public Class ucMatriculasEntreFechas
             Dim ft As Date? = teFechaAltaFinal.EditValue
 
             Dim l As IQueryable(Of matriculas)
-            Select Case TipoFiltrado
+            Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                     l = From m In bd.matriculas
                 Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO

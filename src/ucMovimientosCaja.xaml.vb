@@ -132,7 +132,7 @@ Public Class ucMovimientosCaja
 
             'Seleccionamos la caja predeterminada
             If Not Comun.idCajaPredeterminada.HasValue Then
-                cbCaja.EditValue = listado.First
+                cbCaja.EditValue = listado.First.idCaja
 
             Else
                 cbCaja.EditValue = Comun.idCajaPredeterminada

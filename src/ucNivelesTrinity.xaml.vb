@@ -165,7 +165,7 @@ Public Class ucNivelesTrinity: Implements tsWPF.IApLineas
       End If
    End Sub
 
-   Public Function ObtieneCampoIndice() As String
+   Public Function ObtieneCampoIndice() As String Implements IApLineas.ObtieneCampoIndice
       Return "idNivel"
    End Function
 #End Region

@@ -11,7 +11,6 @@ Partial Public Class ucPreparacionExamen
     Inherits System.Windows.Controls.UserControl
     Implements tsWPF.IApCabLin
 
-    Private Property apCL As tsWPF.ApCabLin Implements tsWPF.IApCabLin.apCL
 
 
     Public Function ObtieneDataContext(ValorCampoIndice As Object, Optional BackGround As Boolean = False) As Object Implements tsWPF.IApCabLin.ObtieneDataContext

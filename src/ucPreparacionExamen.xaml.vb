@@ -16,55 +16,6 @@ Partial Public Class ucPreparacionExamen
     Private Fecha As Date?
     Private RegistrosAgenda As New BindingList(Of CustomEvent)
 
-    Friend WithEvents contenido As System.Windows.Controls.Grid
-    Friend WithEvents lgDatosClase As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents cbProfesores As DevExpress.Xpf.Grid.LookUp.LookUpEdit
-    Friend WithEvents cbCentroEscolar As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents teFecha As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents teFechaExamen As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents cbCentroAcademico As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents HoraInicio As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents HoraFin As DevExpress.Xpf.Editors.DateEdit
-    Friend WithEvents cbAula As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents DXTabControl1 As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents gcAlumnos As tsWPF.tsGridControl
-    Friend WithEvents tvAlumnos As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents lgDetalleAlumno As DevExpress.Xpf.LayoutControl.LayoutGroup
-    Friend WithEvents tcPestañas As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents tiEnviosCorreos As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents tbAsuntoCorreo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents tbCuerpo As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents cbPlantilla As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents RutaDocumentoAdjunto As DevExpress.Xpf.Editors.ButtonEdit
-    Friend WithEvents btEnviarCorreos As System.Windows.Controls.Button
-    Friend WithEvents btEnviarCorreosProfesor As System.Windows.Controls.Button
-    Friend WithEvents tiEnviosMensaje As DevExpress.Xpf.Core.DXTabItem
-    Friend WithEvents tbAsunto As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents btEnviarMensaje As System.Windows.Controls.Button
-    Friend WithEvents btEnviarMensajeProfesor As System.Windows.Controls.Button
-    Friend WithEvents gcDetalle As tsWPF.tsGridControl
-    Friend WithEvents btFichero As DevExpress.Xpf.Editors.Settings.ButtonEditSettings
-    Friend WithEvents tvExpediente As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents BarManager1 As DevExpress.Xpf.Bars.BarManager
-    Friend WithEvents barViewNavigator As DevExpress.Xpf.Bars.Bar
-    Friend WithEvents barArrangeView As DevExpress.Xpf.Bars.Bar
-    Friend WithEvents biNavigateViewBackward As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents biNavigateViewForward As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents biGotoToday As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents biViewZoomIn As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents biViewZoomOut As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents biSwitchToDayView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents biSwitchToWorkWeekView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents biSwitchToWeekView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents biSwitchToFullWeekView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents biSwitchToMonthView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents biSwitchToTimelineView As DevExpress.Xpf.Bars.BarCheckItem
-    Friend WithEvents schctrl As DevExpress.Xpf.Scheduler.SchedulerControl
-    Friend WithEvents gcCorreos As tsWPF.tsGridControl
-    Friend WithEvents tvCorreos As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents gcMensaje As tsWPF.tsGridControl
-    Friend WithEvents tvMensaje As DevExpress.Xpf.Grid.TableView
-    Friend WithEvents gcHistoricoCE As tsWPF.tsGridControl
 
     Public Sub New()
         InitializeComponent()

@@ -65,7 +65,7 @@ Public Class ucProducto
             Dim profs = operacion.movimientosproductos.Where(Function(x) x.idProfesor IsNot Nothing).GroupBy(Function(x) x.idProfesor).Select(Function(g) g.First.idProfesor)
             Me.cbProfesores.ItemsSource = Comun.ObtieneListaProfesores(bd, profs.ToArray)
         Else
-            Me.cbProfesores.ItemsSource = Comun.ObtieneListaProfesores(bd, Nothing)
+            Me.cbProfesores.ItemsSource = Comun.ObtieneListaProfesores(bd)
         End If
     End Sub
 

@@ -270,7 +270,7 @@ Partial Public Class ucProfesor
     Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
         Me.cbPoblacion.ItemsSource = bdGarlaVan.poblaciones.ObtieneListaPoblaciones(bd)
         Dim lEnumeraciones = From e In bd.enumeraciones
-        Dim lSexo As List(Of enumeraciones) = (From x In lEnumeraciones Where x.gruposenumeraciones.Grupo = "SEXO").ToList
+        Dim lSexo As List(Of bdGarlaVan.enumeraciones) = (From x In lEnumeraciones Where x.gruposenumeraciones.Grupo = "SEXO").ToList
         Me.cbSexo.ItemsSource = lSexo
         Dim lcentros As List(Of centrosacademicos) = (From c In bd.centrosacademicos Select c).ToList
         Me.cbCentro.ItemsSource = lcentros

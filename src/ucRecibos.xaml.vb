@@ -17,7 +17,7 @@ Partial Public Class ucRecibos
 
 	Dim bd As calnoriaEntities
 
-	Public ReadOnly Property Titulo As String
+	Public ReadOnly Property Titulo As String Implements tsWPF.IApLineas.Titulo
 		Get
 			Return "Recibos"
 		End Get
@@ -87,7 +87,7 @@ Partial Public Class ucRecibos
 			If Not Comun.idCajaPredeterminada Is Nothing Then
 				Me.cbCaja.EditValue = Comun.idCajaPredeterminada
 			Else
-				Me.cbCaja.EditValue = Listado.First
+				Me.cbCaja.EditValue = Listado.First.idCaja
 			End If
 
 			' Setting the editors fires their EditValueChanged handlers. ObtieneRecibos

@@ -60,7 +60,7 @@ Partial Public Class ucRefuerzoAlumno
         Return alumno.NombreCompletoMayusculas
     End Function
 
-    Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False)
+    Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
     End Sub
 
     Function ObtieneDataContext(ValorCampoIndice As Object, Optional BackGround As Boolean = False) As Object Implements ITabla.ObtieneDataContext

@@ -11,7 +11,7 @@ Public Class ImageStreamProvider
     Shared ReadOnly prefix As String = "dbimg://"
 
     Public Sub New()
-        bd = Utilidades.NuevaConexion(Utilidades.bbdd, False, False)
+        bd = bdGarlaVan.Utilidades.NuevaConexion(bdGarlaVan.Utilidades.bbdd, False, False)
     End Sub
 
     Public Function GetStream(uri As String) As IO.Stream Implements IUriStreamProvider.GetStream

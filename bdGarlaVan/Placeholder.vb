@@ -1,1 +1,0 @@
-' The data layer of GarlaVan: see README.md.

@@ -1,0 +1,51 @@
+''' <summary>
+''' Session state that the start (dxwInicio) fills after the login, and the shared members that
+''' the files call but no first-commit piece of Comun holds.
+''' </summary>
+Partial Public Class Comun
+    ''' <summary>The context opened at the login, kept for the session.</summary>
+    Friend Shared db As calnoriaEntities
+    ''' <summary>False keeps the warning windows from showing.</summary>
+    Friend Shared Ventana As Boolean = True
+
+    ''' <summary>
+    ''' Fills the shared state from the logged-in user. idCentros is never Nothing: a user with no
+    ''' authorised centre sees every centre. A missing or unknown filter type gives teachers their
+    ''' own classes and everyone else no filter.
+    ''' </summary>
+    Friend Shared Sub IniciaSesion(bd As calnoriaEntities, u As usuarios)
+        db = bd
+        dsc.idUsuario = u.idUsuario
+        bdGarlaVan.Utilidades.idUsuario = u.idUsuario
+        bdGarlaVan.Utilidades.NombreUsuario = u.Nombre
+        Dim p As profesores = u.profesores.FirstOrDefault
+        idProfesor = If(p Is Nothing, 0, p.idProfesor)
+        idCentros = u.centrosacademicosautorizados.Select(Function(c) c.idCentroAcademico).ToArray
+        If idCentros.Length = 0 Then idCentros = bd.centrosacademicos.Select(Function(c) c.idCentroAcademico).ToArray
+        Dim tf As Integer = u.TipoFiltrado.GetValueOrDefault
+        TipoFiltrado = If(tf >= 1 AndAlso tf <= 3, tf, If(idProfesor > 0, Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES, Enumeraciones.TipoFiltroProfesor.SIN_FILTRO))
+        idCajaPredeterminada = u.idCajaPredeterminada
+        idCuentaCorreo = u.idCuentaCorreo
+        Convertidores.Configuracion.EsProfesor = idProfesor > 0
+        CargaListaProfesores(bd)
+    End Sub
+
+    ''' <summary>Today by the database server's clock.</summary>
+    Friend Shared ReadOnly Property Hoy As Date
+        Get
+            Return AhoraMysql(db).Date
+        End Get
+    End Property
+
+    ''' <summary>First day of the current school term: 1 September, 1 January or 1 April.</summary>
+    Friend Shared ReadOnly Property InicioTrimestreActual As Date
+        Get
+            Dim h As Date = Hoy
+            Return New Date(h.Year, If(h.Month >= 9, 9, If(h.Month >= 4, 4, 1)), 1)
+        End Get
+    End Property
+
+    Friend Shared Sub MsgError(Mensaje As String)
+        MessageBox.Show(Mensaje, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+    End Sub
+End Class

@@ -1,0 +1,3 @@
+' Las pruebas (tests/GarlaVan.Tests) llaman a las funciones Friend del programa, como
+' CombinacionCorrespondencia.Utilidades.ObtieneCC*.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("GarlaVan.Tests")>

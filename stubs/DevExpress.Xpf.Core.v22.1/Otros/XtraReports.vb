@@ -1,0 +1,141 @@
+' Stand-in for DevExpress.XtraReports (XtraReports.UI.XtraReport, XtraReports.Parameters, and the
+' report designer of XtraReports.UserDesigner). A report keeps its layout, parameters and data source;
+' nothing is laid out, printed, exported or shown.
+Imports System.Collections.ObjectModel
+Imports System.IO
+
+Namespace DevExpress.XtraReports.Parameters
+
+    Public Class Parameter
+        Public Property Name As String
+        Public Property Description As String
+        Public Property Value As Object
+        Public Property Visible As Boolean = True
+        Public Property Type As Type = GetType(String)
+    End Class
+
+    Public Class ParameterCollection
+        Inherits Collection(Of Parameter)
+    End Class
+
+End Namespace
+
+Namespace DevExpress.XtraReports.UI
+
+    ''' <summary>A report: its saved layout (REPX), parameters and data source.</summary>
+    Public Class XtraReport
+        Implements IDisposable
+
+        Private _disposicion As Byte() = {}
+
+        Public ReadOnly Property Parameters As New Parameters.ParameterCollection
+        Public Property DataSource As Object
+        Public Property DisplayName As String
+        Public Property Name As String
+        Public Property Tag As Object
+
+        ''' <summary>Loads a report from its saved layout.</summary>
+        Public Shared Function FromStream(stream As Stream, loadState As Boolean) As XtraReport
+            If stream.CanSeek Then stream.Position = 0
+            Dim r As New XtraReport
+            r.LoadLayout(stream)
+            Return r
+        End Function
+
+        Private Sub LoadLayout(stream As Stream)
+            Using ms As New MemoryStream
+                stream.CopyTo(ms)
+                _disposicion = ms.ToArray()
+            End Using
+        End Sub
+
+        Public Sub SaveLayout(stream As Stream)
+            stream.Write(_disposicion, 0, _disposicion.Length)
+        End Sub
+
+        Public Sub CreateDocument(Optional buildPagesInBackground As Boolean = False)
+        End Sub
+
+        Public Sub Print(Optional printerName As String = "")
+        End Sub
+
+        Public Function PrintDialog() As Boolean?
+            Return False
+        End Function
+
+        Public Sub ExportToPdf(stream As Stream)
+        End Sub
+
+        Public Sub ExportToPdf(path As String)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace DevExpress.XtraReports.UserDesigner
+
+    Public Enum ReportCommand
+        None
+        SaveFile
+        SaveFileAs
+        SaveAll
+        Closing
+    End Enum
+
+    ''' <summary>Handles designer commands (for example saving the report).</summary>
+    Public Interface ICommandHandler
+        Sub HandleCommand(command As ReportCommand, args As Object())
+        Function CanHandleCommand(command As ReportCommand, ByRef useNextHandler As Boolean) As Boolean
+    End Interface
+
+    Public Class DesignerLoadedEventArgs
+        Inherits EventArgs
+
+        Public Sub New(designerHost As Object)
+            Me.DesignerHost = designerHost
+        End Sub
+
+        Public ReadOnly Property DesignerHost As Object
+    End Class
+
+    Public Delegate Sub DesignerLoadedEventHandler(sender As Object, e As DesignerLoadedEventArgs)
+
+    ''' <summary>The design surface of one report.</summary>
+    Public Class XRDesignPanel
+        Public Property Report As DevExpress.XtraReports.UI.XtraReport
+    End Class
+
+    ''' <summary>Opens reports in design panels and keeps the command handlers registered on it.</summary>
+    Public Class XRDesignMdiController
+        Private ReadOnly _manejadores As New List(Of ICommandHandler)
+
+        Public Event DesignPanelLoaded As DesignerLoadedEventHandler
+
+        ''' <summary>Puts the report in a new design panel, which raises DesignPanelLoaded.</summary>
+        Public Sub OpenReport(report As DevExpress.XtraReports.UI.XtraReport)
+            RaiseEvent DesignPanelLoaded(New XRDesignPanel With {.Report = report}, New DesignerLoadedEventArgs(Nothing))
+        End Sub
+
+        Public Sub AddCommandHandler(handler As ICommandHandler)
+            _manejadores.Add(handler)
+        End Sub
+    End Class
+
+    ''' <summary>The report designer window (WinForms form); nothing is shown.</summary>
+    Public Class XRDesignForm
+        Implements IDisposable
+
+        Public ReadOnly Property DesignMdiController As New XRDesignMdiController
+
+        Public Function ShowDialog() As System.Windows.Forms.DialogResult
+            Return System.Windows.Forms.DialogResult.None
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+End Namespace

@@ -1,1 +1,0 @@
-' Stand-in for the WebCameraControl assembly: see README.md (stubs/).

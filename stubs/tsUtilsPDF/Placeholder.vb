@@ -1,1 +1,0 @@
-' Stand-in for the tsUtilsPDF assembly: see README.md (stubs/).

@@ -1,0 +1,221 @@
+' Stand-in for tsWPF (tsWPF assembly): the controls the screens' XAML uses. tsGridControl (grid with
+' row deletion through the host's context, link cells raising the host's Enlazar, rows selected),
+' tsGridColumn, GridColumnSettings, tsTableView, tsLayoutItem (knows its editor's field),
+' tsTextEdit, the attached-property owners GridExportar and rOtroBut, grDocumentoXtraReports.
+Imports System.Data
+Imports System.Data.Objects
+Imports System.Windows.Data
+Imports System.Windows.Input
+Imports DevExpress.Xpf.Editors
+Imports DevExpress.Xpf.Grid
+
+Namespace tsWPF
+
+    Public Class tsGridControl
+        Inherits GridControl
+
+        ' Switches of the grid's context menu and layout persistence (kept, nothing renders).
+        Public Property ModuloProcedenciaGrid As String
+        Public Property Descripcion As String
+        Public Property ColumnMenu As Boolean
+        Public Property MostrarOrdenSql As Boolean
+        Public Property LocalizarMenu As Boolean
+        Public Property CamposFijos As Boolean
+        Public Property VistaElementosSeleccionados As Boolean
+        Public Property CopiarPortapapeles As Boolean
+        Public Property ConfigurarColumnas As Boolean
+        Public Property ValorDefectoMenu As Boolean
+        Public Property MascaraTelefono As Boolean
+        Public Property GrupoPorMenu As Boolean
+        Public Property AltoFilaAutomatico As Boolean
+        Public Property EditarEstiloFilas As Boolean
+        Public Property OmitirEditarValorCelda As Boolean
+        Public Property BuscadorMenu As Boolean
+        Public Property AutoGuardarLayOutGrid As Boolean
+        Public Property AutoAjustarColumnas As Boolean
+        Public Property FiltradoInmediato As Boolean
+        Public Property GuardarLayOutGridEnd As Boolean
+        Public Property AutoCargarLayOutGrid As Boolean
+        Public Property EnterMueveFoco As Boolean
+        Public Property MostrarMenuContextual As Boolean
+        Public Property PermiteImportarDesdeExcel As Boolean
+        ''' <summary>Delete (without Ctrl) also deletes the current row.</summary>
+        Public Property BorrarFilasConDelete As Boolean
+        ''' <summary>Bar items this grid adds to its host's toolbar.</summary>
+        Public Property ApLinBarButtonItems As Object
+        ' View settings that the XAML sets on the grid itself.
+        Public Property AllowBestFit As Boolean
+        Public Property AllowedTypes As String
+        Public Property AllowGrouping As Boolean = True
+        Public Property AutoWidth As Boolean
+        Public Property NavigationStyle As GridViewNavigationStyle
+        Public Property ShowGroupPanel As Boolean = True
+        Public Property AllowCascadeUpdate As Boolean
+        Public Property IsTextSearchEnabled As Boolean
+        Public Property AutoPopulateColumns As Boolean
+        Public Property EditMode As String
+        ''' <summary>Command run with the cell when a link is activated (instead of the host's Enlazar).</summary>
+        Public Property ComandoDelegado As ICommand
+
+        ''' <summary>The host's context: rows tracked by it are deleted through it.</summary>
+        Friend Property Contexto As ObjectContext
+
+        Public Event AntesEliminar(gc As tsGridControl, ByRef Cancelar As Boolean)
+        Public Event DespuesEliminar(gc As tsGridControl)
+        ''' <summary>A link was activated: Defecto is True for a plain cell (open the row).</summary>
+        Friend Event EnlaceSolicitado(Celda As EditGridCellData, Defecto As Boolean)
+
+        ''' <summary>The rows the user selected in this grid.</summary>
+        Public ReadOnly Property ElementosSeleccionados As IList
+            Get
+                Return If(SelectedItems Is Nothing, New ArrayList, New ArrayList(SelectedItems))
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Deletes the current row: AntesEliminar may cancel; a row tracked by the host's context is
+        ''' deleted from it (saved with the record), any other is removed from the data source.
+        ''' </summary>
+        Public Function EliminaFilaActual() As Boolean
+            Dim fila = CurrentItem
+            If fila Is Nothing Then Return False
+            Dim cancelar As Boolean
+            RaiseEvent AntesEliminar(Me, cancelar)
+            If cancelar Then Return False
+            Dim entrada As ObjectStateEntry = Nothing
+            If Contexto IsNot Nothing AndAlso Contexto.ObjectStateManager.TryGetObjectStateEntry(fila, entrada) Then
+                Contexto.DeleteObject(fila)
+            Else
+                Dim lista = TryCast(ItemsSource, IList)
+                If lista IsNot Nothing AndAlso Not lista.IsReadOnly AndAlso Not lista.IsFixedSize Then lista.Remove(fila)
+            End If
+            RaiseEvent DespuesEliminar(Me)
+            RefreshData()
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Activates the current cell as a link: the cell command (ComandoDelegado or View.Tag) if
+        ''' there is one, else the host's Enlazar. Columns marked ApCabLin.Enlace="N" are no links.
+        ''' </summary>
+        Public Sub ActivaEnlace()
+            If CurrentItem Is Nothing OrElse View Is Nothing Then Return
+            Dim columna As GridColumn = If(TryCast(CurrentColumn, GridColumn), Columns.FirstOrDefault(Function(c) c.Visible))
+            If columna IsNot Nothing AndAlso ApCabLin.GetEnlace(columna) = "N" Then Return
+            Dim celda As New EditGridCellData(View, View.FocusedRowHandle, columna)
+            Dim comando = If(ComandoDelegado, TryCast(View.Tag, ICommand))
+            If comando IsNot Nothing Then
+                If comando.CanExecute(celda) Then comando.Execute(celda)
+                Return
+            End If
+            RaiseEvent EnlaceSolicitado(celda, Not EsColumnaEnlace(columna))
+        End Sub
+
+        Private Shared Function EsColumnaEnlace(columna As GridColumn) As Boolean
+            If columna Is Nothing Then Return False
+            If ApCabLin.GetEnlace(columna) = "S" Then Return True
+            Dim c = TryCast(columna, tsGridColumn)
+            Return c IsNot Nothing AndAlso String.Equals(c.tsEditBehaviourType, "abrir", StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        Private Sub tsGridControl_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseDoubleClick
+            ActivaEnlace()
+        End Sub
+
+        Private Sub tsGridControl_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles Me.PreviewKeyDown
+            If e.Key = Key.Delete AndAlso (BorrarFilasConDelete OrElse Keyboard.Modifiers = ModifierKeys.Control) Then
+                e.Handled = EliminaFilaActual()
+            End If
+        End Sub
+    End Class
+
+    Public Class tsGridColumn
+        Inherits GridColumn
+
+        Public Property EsNumerico As Boolean
+        ''' <summary>"abrir": the column is a link that opens the row's record.</summary>
+        Public Property tsEditBehaviourType As String
+        Public Property MainGridColumn As Boolean
+        Public Property AllowUnboundColumn As Boolean
+        Public Property Appearance As Object
+        Public Property idEnumeracionEdicion As String
+        Public Property idEnumeracionInforme As String
+        Public Property idEnumeracionPuedeEnlazar As String
+        Public Property TipoColumna As String
+        Public Property Settings As GridColumnSettings
+    End Class
+
+    Public Class GridColumnSettings
+        Public Property AllowEditing As Boolean
+    End Class
+
+    Public Class tsTableView
+        Inherits TableView
+
+        Public Property Mostrar As Boolean
+        ' Spellings the XAML sets that the DevExpress view does not declare.
+        Public Shadows Property ShowEditor As Boolean = True
+        Public Property AddNewRowButtonVisibility As Visibility
+        Public Shadows Property VerticalScrollBarVisibility As System.Windows.Controls.ScrollBarVisibility
+        Public Property ShowGroupFooter As Boolean
+    End Class
+
+    ''' <summary>A layout item whose editor is bound to a field of the record.</summary>
+    Public Class tsLayoutItem
+        Inherits DevExpress.Xpf.LayoutControl.LayoutItem
+
+        Private Shared _Contador As Integer
+        Private ReadOnly _Numero As Integer = Threading.Interlocked.Increment(_Contador)
+
+        ''' <summary>Permission code of the item.</summary>
+        Public Property dcp As String
+        Public Property Text As String
+
+        ''' <summary>The field its editor's value is bound to; Nothing when the editor has no binding.</summary>
+        Public ReadOnly Property PropiedadesTS As PropiedadesTS
+            Get
+                Dim editor = TryCast(Content, DependencyObject)
+                If editor Is Nothing Then Return Nothing
+                Dim b = BindingOperations.GetBinding(editor, BaseEdit.EditValueProperty)
+                If b Is Nothing OrElse b.Path Is Nothing OrElse String.IsNullOrEmpty(b.Path.Path) Then Return Nothing
+                Return New PropiedadesTS With {.NombreCampo = b.Path.Path, .NumeroObjeto = _Numero}
+            End Get
+        End Property
+    End Class
+
+    Public Class tsTextEdit
+        Inherits TextEdit
+
+        ''' <summary>"PESTANA": the value feeds the tab caption.</summary>
+        Public Property tsEtiqueta As String
+        Public Property tsTituloMayusculas As Boolean
+    End Class
+
+    ''' <summary>Owner of the attached Nombre: file name of a grid's export.</summary>
+    Public Class GridExportar
+        Public Shared ReadOnly NombreProperty As DependencyProperty = DependencyProperty.RegisterAttached("Nombre", GetType(String), GetType(GridExportar))
+        Public Shared Function GetNombre(d As DependencyObject) As String
+            Return CStr(d.GetValue(NombreProperty))
+        End Function
+        Public Shared Sub SetNombre(d As DependencyObject, valor As String)
+            d.SetValue(NombreProperty, valor)
+        End Sub
+    End Class
+
+    ''' <summary>Owner of the attached Ver: visibility of a grid's extra buttons.</summary>
+    Public Class rOtroBut
+        Public Shared ReadOnly VerProperty As DependencyProperty = DependencyProperty.RegisterAttached("Ver", GetType(Visibility), GetType(rOtroBut), New PropertyMetadata(Visibility.Visible))
+        Public Shared Function GetVer(d As DependencyObject) As Visibility
+            Return CType(d.GetValue(VerProperty), Visibility)
+        End Function
+        Public Shared Sub SetVer(d As DependencyObject, valor As Visibility)
+            d.SetValue(VerProperty, valor)
+        End Sub
+    End Class
+
+    ''' <summary>The document group of the main window, where the hosts put their tabs.</summary>
+    Public Class grDocumentoXtraReports
+        Inherits DevExpress.Xpf.Docking.DocumentGroup
+    End Class
+
+End Namespace

@@ -1,1 +1,0 @@
-' Stand-in for the tsWPF assembly: see README.md (stubs/).

@@ -1,1 +1,0 @@
-' Stand-in for the tsZIP assembly: see README.md (stubs/).

@@ -1,1 +1,0 @@
-' Stand-in for the tsl5 assembly: see README.md (stubs/).
