@@ -172,6 +172,7 @@ End Class
     Public Property email2 As String
     Public Property Tlf1 As String
     Public Property Tlf2 As String
+    Public Property CodigoPostal As String
     Public Property CodigoMunicipio As String
     Public Property FechaAlta As Date
     Public Property FechaBaja As Date?
@@ -1022,7 +1023,7 @@ End Class
 
 <Table("matriculas")> Partial Public Class matriculas
     <Key> Public Property idmatricula As Integer
-    Public Property idAlumno As Integer
+    Public Property idAlumno As Integer?
     Public Property idCurso As Integer?
     Public Property Fecha As Date?
     Public Property FechaBaja As Date?

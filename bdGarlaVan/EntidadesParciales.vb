@@ -105,6 +105,13 @@ Partial Public Class clases
         End Get
     End Property
 
+    ''' <summary>Identificador del aula de la clase (columnas Aula de ucAsignacionClases).</summary>
+    <NotMapped> Public ReadOnly Property Aula As String
+        Get
+            Return If(aulas Is Nothing, Nothing, aulas.Identificador)
+        End Get
+    End Property
+
     ''' <summary>Descripción, horario corto y profesor.</summary>
     <NotMapped> Public ReadOnly Property DescripcionDetallada As String
         Get

@@ -48,4 +48,15 @@ Partial Public Class Comun
     Friend Shared Sub MsgError(Mensaje As String)
         MessageBox.Show(Mensaje, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
     End Sub
+
+    ''' <summary>One value as a row (ucProfesores gives the teachers' names to the scheduler as resources).</summary>
+    Public Class w(Of T)
+        Public Property Valor As T
+        Public Sub New(Valor As T)
+            Me.Valor = Valor
+        End Sub
+        Public Overrides Function ToString() As String
+            Return If(Valor Is Nothing, "", Valor.ToString)
+        End Function
+    End Class
 End Class

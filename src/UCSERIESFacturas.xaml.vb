@@ -39,7 +39,7 @@ Public Class ucseriesfacturas
         Try
             ' IsChecked is nullable, and an unset value counts as false here, so deactivated
             ' series (those with a FechaBaja) stay hidden unless the box is ticked.
-            Dim sf = If(cbIncluirBajas.IsChecked, (From s In bd.seriesfacturas Select s), (From s In bd.seriesfacturas Where s.FechaBaja = Nothing Select s))
+            Dim sf = If(cbIncluirBajas.IsChecked, (From s In bd.seriesfacturas Select s), (From s In bd.seriesfacturas Where s.FechaBaja Is Nothing Select s))
 
             ' DataContext is ByRef, so the caller's DataContext is replaced by this query.
             DataContext = sf

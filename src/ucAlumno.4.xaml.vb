@@ -91,11 +91,11 @@ Partial Public Class ucAlumno
 
                 AbrirUcCL(ucE, w.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, fila.idEvaluacion, True)
             Case "gcobjetivosporalumno"
-                Dim fila As alumnosrefuerzos = Celda.RowData.Row
+                Dim fila As alumnosrefuerzos = Celda.RowData.Row.alumnosrefuerzos
                 Dim ucOP As New ucRefuerzoAlumno
                 Dim w As dxwInicio = Window.GetWindow(Me)
 
-                AbrirUcCL(ucOP, w.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, fila.idClaseRefuerzo, True)
+                AbrirUcCL(ucOP, w.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, fila.idAlumno, True)
             Case "gcpreparacionesexámenes"
                 Dim fila As preparacionesexamenes = Celda.RowData.Row
                 Select Case Celda.Column.FieldName.ToLower

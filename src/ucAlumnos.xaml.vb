@@ -362,7 +362,7 @@ Public Class ucAlumnos
     ''' </summary>
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            Dim idAlumno As Integer = gc.SelectedItems(0).alumno.idAlumno
+            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumno
             Comun.AbrirUcCL(New ucAlumno,
                             CType(Window.GetWindow(Me), dxwInicio).grupodoc,
                             Nothing,

@@ -27,10 +27,10 @@ Partial Public Class ucAlumnosListaEspera
     End Sub
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            ' Opens the linked student's record, not the waiting-list entry, and only for the
-            ' first selected row. At least one row must be selected.
-            Dim idAlumno As Integer = gc.SelectedItems(0).alumno.idAlumno
-            Dim uc As New ucAlumno
+            ' Opens the waiting-list entry of the first selected row (the row has no student).
+            ' At least one row must be selected.
+            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumnoListaEspera
+            Dim uc As New ucAlumnoListaEspera
             Dim dxw As dxwInicio = DirectCast(Window.GetWindow(Me), dxwInicio)
             AbrirUcCL(uc, dxw.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, Nothing, ApLineas.dsc, OtrosParametros:=ApLineas.OtrosParametros, Id:=idAlumno)
         Else

@@ -115,7 +115,7 @@ Partial Public Class ucAsignacionClases
         Return "idAlumno"
     End Function
 
-    Public Function CreateTypedList(Of T)(ByVal Prototype As T) As List(Of T) Implements IApLineas.CreateTypedList
+    Public Function CreateTypedList(Of T)(ByVal Prototype As T) As List(Of T)
         Dim t1 As New List(Of T)
         Return t1
     End Function

@@ -24,7 +24,7 @@ Partial Public Class ucAulas
         End Get
     End Property
 
-    Public Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As Data.Objects.ObjectContext Implements IApCabLin.ObtieneContexto
+    Public Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As System.Data.Objects.ObjectContext Implements IApCabLin.ObtieneContexto
         ' The context is kept in bd and used by ObtienePermisos and ObtieneAulas, so this must run
         ' before them.
         bd = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
@@ -54,6 +54,7 @@ Partial Public Class ucAulas
     End Sub
 
     Private Sub tvPlantillas_InitNewRow(sender As Object, e As DevExpress.Xpf.Grid.InitNewRowEventArgs)
+        bd.aulas.AddObject(gc.GetRow(e.RowHandle))
         gc.SetCellValue(e.RowHandle, "Proyector", False)
         gc.SetCellValue(e.RowHandle, "Ordenador", False)
         gc.SetCellValue(e.RowHandle, "PantallaElectronica", False)

@@ -26,6 +26,7 @@ Partial Public Class ucClase
     ''' students of the current class, so the grid follows the new setting.
     ''' </summary>
     Private Sub cbMostrarAlumnosBaja_Cambiado(sender As Object, e As RoutedEventArgs)
+        If apCL Is Nothing Then Exit Sub ' IsChecked="True" of the XAML raises Checked inside InitializeComponent
         Dim cl As clases = apCL.DataContext
         ObtieneAlumnos(cl)
     End Sub

@@ -35,7 +35,7 @@ Partial Public Class ucClase
                 ' First throws if no class has this id, and the Catch rethrows it unchanged.
                 cab = (From c In bd.clases Where c.idClase = idClase).First
 
-                Select Case TipoFiltrado
+                Select Case Comun.TipoFiltrado
                     Case TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
                         ' Access is allowed if the class belongs to one of the user's centres, or
                         ' if any enrolment points to a class taught by idProfesor.

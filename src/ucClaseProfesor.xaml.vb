@@ -239,7 +239,7 @@ Partial Public Class ucClaseProfesor
             Dim le = From e In bd.enumeraciones
                      Select e
 
-            Dim lResultados As List(Of enumeraciones) = (From e In le
+            Dim lResultados As List(Of bdGarlaVan.enumeraciones) = (From e In le
                                    Where e.gruposenumeraciones.Grupo = "RESTRI"
                                    Select e).ToList
 
@@ -341,7 +341,7 @@ Partial Public Class ucClaseProfesor
             ' FechaInscripcion wins. For example, enrolment 7 with class A from 1 September and
             ' class B from 15 January shows the class B row. A student listed twice in this class
             ' yields duplicate memberships, and the grouping collapses them.
-            Dim lac As List(Of IGrouping(Of Integer, alumnosclases)) = la.SelectMany(Function(x) x.alumnosclases).Where(Function(x) x.alumnos.FechaBaja Is Nothing AndAlso x.FechaBaja Is Nothing).GroupBy(Function(x) x.idMatricula).ToList
+            Dim lac As List(Of IGrouping(Of Integer?, alumnosclases)) = la.SelectMany(Function(x) x.alumnosclases).Where(Function(x) x.alumnos.FechaBaja Is Nothing AndAlso x.FechaBaja Is Nothing).GroupBy(Function(x) x.idMatricula).ToList
 
             Dim lac2 As New List(Of alumnosclases)
 

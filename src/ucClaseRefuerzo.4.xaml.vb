@@ -26,7 +26,7 @@ Partial Public Class ucClaseRefuerzo
             Select Case apCL.Estado
                 Case tsWPF.EstadosCablin.Consulta
 
-                Case tsWPF.EstadosCablin.Edición Or tsWPF.EstadosCablin.Insertando
+                Case tsWPF.EstadosCablin.Edición, tsWPF.EstadosCablin.Insertando
                     Select Case propts.NombreCampo.ToLower
                         Case "idcentroacademico"
                             ' The room list follows the chosen centre, so the combo only offers
@@ -53,7 +53,7 @@ Partial Public Class ucClaseRefuerzo
                         For i As Integer = ra.alumnosrefuerzos.Count - 1 To 0 Step -1
                             Dim Alrf As bdGarlaVan.alumnosrefuerzos = ra.alumnosrefuerzos(i)
                             Dim a As bdGarlaVan.alumnos = bd.alumnos.First(Function(x) x.idAlumno = Alrf.idAlumno)
-                            If a.matriculas.Any(Function(x) x.idCentroAcademico = ra.idCentroAcademico) Then
+                            If Not a.matriculas.Any(Function(x) x.idCentroAcademico = ra.idCentroAcademico) Then
                                 bd.DeleteObject(Alrf)
                             End If
                         Next

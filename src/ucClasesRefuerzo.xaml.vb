@@ -486,9 +486,8 @@ Public Class ucClasesRefuerzo
                     DXSplashScreen.SetState($"Enviado Mensajes ")
                     Dim NumeroCorreosProfesor As Integer = 0
                     For Each rf In lst
-                        ' The last argument is True only for action 5. Action 6, described as
-                        ' without objectives, passes False, and so does action 1.
-                        NumeroCorreosProfesor += ucClaseRefuerzo.EnviaExcelAProfesor(bd, rf, False, idAccion = 5)
+                        ' Objectives are included only for action 5; the count is shown once below.
+                        NumeroCorreosProfesor += ucClaseRefuerzo.EnviaExcelAProfesor(bd, rf, idAccion = 5, False)
                     Next
 
                     DXSplashScreen.Close()

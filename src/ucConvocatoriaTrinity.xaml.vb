@@ -618,7 +618,7 @@ Partial Public Class ucConvocatoriaTrinity
                 M.PrecioTrinity = (From x In bd.nivelestrinity
                                                               Where x.idNivel = M.idNivelTrinity).First.PrecioTrinity
                 CalculaTotales()
-            Case "realizaexamentrinity"
+            Case "realizaexamenescrito", "realizaexamenoral"
                 CalculaTotales()
 
         End Select

@@ -58,7 +58,7 @@ Public Class ucConvocatoriasTrinity
             mats = bd.matriculas.Where(Function(m) m.idConvocatoriaTrinity IsNot Nothing).ToList
 
         Catch ex As Exception
-            DXMessageBox.Show(ex.Message)
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message)
         End Try
     End Sub
 

@@ -170,7 +170,7 @@ Partial Public Class ucEvaluacion
         cbExUndestandingAsistente.ItemsSource = enumeracionesCalificaciones
 
         ' Assistant teacher choices come from the shared teacher list.
-        cbProfesorAsistente.ItemsSource = Comun.ObtieneListaProfesores(Me.bd, Nothing)
+        cbProfesorAsistente.ItemsSource = Comun.ObtieneListaProfesores(Me.bd)
         ' Print templates are drawn from both grade template groups.
         Dim pl = Comun.ObtienePlantillas(bd, {"GRUPLA.AV-CALIFICACIONES", "GRUPLA.CALIFICACIONES"}, True)
         ' These controls belong to the container reached through apCL, not to this user control.

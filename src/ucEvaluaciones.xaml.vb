@@ -33,7 +33,7 @@ Public Class ucEvaluaciones
                 AbrirUcCL(New ucProfesor, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
             Case "clases.enumeraciones1.descripcion"
                 id = evaluacion.clases.idCurso.Value
-                AbrirUcCL(New ucCursos, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
+                AbrirUcCL(New ucCurso, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
         End Select
     End Sub
 
@@ -52,7 +52,7 @@ Public Class ucEvaluaciones
             ' SIN_FILTRO shows every class. FILTRAR_POR_SUS_CLASES shows only classes taught by
             ' idProfesor. Any other mode shows classes in one of idCentros or taught by
             ' idProfesor.
-            Select Case TipoFiltrado
+            Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                     If cbIncluirTodas.IsChecked.GetValueOrDefault Then
                         lClases = bd.evaluaciones.Select(Function(e) e).OrderByDescending(Function(e) e.Fecha).ToList

@@ -56,7 +56,7 @@ Public Class ucFaltasAsistenciaEF
                                 Dim uc As New ucClaseRefuerzo
                                 Dim w As dxwInicio = Window.GetWindow(Me)
                                 Comun.AbrirUcCL(uc, w.grupodoc, , ApLineas.dcfg, ApLineas.dcn, , ApLineas.dsc, ApLineas.OtrosParametros, fi.idRelacionado)
-                            Case "preparación examen"
+                            Case "preparación de examen"
                                 Dim uc As New ucPreparacionExamen
                                 Dim w As dxwInicio = Window.GetWindow(Me)
                                 Comun.AbrirUcCL(uc, w.grupodoc, , ApLineas.dcfg, ApLineas.dcn, , ApLineas.dsc, ApLineas.OtrosParametros, fi.idRelacionado)
@@ -128,13 +128,13 @@ Public Class ucFaltasAsistenciaEF
             For Each faltaRefuerzo In faltasRefuerzo
                 id += 1
                 ' For reinforcement and exam-preparation rows, the class shown comes from the
-                ' student's current class, not from the session. It is blank with id 0 when there
-                ' is none.
+                ' student's current class (blank when there is none); idRelacionado is the session
+                ' that the "fecha" link opens.
                 Dim fa As New FaltaAsistencia With {
                             .id = id,
                             .Alumno = faltaRefuerzo.alumnos,
                             .ClaseOrdinaria = If(faltaRefuerzo.alumnos.ClaseActual Is Nothing, "", faltaRefuerzo.alumnos.ClaseActual.DescripcionDetallada),
-                            .idRelacionado = If(faltaRefuerzo.alumnos.ClaseActual Is Nothing, 0, faltaRefuerzo.alumnos.ClaseActual.idClase),
+                            .idRelacionado = faltaRefuerzo.idClaseRefuerzo,
                             .Fecha = faltaRefuerzo.clasesrefuerzo.Fecha.Value,
                             .GrupoRefuerzo = faltaRefuerzo.clasesrefuerzo.gruporefuerzo,
                             .Observaciones = faltaRefuerzo.clasesrefuerzo.Descripcion,
@@ -148,7 +148,7 @@ Public Class ucFaltasAsistenciaEF
                             .id = id,
                             .Alumno = faltaPreparaciones.alumnos,
                             .ClaseOrdinaria = If(faltaPreparaciones.alumnos.ClaseActual Is Nothing, "", faltaPreparaciones.alumnos.ClaseActual.DescripcionDetallada),
-                            .idRelacionado = If(faltaPreparaciones.alumnos.ClaseActual Is Nothing, 0, faltaPreparaciones.alumnos.ClaseActual.idClase),
+                            .idRelacionado = faltaPreparaciones.idPreparacionExamen,
                             .Fecha = faltaPreparaciones.preparacionesexamenes.Fecha.Value,
                             .GrupoRefuerzo = Nothing,
                             .Observaciones = faltaPreparaciones.preparacionesexamenes.TemasAReforzar,

@@ -78,7 +78,7 @@ Public Class ucLibro
             Select Case idAccion
                 Case 1 'Añadir unidades al libro
                     If apCL.Guardar = True Then Exit Select
-                    Dim ucU As New ucUnidad(x.idLibro)
+                    Dim ucU As New ucUnidad(x.idLibro, Nothing)
 
                     Dim ventanaInicio As dxwInicio = Window.GetWindow(Me)
 

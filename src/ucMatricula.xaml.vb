@@ -184,7 +184,7 @@ Public Class ucMatricula
     Private Sub apCL_ImprimirPlantilla(sender As Object, e As ItemClickEventArgs, idPlantilla As Integer) Handles apCL.ImprimirPlantilla
         ' The record is saved before printing so the template uses stored data; if saving fails,
         ' nothing is printed.
-        If apCL.Guardar(Nothing, Nothing, True, True) Then
+        If Not apCL.Guardar(Nothing, Nothing, True, True) Then
             Dim p = bd.plantillas.First(Function(pl) pl.idPlantilla = idPlantilla)
             Dim clplantilatsl5 = p.enumeraciones.Codigo
             Dim matr = CType(apCL.DataContext, matriculas)

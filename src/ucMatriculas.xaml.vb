@@ -163,7 +163,7 @@ Partial Public Class ucMatriculas
                     ' years.
                     Dim sCurso2 As Date = New Date(Now.Year, 5, 20)
 
-                    Select Case TipoFiltrado
+                    Select Case Comun.TipoFiltrado
                         Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                             alumnos = (From a In bd.alumnos
                                        Where a.centrosacademicos.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = sCursoAnterior) AndAlso Not a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData) AndAlso a.FechaBaja >= sCurso2
@@ -186,7 +186,7 @@ Partial Public Class ucMatriculas
                     ' Here sCurso is a course description, while the class lookups below compare
                     ' it with CursoAcademico.
                     sCurso = cData
-                    Select Case TipoFiltrado
+                    Select Case Comun.TipoFiltrado
                         Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                             alumnos = (From a In bd.alumnos
                                        Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
@@ -203,7 +203,7 @@ Partial Public Class ucMatriculas
 
                 Case Else
                     sCurso = cData
-                    Select Case TipoFiltrado
+                    Select Case Comun.TipoFiltrado
                         Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                             alumnos = (From a In bd.alumnos
                                        Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)

@@ -38,7 +38,7 @@ Partial Public Class ucMatriculasEntreFechas
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
             ' The default action opens the student of the first selected row only.
-            Dim idAlumno As Integer = Me.gc.SelectedItems(0).alumno.idAlumno
+            Dim idAlumno As Integer = Me.gc.SelectedItems(0).idAlumno
             Dim uc As New ucAlumno
 
             Dim Inicio As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
@@ -143,14 +143,14 @@ Partial Public Class ucMatriculasEntreFechas
             Return l2
         Else
             Dim idAlumnos As New List(Of Integer)
-            Dim Matricula As AlumnosUltimaClase
+            Dim Matricula As matriculas
             Dim Fila As Integer
             ' Rows inside collapsed groups are not visible and are left out, as the error message
             ' below explains.
             For i = 0 To gc.VisibleRowCount - 1
                 Fila = gc.GetRowHandleByVisibleIndex(i)
                 If Not gc.IsGroupRowHandle(Fila) Then
-                    Matricula = CType(gc.GetRow(Fila), AlumnosUltimaClase)
+                    Matricula = CType(gc.GetRow(Fila), matriculas)
                     idAlumnos.Add(Matricula.idAlumno)
                 End If
             Next

@@ -51,7 +51,7 @@ Public Class ucPlantillas
 
     Public Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As System.Data.Objects.ObjectContext Implements IApCabLin.ObtieneContexto
         ' Only the first database of the connection is used.
-        bd = Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
+        bd = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
         Return bd
     End Function
 
@@ -92,7 +92,7 @@ Public Class ucPlantillas
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Private Sub tvPlantillas_InitNewRow(sender As Object, e As DevExpress.Xpf.Grid.InitNewRowEventArgs)
-        gc.SetCellValue(e.RowHandle, "Oculto", False)
+        gc.SetCellValue(e.RowHandle, "Oculta", False)
         gc.SetCellValue(e.RowHandle, "TipoListado", False)
     End Sub
 
@@ -350,7 +350,7 @@ Public Class ucPlantillas
         Try
             'Grupos
             Dim grupos = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "GRUPLA").ToList
-            Dim grupos2 As New List(Of enumeraciones)
+            Dim grupos2 As New List(Of bdGarlaVan.enumeraciones)
             Dim ssd As ObjectSet(Of plantillas) = bd.CreateObjectSet(Of plantillas)
             For Each et In grupos
                 ' The group combo only offers groups whose code grants the user the Impresion

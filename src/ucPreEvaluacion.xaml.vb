@@ -197,7 +197,7 @@ Public Class ucPreEvaluacion
 
         ' OverwriteChanges makes the template be re-read from the database, replacing any cached
         ' copy.
-        bd.plantillas.MergeOption = Data.Objects.MergeOption.OverwriteChanges
+        bd.plantillas.MergeOption = System.Data.Objects.MergeOption.OverwriteChanges
         Dim p As bdGarlaVan.plantillas = (From x In bd.plantillas Where x.idPlantilla = idPlantilla).First
         Dim grupo As String = p.enumeraciones.Codigo
         Dim ev As bdGarlaVan.evaluaciones = apCL.DataContext
@@ -244,7 +244,7 @@ Public Class ucPreEvaluacion
                     ' nothing to collide with.
                     If (Not IsNothing(e.Value) AndAlso clase.idClase IsNot Nothing) Then
                         Dim idTipo As Integer = DirectCast(e.Value, Integer)
-                        Dim tipoEx As String = (From en As enumeraciones In bd.enumeraciones Where en.idEnumeracion = idTipo).First.ValorAlfabetico1
+                        Dim tipoEx As String = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones Where en.idEnumeracion = idTipo).First.ValorAlfabetico1
                         If (apCL.Estado = EstadosCablin.Añadiendo) Then
                             Dim listaPE As IQueryable(Of preevaluaciones)
                             listaPE = (From ev As preevaluaciones In bd.preevaluaciones
@@ -262,11 +262,11 @@ Public Class ucPreEvaluacion
                                 ErrorValidacion = errValidacion
                             End If
                         End If
-                        Dim codigoTipo As String = (From en As enumeraciones In bd.enumeraciones Where en.idEnumeracion = idTipo).First.Codigo
+                        Dim codigoTipo As String = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones Where en.idEnumeracion = idTipo).First.Codigo
                     End If
                 Case "idclase"
                     If (Not IsNothing(e.Value)) AndAlso (clase.idTipo IsNot Nothing) Then
-                        Dim tipo As String = (From en As enumeraciones In bd.enumeraciones Where en.idEnumeracion = clase.idTipo).First.ValorAlfabetico1
+                        Dim tipo As String = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones Where en.idEnumeracion = clase.idTipo).First.ValorAlfabetico1
                         ' When the chosen type's ValorAlfabetico1 is "EVALUACIONES.EX", the
                         ' duplicate check on a class change is skipped.
                         If (tipo <> "EVALUACIONES.EX") Then
@@ -384,7 +384,7 @@ Public Class ucPreEvaluacion
                                    Where p.enumeraciones.Codigo = "GRUPLA.ALUMNOS"
                                    Select p)
 
-        cbTipo.ItemsSource = (From en As enumeraciones In bd.enumeraciones
+        cbTipo.ItemsSource = (From en As bdGarlaVan.enumeraciones In bd.enumeraciones
                               Where (en.gruposenumeraciones.Grupo = "EVALUACIONES" And en.Codigo <> "EVALUACIONES.TNO")).ToList
         Dim listaAcciones As New List(Of tsWPF.Accion)
         listaAcciones.Add(New tsWPF.Accion With {.idAccion = 1, .Descripcion = "EXPORTAR A EXCEL (SIN PUNTUACIONES RELLENAS)"})
@@ -549,7 +549,7 @@ Public Class ucPreEvaluacion
         ' untouched row shows blank rather than 0%.
         If c.PuntuacionListening IsNot Nothing Or c.PuntuacionWriting IsNot Nothing Or c.PuntuacionSpeaking IsNot Nothing Or c.PuntuacionReading IsNot Nothing Or c.PuntuacionGrammar IsNot Nothing Or c.PuntuacionVocabulary IsNot Nothing Then
             ' The percentage is rounded to two decimals. For example, 7 of 30 gives 23.33.
-            c.Porcentaje = Math.Round(((c.Total / p) * 100), 2)
+            c.Porcentaje = Math.Round(CDbl((c.Total / p) * 100), 2)
         Else
             c.Porcentaje = Nothing
             c.Total = Nothing
@@ -620,7 +620,7 @@ Public Class ucPreEvaluacion
                 Else
                     ' The TIPFIC.PRECAL enumeration must exist. If it does not, First throws and
                     ' the message is shown.
-                    Dim idTipo As Integer = (From x As enumeraciones In bd.enumeraciones
+                    Dim idTipo As Integer = (From x As bdGarlaVan.enumeraciones In bd.enumeraciones
                                              Where x.Codigo = "TIPFIC.PRECAL").First.idEnumeracion
                     ' An existing attachment record is reused and overwritten rather than
                     ' replaced.
@@ -664,5 +664,13 @@ Public Class ucPreEvaluacion
             End If
         Catch ex As Exception
         End Try
+    End Sub
+
+    ''' <summary>The default button of the attachment path picks the file to attach to the e-mails.</summary>
+    Private Sub RutaDocumentoAdjunto_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles RutaDocumentoAdjunto.DefaultButtonClick
+        Dim dialog As New Microsoft.Win32.OpenFileDialog()
+        dialog.CheckPathExists = True
+        dialog.Filter = "Todos los archivos|*.*"
+        If dialog.ShowDialog().GetValueOrDefault() Then RutaDocumentoAdjunto.EditValue = dialog.FileName
     End Sub
 End Class

@@ -45,7 +45,7 @@ Public Class ucPreEvaluaciones
                 AbrirUcCL(New ucProfesor, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
             Case "clases.enumeraciones1.descripcion"
                 id = pre.clases.idCurso
-                AbrirUcCL(New ucCursos, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
+                AbrirUcCL(New ucCurso, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)
         End Select
     End Sub
 
@@ -57,7 +57,7 @@ Public Class ucPreEvaluaciones
             ' from 1 Sep to 30 Jun still counts as running on 30 Jun.
             Dim auk = AhoraMysql(bd)
 
-            Select Case TipoFiltrado
+            Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                     ' A checked box means not-running courses are included. An unset (Nothing)
                     ' value counts as unchecked, so only running courses are listed.

@@ -234,13 +234,13 @@ Partial Public Class ucPreparacionExamen
                 ' so three students fill rows 7 to 9.
                 Dim idxFila = 6
                 .Cells("A" & idxFila.ToString).Value = "STUDENT ID"
-                .Cells("A" & idxFila.ToString).FillColor = Drawing.Color.DarkGray
+                .Cells("A" & idxFila.ToString).FillColor = System.Drawing.Color.DarkGray
 
                 .Cells("B" & idxFila.ToString).Value = "STUDENT NAME"
-                .Cells("B" & idxFila.ToString).FillColor = Drawing.Color.DarkGray
+                .Cells("B" & idxFila.ToString).FillColor = System.Drawing.Color.DarkGray
 
                 .Cells("D" & idxFila.ToString).Value = "ABSENCE"
-                .Cells("D" & idxFila.ToString).FillColor = Drawing.Color.DarkGray
+                .Cells("D" & idxFila.ToString).FillColor = System.Drawing.Color.DarkGray
 
                 For Each oAlumno As alumnospreparacionesexamenes In ra.alumnospreparacionesexamenes
 
@@ -252,17 +252,17 @@ Partial Public Class ucPreparacionExamen
                     End If
                     idxFila += 1
                     .Cells("A" & idxFila.ToString).Value = oAlumno.alumnos.idAlumno
-                    .Cells("A" & idxFila.ToString).FillColor = Drawing.Color.SkyBlue
+                    .Cells("A" & idxFila.ToString).FillColor = System.Drawing.Color.SkyBlue
                     ' The text format "@" makes the spreadsheet treat the id as text rather than
                     ' as a number.
                     CType(.Cells("A" & idxFila.ToString), DevExpress.Spreadsheet.Formatting).NumberFormat = "@"
 
                     .Cells("B" & idxFila.ToString).Value = strAlumno
-                    .Cells("B" & idxFila.ToString).FillColor = Drawing.Color.SkyBlue
+                    .Cells("B" & idxFila.ToString).FillColor = System.Drawing.Color.SkyBlue
 
                     If oAlumno.HaFaltado Then
                         .Cells("E" & idxFila.ToString).Value = "YES"
-                        .Cells("E" & idxFila.ToString).FillColor = Drawing.Color.SkyBlue
+                        .Cells("E" & idxFila.ToString).FillColor = System.Drawing.Color.SkyBlue
                     End If
                 Next
 

@@ -120,10 +120,10 @@ Partial Public Class ucPreparacionExamen
         ' and the current session is then added on top with id 0.
         RegistrosAgenda = New BindingList(Of CustomEvent)
 
-        Call ObtieneAgendaProfesor(bd, PreparacionEx.idProfesor, RegistrosAgenda, schctrl, PreparacionEx.idPreparacionExamen, Nothing)
+        Call AgendaAcademia.ObtieneAgendaProfesor(bd, PreparacionEx.idProfesor, RegistrosAgenda, schctrl, PreparacionEx.idPreparacionExamen, Nothing)
 
         Dim LAlum As List(Of Integer) = PreparacionEx.alumnospreparacionesexamenes.Select(Function(x) x.idAlumno).ToList
-        Call ObtieneAgendaAlumnos(bd, LAlum, PreparacionEx.idProfesor, RegistrosAgenda, schctrl, PreparacionEx.idPreparacionExamen, Nothing)
+        Call AgendaAcademia.ObtieneAgendaAlumnos(bd, LAlum, PreparacionEx.idProfesor, RegistrosAgenda, schctrl, PreparacionEx.idPreparacionExamen, Nothing)
         Call ModificaRegistroActual()
 
         schctrl.Storage.AppointmentStorage.DataSource = RegistrosAgenda
@@ -152,7 +152,7 @@ Partial Public Class ucPreparacionExamen
                 Dim Profesor As String = If(PrepExam.idProfesor Is Nothing, "", bd.profesores.First(Function(x) x.idProfesor = PrepExam.idProfesor).NombreCompleto)
                 ' The day comes from Fecha and the hour and minute come from the TimeSpans.
                 ' Seconds are dropped, so a HoraInicio of 9:30:45 starts at 09:30:00 on that day.
-                RegistrosAgenda.Add(CreaEvento("Preparación Exámen", txtObv, CentroAcademico, Profesor, 2, CustomEvent.TipoAgenda.PreparacionExamen,
+                RegistrosAgenda.Add(AgendaAcademia.CreaEvento("Preparación Exámen", txtObv, CentroAcademico, Profesor, 2, CustomEvent.TipoAgenda.PreparacionExamen,
                                                New Date(PrepExam.Fecha.Value.Year, PrepExam.Fecha.Value.Month, PrepExam.Fecha.Value.Day,
                                                         PrepExam.HoraInicio.Value.Hours, PrepExam.HoraInicio.Value.Minutes, 0),
                                                New Date(PrepExam.Fecha.Value.Year, PrepExam.Fecha.Value.Month, PrepExam.Fecha.Value.Day,
@@ -234,7 +234,7 @@ Partial Public Class ucPreparacionExamen
     Private Sub apCL_Cargado() Handles apCL.Cargado
         ' The calendar's entry types are set up when the screen has loaded, before any agenda is
         ' shown.
-        EstableceTiposRegistroAgenda(schctrl, "Preparación Examen Actual")
+        AgendaAcademia.EstableceTiposRegistroAgenda(schctrl, "Preparación Examen Actual")
         apCL.ContenedorCL.beAcciones.EditWidth = 530
     End Sub
 

@@ -162,7 +162,7 @@ Public Class ucUsuario
         Me.cbTipoFiltro.ItemsSource = Comun.ListaTipoFiltrado
 
 
-        Me.cbCaja.ItemsSource = (From c In bd.cajas Where c.FechaBaja = Nothing Order By c.Descripcion).ToList
+        Me.cbCaja.ItemsSource = (From c In bd.cajas Where c.FechaBaja Is Nothing Order By c.Descripcion).ToList
 
         Me.cbCuentaCorreo.ItemsSource = (From c In bd.cuentascorreo).ToList
 

@@ -13,7 +13,7 @@ Dim bd As bdGarlaVan.calnoriaEntities
 Private WithEvents ApLineas As ApLineas
 
 #Region "Propiedades necesarias"
-Public ReadOnly Property Titulo As String
+Public ReadOnly Property Titulo As String Implements IApLineas.Titulo
     Get
         Return "Usuarios"
     End Get

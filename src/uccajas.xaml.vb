@@ -60,6 +60,7 @@ Partial Public Class ucCajas
   End Sub
 
   Private Sub tvCajas_InitNewRow(sender As Object, e As InitNewRowEventArgs)
+    bd.cajas.AddObject(gc.GetRow(e.RowHandle))
 
   End Sub
 

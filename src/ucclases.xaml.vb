@@ -258,7 +258,7 @@ Public Class ucClases
             'Cargar data source
             Dim consulta As IQueryable(Of clases)
 
-            Select Case TipoFiltrado
+            Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                     If cbIncluirTodas.IsChecked Then
                         consulta = From c In bd.clases Order By c.Descripcion

@@ -31,6 +31,31 @@ Namespace tsWPF
         End Sub
 #End Region
 
+#Region " tsCampoRuta (attached) "
+        ''' <summary>True on a ButtonEdit: its button chooses a file and the field takes its path.</summary>
+        Public Shared ReadOnly tsCampoRutaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsCampoRuta", GetType(Boolean), GetType(ApCabLin), New PropertyMetadata(False, AddressOf tsCampoRutaCambiado))
+
+        Public Shared Function GettsCampoRuta(d As DependencyObject) As Boolean
+            Return CBool(d.GetValue(tsCampoRutaProperty))
+        End Function
+
+        Public Shared Sub SettsCampoRuta(d As DependencyObject, valor As Boolean)
+            d.SetValue(tsCampoRutaProperty, valor)
+        End Sub
+
+        Private Shared Sub tsCampoRutaCambiado(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+            Dim be = TryCast(d, DevExpress.Xpf.Editors.ButtonEdit)
+            If be Is Nothing Then Return
+            RemoveHandler be.DefaultButtonClick, AddressOf EligeRuta
+            If CBool(e.NewValue) Then AddHandler be.DefaultButtonClick, AddressOf EligeRuta
+        End Sub
+
+        Private Shared Sub EligeRuta(sender As Object, e As RoutedEventArgs)
+            Dim dialogo As New Microsoft.Win32.OpenFileDialog With {.CheckPathExists = True, .Filter = "Todos los archivos|*.*"}
+            If dialogo.ShowDialog().GetValueOrDefault Then CType(sender, DevExpress.Xpf.Editors.ButtonEdit).EditValue = dialogo.FileName
+        End Sub
+#End Region
+
         Private _Estado As EstadosCablin = EstadosCablin.Inicial
         Private _EstadoFijadoPorPantalla As Boolean
         Private _Cargando As Boolean

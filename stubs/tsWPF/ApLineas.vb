@@ -90,9 +90,13 @@ Namespace tsWPF
         Private Sub CargaLista(BackGround As Boolean)
             Dim dc As Object = Nothing
             Pantalla.EstableceDataContext(dc, BackGround)
-            DataContext = dc
+            ' The list given back becomes the screen's DataContext; a screen that gives none back
+            ' may have set its DataContext itself.
             Dim fe = TryCast(Pantalla, FrameworkElement)
-            If fe IsNot Nothing Then fe.DataContext = dc
+            If fe IsNot Nothing Then
+                If dc IsNot Nothing Then fe.DataContext = dc Else dc = fe.DataContext
+            End If
+            DataContext = dc
             If _Rejilla IsNot Nothing Then _Rejilla.Contexto = Contexto
         End Sub
 

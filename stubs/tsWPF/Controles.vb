@@ -56,9 +56,15 @@ Namespace tsWPF
         Public Property EditMode As String
         ''' <summary>Command run with the cell when a link is activated (instead of the host's Enlazar).</summary>
         Public Property ComandoDelegado As ICommand
+        Public Property StyleSettings As DevExpress.Xpf.Grid.StyleSettings
 
         ''' <summary>The host's context: rows tracked by it are deleted through it.</summary>
         Friend Property Contexto As ObjectContext
+
+        ''' <summary>The grid comes with its context menu: screens add their own entries to it.</summary>
+        Public Sub New()
+            ContextMenu = New System.Windows.Controls.ContextMenu
+        End Sub
 
         Public Event AntesEliminar(gc As tsGridControl, ByRef Cancelar As Boolean)
         Public Event DespuesEliminar(gc As tsGridControl)
@@ -158,6 +164,8 @@ Namespace tsWPF
         Public Property AddNewRowButtonVisibility As Visibility
         Public Shadows Property VerticalScrollBarVisibility As System.Windows.Controls.ScrollBarVisibility
         Public Property ShowGroupFooter As Boolean
+        ''' <summary>Where the total summary row sits ("Bottom", "Top").</summary>
+        Public Property TotalSummaryPlacement As String
     End Class
 
     ''' <summary>A layout item whose editor is bound to a field of the record.</summary>

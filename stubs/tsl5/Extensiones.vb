@@ -54,6 +54,12 @@ Namespace tsl5.Extensiones
             Return If(fecha.HasValue, fecha.Value.ValorNumerico, 0L)
         End Function
 
+        ''' <summary>The later of the two dates; the other one when there is no date.</summary>
+        <Extension>
+        Public Function Maximo(fecha As Date?, otra As Date) As Date
+            Return If(fecha.HasValue AndAlso fecha.Value > otra, fecha.Value, otra)
+        End Function
+
     End Module
 
 End Namespace
