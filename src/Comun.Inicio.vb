@@ -3,18 +3,12 @@
 ''' the files call but no first-commit piece of Comun holds.
 ''' </summary>
 Partial Public Class Comun
-    ''' <summary>The context opened at the login, kept for the session.</summary>
-    Friend Shared db As calnoriaEntities
-    ''' <summary>False keeps the warning windows from showing.</summary>
-    Friend Shared Ventana As Boolean = True
-
     ''' <summary>
     ''' Fills the shared state from the logged-in user. idCentros is never Nothing: a user with no
     ''' authorised centre sees every centre. A missing or unknown filter type gives teachers their
     ''' own classes and everyone else no filter.
     ''' </summary>
     Friend Shared Sub IniciaSesion(bd As calnoriaEntities, u As usuarios)
-        db = bd
         dsc.idUsuario = u.idUsuario
         bdGarlaVan.Utilidades.idUsuario = u.idUsuario
         bdGarlaVan.Utilidades.NombreUsuario = u.Nombre
@@ -28,25 +22,6 @@ Partial Public Class Comun
         idCuentaCorreo = u.idCuentaCorreo
         Convertidores.Configuracion.EsProfesor = idProfesor > 0
         CargaListaProfesores(bd)
-    End Sub
-
-    ''' <summary>Today by the database server's clock.</summary>
-    Friend Shared ReadOnly Property Hoy As Date
-        Get
-            Return AhoraMysql(db).Date
-        End Get
-    End Property
-
-    ''' <summary>First day of the current school term: 1 September, 1 January or 1 April.</summary>
-    Friend Shared ReadOnly Property InicioTrimestreActual As Date
-        Get
-            Dim h As Date = Hoy
-            Return New Date(h.Year, If(h.Month >= 9, 9, If(h.Month >= 4, 4, 1)), 1)
-        End Get
-    End Property
-
-    Friend Shared Sub MsgError(Mensaje As String)
-        MessageBox.Show(Mensaje, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
     End Sub
 
     ''' <summary>One value as a row (ucProfesores gives the teachers' names to the scheduler as resources).</summary>

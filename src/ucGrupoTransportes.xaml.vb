@@ -179,37 +179,39 @@ Public Class ucGrupoTransportes
 
 
     Private Sub gcAlumnos_CustomUnboundColumnData(sender As Object, e As DevExpress.Xpf.Grid.GridColumnDataEventArgs) Handles gcAlumnos.CustomUnboundColumnData
-        Dim gr As bdGarlaVan.transportes = apCL.DataContext
+        Dim gr As bdGarlaVan.grupostransportes = apCL.DataContext
+        ' A day is ticked when the student's pick-up or drop-off that day is one of this route's stops.
+        Dim ids = gr.transportes.Select(Function(t) t.idTransporte).ToList
         Select Case e.Column.FieldName.ToLower
             Case "lunes"
                 Dim IdTransporteRecogida As Integer? = e.GetListSourceFieldValue("idTransporteRecogidaLunes")
                 Dim IdTransporteEntrega As Integer? = e.GetListSourceFieldValue("idTransporteEntregaLunes")
-                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, IdTransporteRecogida = gr.idTransporte)
-                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, IdTransporteEntrega = gr.idTransporte)
+                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, ids.Contains(IdTransporteRecogida.Value))
+                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, ids.Contains(IdTransporteEntrega.Value))
                 e.Value = coincide OrElse coincidee
             Case "martes"
                 Dim IdTransporteRecogida As Integer? = e.GetListSourceFieldValue("idTransporteRecogidaMartes")
                 Dim IdTransporteEntrega As Integer? = e.GetListSourceFieldValue("idTransporteEntregaMartes")
-                Dim coincidee As Boolean? = If(IdTransporteRecogida Is Nothing, False, IdTransporteRecogida = gr.idTransporte)
-                Dim coincide As Boolean? = If(IdTransporteEntrega Is Nothing, False, IdTransporteEntrega = gr.idTransporte)
+                Dim coincidee As Boolean? = If(IdTransporteRecogida Is Nothing, False, ids.Contains(IdTransporteRecogida.Value))
+                Dim coincide As Boolean? = If(IdTransporteEntrega Is Nothing, False, ids.Contains(IdTransporteEntrega.Value))
                 e.Value = coincidee OrElse coincide
             Case "miercoles"
                 Dim IdTransporteRecogida As Integer? = e.GetListSourceFieldValue("idTransporteRecogidaMiercoles")
                 Dim IdTransporteEntrega As Integer? = e.GetListSourceFieldValue("idTransporteEntregaMiercoles")
-                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, IdTransporteRecogida = gr.idTransporte)
-                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, IdTransporteEntrega = gr.idTransporte)
+                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, ids.Contains(IdTransporteRecogida.Value))
+                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, ids.Contains(IdTransporteEntrega.Value))
                 e.Value = coincide OrElse coincidee
             Case "jueves"
                 Dim IdTransporteRecogida As Integer? = e.GetListSourceFieldValue("idTransporteRecogidaJueves")
                 Dim IdTransporteEntrega As Integer? = e.GetListSourceFieldValue("idTransporteEntregaJueves")
-                Dim coincidee As Boolean? = If(IdTransporteRecogida Is Nothing, False, IdTransporteRecogida = gr.idTransporte)
-                Dim coincide As Boolean? = If(IdTransporteEntrega Is Nothing, False, IdTransporteEntrega = gr.idTransporte)
+                Dim coincidee As Boolean? = If(IdTransporteRecogida Is Nothing, False, ids.Contains(IdTransporteRecogida.Value))
+                Dim coincide As Boolean? = If(IdTransporteEntrega Is Nothing, False, ids.Contains(IdTransporteEntrega.Value))
                 e.Value = coincidee OrElse coincide
             Case "viernes"
                 Dim IdTransporteRecogida As Integer? = e.GetListSourceFieldValue("idTransporteRecogidaViernes")
                 Dim IdTransporteEntrega As Integer? = e.GetListSourceFieldValue("idTransporteEntregaViernes")
-                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, IdTransporteRecogida = gr.idTransporte)
-                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, IdTransporteEntrega = gr.idTransporte)
+                Dim coincide As Boolean? = If(IdTransporteRecogida Is Nothing, False, ids.Contains(IdTransporteRecogida.Value))
+                Dim coincidee As Boolean? = If(IdTransporteEntrega Is Nothing, False, ids.Contains(IdTransporteEntrega.Value))
                 e.Value = coincide OrElse coincidee
         End Select
     End Sub

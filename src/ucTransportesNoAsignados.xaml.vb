@@ -32,7 +32,7 @@ Partial Public Class ucTransportesNoAsignados
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
             ' This opens the first selected row's student, so at least one row must be selected.
-            Dim idAlumno As Integer = gc.SelectedItems(0).alumno.idAlumno
+            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumno
             Comun.AbrirUcCL(New ucAlumno, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idAlumno, True)
         Else
             ' Field names are compared in lower case, so each Case must be written in lower case.
