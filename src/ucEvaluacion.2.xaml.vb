@@ -183,8 +183,8 @@ Partial Public Class ucEvaluacion
 	Private Sub apCL_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles apCL.Enlazar
 		Select Case Celda.Column.FieldName.ToLower
 			Case "alumnosclases.alumnos.nombrecompletomayusculas"
-				' Opens the student record of the first selected grade row.
-				Dim ida = DirectCast(Me.gcCalificaciones.SelectedItems(0), calificaciones).alumnosclases.idAlumno
+				' Opens the student record of the clicked grade row (either grid).
+				Dim ida = DirectCast(Celda.RowData.Row, calificaciones).alumnosclases.idAlumno
 
 				Dim ucA As New ucAlumno
 

@@ -36,7 +36,6 @@ Public Class ucGeneracionSEPA
         gcImporteACobrar.ReadOnly = False
         gcSeleccionar.AllowEditing = DevExpress.Utils.DefaultBoolean.True
         gcSeleccionar.ReadOnly = False
-        AddHandler tvFacturas.CellValueChanging, AddressOf tvFacturas_CellValueChanging
 
     End Sub
 
