@@ -101,8 +101,9 @@ Namespace tsWPF
         End Function
 
         ''' <summary>
-        ''' Activates the current cell as a link: the cell command (ComandoDelegado or View.Tag) if
-        ''' there is one, else the host's Enlazar. Columns marked ApCabLin.Enlace="N" are no links.
+        ''' Activates the current cell: a link column raises the host's Enlazar; another column runs
+        ''' the cell command (ComandoDelegado or View.Tag) if there is one, else the host's Enlazar.
+        ''' Columns marked ApCabLin.Enlace="N" are no links.
         ''' </summary>
         Public Sub ActivaEnlace()
             If CurrentItem Is Nothing OrElse View Is Nothing Then Return
@@ -110,7 +111,7 @@ Namespace tsWPF
             If columna IsNot Nothing AndAlso ApCabLin.GetEnlace(columna) = "N" Then Return
             Dim celda As New EditGridCellData(View, View.FocusedRowHandle, columna)
             Dim comando = If(ComandoDelegado, TryCast(View.Tag, ICommand))
-            If comando IsNot Nothing Then
+            If comando IsNot Nothing AndAlso Not EsColumnaEnlace(columna) Then
                 If comando.CanExecute(celda) Then comando.Execute(celda)
                 Return
             End If
