@@ -39,6 +39,10 @@ Partial Public Class m3academiaEntities
                     entidad.MakeGenericMethod(t).Invoke(mb, Nothing)
                 Next
                 mb.Entity(Of permiso)().HasEntitySetName("permisos")
+                ' Las dos referencias de clases a sí misma: sin WithMany, la convención que busca
+                ' navegaciones inversas las empareja entre sí (una 1:1 sin extremo principal).
+                mb.Entity(Of clases)().HasOptional(Function(c) c.clases1).WithMany().HasForeignKey(Function(c) c.idClaseCursoAnterior)
+                mb.Entity(Of clases)().HasOptional(Function(c) c.clases2).WithMany().HasForeignKey(Function(c) c.idClaseInicialCopiada)
                 _Modelo = mb.Build(conexion).Compile()
             End If
             Return _Modelo

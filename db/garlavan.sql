@@ -911,7 +911,7 @@ CREATE TABLE `materialentregado` (
 
 CREATE TABLE `matriculas` (
   `idmatricula` INT NOT NULL AUTO_INCREMENT,
-  `idAlumno` INT NOT NULL,
+  `idAlumno` INT NULL,
   `idCurso` INT NULL,
   `Fecha` DATETIME NULL,
   `FechaBaja` DATETIME NULL,

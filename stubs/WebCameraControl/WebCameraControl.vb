@@ -7,7 +7,6 @@ Namespace WebEye
 
     ''' <summary>A capture device as the control lists it.</summary>
     Public Class VideoCaptureDevice
-        Public Property Name As String
     End Class
 
     Public Class WebCameraControl

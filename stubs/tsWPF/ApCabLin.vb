@@ -35,10 +35,6 @@ Namespace tsWPF
         ''' <summary>True on a ButtonEdit: its button chooses a file and the field takes its path.</summary>
         Public Shared ReadOnly tsCampoRutaProperty As DependencyProperty = DependencyProperty.RegisterAttached("tsCampoRuta", GetType(Boolean), GetType(ApCabLin), New PropertyMetadata(False, AddressOf tsCampoRutaCambiado))
 
-        Public Shared Function GettsCampoRuta(d As DependencyObject) As Boolean
-            Return CBool(d.GetValue(tsCampoRutaProperty))
-        End Function
-
         Public Shared Sub SettsCampoRuta(d As DependencyObject, valor As Boolean)
             d.SetValue(tsCampoRutaProperty, valor)
         End Sub

@@ -30,7 +30,6 @@ Namespace tsWPF
         Public Sub New(Pantalla As IApLineas, GrupoDocumentos As DocumentGroup, dcfg As tsl5.Datos.DatosConfiguracionCliente,
                        dcn As tsl5.Datos.DatosConexionCliente, dsc As tsl5.Datos.DatosSesionCliente, OtrosParametros As String)
             Me.Pantalla = Pantalla
-            Me.GrupoDocumentos = GrupoDocumentos
             Me.dcfg = dcfg
             Me.dcn = dcn
             Me.dsc = dsc
@@ -48,7 +47,6 @@ Namespace tsWPF
         End Sub
 
         Public ReadOnly Property Pantalla As IApLineas
-        Public ReadOnly Property GrupoDocumentos As DocumentGroup
         Public ReadOnly Property DocPanel As DocumentPanel Implements IAnfitrion.DocPanel
         Public ReadOnly Property ContenedorL As ContenedorApLineas
         Public ReadOnly Property dcfg As tsl5.Datos.DatosConfiguracionCliente
@@ -282,12 +280,6 @@ Namespace tsWPF
             If Clave Is Nothing Then Return
             If Seleccionado Then _Claves.Add(Clave) Else _Claves.Remove(Clave)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _Claves.Count
-            End Get
-        End Property
 
         Public Sub Limpiar()
             _Claves.Clear()

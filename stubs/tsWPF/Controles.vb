@@ -214,9 +214,6 @@ Namespace tsWPF
     ''' <summary>Owner of the attached Ver: visibility of a grid's extra buttons.</summary>
     Public Class rOtroBut
         Public Shared ReadOnly VerProperty As DependencyProperty = DependencyProperty.RegisterAttached("Ver", GetType(Visibility), GetType(rOtroBut), New PropertyMetadata(Visibility.Visible))
-        Public Shared Function GetVer(d As DependencyObject) As Visibility
-            Return CType(d.GetValue(VerProperty), Visibility)
-        End Function
         Public Shared Sub SetVer(d As DependencyObject, valor As Visibility)
             d.SetValue(VerProperty, valor)
         End Sub

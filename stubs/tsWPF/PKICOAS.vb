@@ -7,12 +7,7 @@ Namespace PKICOAS
 
         Public Sub New(Mensaje As String, Codigo As String, Datos As Object)
             MyBase.New(Mensaje)
-            Me.Codigo = Codigo
-            Me.Datos = Datos
         End Sub
-
-        Public ReadOnly Property Codigo As String
-        Public ReadOnly Property Datos As Object
     End Class
 
 End Namespace

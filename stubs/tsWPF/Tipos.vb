@@ -73,17 +73,11 @@ Namespace tsWPF
         Public Sub New(Clave As Object, Control As Object, Mensaje As String, Optional Datos As Object = Nothing,
                        Optional Tipo As DevExpress.XtraEditors.DXErrorProvider.ErrorType = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
             Me.Clave = Clave
-            Me.Control = Control
             Me.Mensaje = Mensaje
-            Me.Datos = Datos
-            Me.Tipo = Tipo
         End Sub
 
         Public Property Clave As Object
-        Public Property Control As Object
         Public Property Mensaje As String
-        Public Property Datos As Object
-        Public Property Tipo As DevExpress.XtraEditors.DXErrorProvider.ErrorType
 
         Public Overrides Function ToString() As String
             Return Mensaje

@@ -22,11 +22,11 @@ Namespace tsl5.Datos
 
         ''' <summary>
         ''' Reads the settings file: root &lt;conexiones&gt; with one &lt;bd nombre servidor puerto
-        ''' basedatos usuario contrasena/&gt; per database. Without ruta, GARLAVAN_CONEXIONES or
+        ''' basedatos usuario contrasena/&gt; per database: the file GARLAVAN_CONEXIONES names, or
         ''' GarlaVan.conexiones.xml beside the executable.
         ''' </summary>
-        Public Shared Function Cargar(Optional ruta As String = Nothing) As DatosConexionCliente
-            If String.IsNullOrEmpty(ruta) Then ruta = Environment.GetEnvironmentVariable("GARLAVAN_CONEXIONES")
+        Public Shared Function Cargar() As DatosConexionCliente
+            Dim ruta As String = Environment.GetEnvironmentVariable("GARLAVAN_CONEXIONES")
             If String.IsNullOrEmpty(ruta) Then ruta = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GarlaVan.conexiones.xml")
             If Not File.Exists(ruta) Then Throw New FileNotFoundException("No se encuentra el fichero de conexiones " & ruta, ruta)
             Dim dcn As New DatosConexionCliente
