@@ -67,6 +67,9 @@ Public Class ucGrupoTransportes
                 ' and no record opens.
                 Dim Contenedor = CType(Window.GetWindow(Me), dxwInicio)
                 Comun.AbrirUcCL(uc, Contenedor.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, clase.idAlumno, True)
+            Case "idtransporte"
+                Dim parada As bdGarlaVan.transportes = Celda.RowData.Row
+                Comun.AbrirUcCL(New ucTransporte, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, parada.idTransporte, True)
 
         End Select
     End Sub
