@@ -17,18 +17,6 @@ Namespace DevExpress.Mvvm.UI.Interactivity
 
         Public Sub Attach(obj As DependencyObject)
             asociado = obj
-            OnAttached()
-        End Sub
-
-        Public Sub Detach()
-            OnDetaching()
-            asociado = Nothing
-        End Sub
-
-        Protected Overridable Sub OnAttached()
-        End Sub
-
-        Protected Overridable Sub OnDetaching()
         End Sub
     End Class
 
@@ -55,11 +43,6 @@ Namespace DevExpress.Mvvm.UI.Interactivity
         Protected Overrides Sub InsertItem(index As Integer, item As Behavior)
             MyBase.InsertItem(index, item)
             item.Attach(propietario)
-        End Sub
-
-        Protected Overrides Sub RemoveItem(index As Integer)
-            Me(index).Detach()
-            MyBase.RemoveItem(index)
         End Sub
     End Class
 

@@ -13,29 +13,21 @@ Namespace DevExpress.Xpf.Bars
     Public Class ItemClickEventArgs
         Inherits RoutedEventArgs
 
-        Public Sub New(item As BarItem, link As BarItemLinkBase)
+        Public Sub New(item As BarItem)
             Me.Item = item
-            Me.Link = link
         End Sub
 
         Public ReadOnly Property Item As BarItem
-        Public ReadOnly Property Link As BarItemLinkBase
     End Class
 
     Public Enum GlyphSize
         [Default]
         Small
-        Large
-        Custom
     End Enum
 
     Public Enum BarContainerType
         None
         Top
-        Bottom
-        Left
-        Right
-        Floating
     End Enum
 
     ''' <summary>An action of a bar or menu: ItemClick is raised, then Command runs.</summary>
@@ -79,26 +71,12 @@ Namespace DevExpress.Xpf.Bars
         Inherits BarItem
     End Class
 
-    ''' <summary>A toggle item: CheckedChanged is raised when IsChecked changes.</summary>
+    ''' <summary>A toggle item: IsChecked holds its state.</summary>
     Public Class BarCheckItem
         Inherits BarItem
 
-        Private _IsChecked As Boolean? = False
-
-        Public Property IsChecked As Boolean?
-            Get
-                Return _IsChecked
-            End Get
-            Set(value As Boolean?)
-                If Nullable.Equals(_IsChecked, value) Then Return
-                _IsChecked = value
-                RaiseEvent CheckedChanged(Me, New ItemClickEventArgs(Me, Nothing))
-            End Set
-        End Property
-
+        Public Property IsChecked As Boolean? = False
         Public Property GroupIndex As Integer
-
-        Public Event CheckedChanged As ItemClickEventHandler
     End Class
 
     Public Class BarStaticItem
@@ -152,14 +130,6 @@ Namespace DevExpress.Xpf.Bars
         Inherits BarItemLink
     End Class
 
-    Public Class BarEditItemLink
-        Inherits BarItemLink
-    End Class
-
-    Public Class BarStaticItemLink
-        Inherits BarItemLink
-    End Class
-
     Public Class BarItemLinkCollection
         Inherits ObservableCollection(Of BarItemLinkBase)
     End Class
@@ -176,7 +146,6 @@ Namespace DevExpress.Xpf.Bars
         Inherits FrameworkContentElement
 
         Public Property Caption As String
-        Public Property IsMainMenu As Boolean
         Public Property ShowDragWidget As Boolean = True
         Public Property AllowCustomizationMenu As Boolean = True
         Public Property AllowQuickCustomization As Boolean = True

@@ -11,24 +11,15 @@ Namespace DevExpress.Xpf.Core
 
     Public Enum DialogButtons
         Ok
-        OkCancel
-        YesNo
-        YesNoCancel
     End Enum
 
     ''' <summary>A window with a row of buttons under its content.</summary>
     Public Class DXDialog
         Inherits DXWindow
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(title As String, dialogButtons As DialogButtons, Optional setButtonHandlers As Boolean = True)
             Me.Title = title
-            Me.Buttons = dialogButtons
         End Sub
-
-        Public Property Buttons As DialogButtons
     End Class
 
     ''' <summary>Message box; the stand-in hands the message to WPF's MessageBox.</summary>
@@ -58,18 +49,15 @@ Namespace DevExpress.Xpf.Core
 
     Public Enum SplashScreenClosingMode
         [Default]
-        OnParentClosed
-        ManualOnly
     End Enum
 
     Public Class SplashScreenOwner
     End Class
 
-    ''' <summary>The wait screen shown during long jobs: the stand-in records which one is open and its text.</summary>
+    ''' <summary>The wait screen shown during long jobs: the stand-in records which one is open.</summary>
     Public NotInheritable Class DXSplashScreen
 
         Private Shared _tipo As Type
-        Private Shared _estado As Object
 
         Public Shared ReadOnly Property IsActive As Boolean
             Get
@@ -81,16 +69,13 @@ Namespace DevExpress.Xpf.Core
                                      Optional owner As SplashScreenOwner = Nothing,
                                      Optional closingMode As SplashScreenClosingMode = SplashScreenClosingMode.Default)
             _tipo = GetType(T)
-            _estado = Nothing
         End Sub
 
         Public Shared Sub SetState(state As Object)
-            _estado = state
         End Sub
 
         Public Shared Sub Close()
             _tipo = Nothing
-            _estado = Nothing
         End Sub
     End Class
 
@@ -99,10 +84,6 @@ Namespace DevExpress.Xpf.Core
 
         Public Shared ReadOnly ThemeNameProperty As DependencyProperty =
             DependencyProperty.RegisterAttached("ThemeName", GetType(String), GetType(ThemeManager), New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.Inherits))
-
-        Public Shared Function GetThemeName(obj As DependencyObject) As String
-            Return CStr(obj.GetValue(ThemeNameProperty))
-        End Function
 
         Public Shared Sub SetThemeName(obj As DependencyObject, value As String)
             obj.SetValue(ThemeNameProperty, value)
@@ -116,13 +97,6 @@ Namespace DevExpress.Xpf.Core
     Public Class DXImageExtension
         Inherits MarkupExtension
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(image As String)
-            Me.Image = image
-        End Sub
-
         Public Property Image As String
 
         Public Overrides Function ProvideValue(serviceProvider As IServiceProvider) As Object
@@ -133,13 +107,6 @@ Namespace DevExpress.Xpf.Core
     ''' <summary>{dx:DXImageOffice2013 Image=...}: the same, from the Office 2013 image set.</summary>
     Public Class DXImageOffice2013Extension
         Inherits DXImageExtension
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(image As String)
-            MyBase.New(image)
-        End Sub
     End Class
 
 End Namespace

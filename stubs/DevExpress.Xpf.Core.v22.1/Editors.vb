@@ -2,12 +2,8 @@
 ' editors built on it, with EditValue, their events and event data. The editors are plain controls:
 ' they keep their values (EditValue, Text and IsChecked stay in step) and raise their events;
 ' nothing is drawn.
-Imports System.Collections.ObjectModel
 Imports System.Windows.Controls
-Imports System.Windows.Controls.Primitives
 Imports System.Windows.Markup
-Imports System.Windows.Media
-Imports DevExpress.XtraEditors.DXErrorProvider
 
 Namespace DevExpress.Xpf.Editors
 
@@ -37,12 +33,10 @@ Namespace DevExpress.Xpf.Editors
         Public ReadOnly Property Value As Object
         Public Property IsValid As Boolean = True
         Public Property ErrorContent As Object
-        Public Property ErrorType As ErrorType = ErrorType.Default
     End Class
 
     Public Enum PopupCloseMode
         Normal
-        Cancel
     End Enum
 
     Public Class ClosePopupEventArgs
@@ -59,16 +53,11 @@ Namespace DevExpress.Xpf.Editors
 
     Public Enum MaskType
         None
-        DateTime
         Numeric
-        RegEx
-        Simple
     End Enum
 
     Public Enum EditorPlacement
-        None
         EditBox
-        Popup
     End Enum
 
     ''' <summary>Base of every editor: EditValue, read-only state, validation.</summary>

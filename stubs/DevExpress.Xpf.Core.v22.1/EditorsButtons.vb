@@ -1,30 +1,25 @@
 ' Stand-in for the buttons and style settings of DevExpress.Xpf.Editors (DevExpress.Xpf.Core.v22.1):
 ' ButtonInfo and its kinds (the buttons of a ButtonEdit) and the StyleSettings of a ComboBoxEdit.
 Imports System.Collections.ObjectModel
-Imports System.Windows.Input
 
 Namespace DevExpress.Xpf.Editors
 
     Public Enum GlyphKind
         None
-        Regular
         Cancel
         Find
         Library
     End Enum
 
-    ''' <summary>A button of a ButtonEdit: Click is raised when it is pressed, then its Command runs.</summary>
+    ''' <summary>A button of a ButtonEdit: Click is raised when it is pressed.</summary>
     Public Class ButtonInfoBase
         Inherits FrameworkContentElement
 
         Public Shared ReadOnly ClickEvent As RoutedEvent =
             EventManager.RegisterRoutedEvent("Click", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(ButtonInfoBase))
 
-        Public Property Content As Object
         Public Property IsDefaultButton As Boolean
         Public Property GlyphKind As GlyphKind
-        Public Property Command As ICommand
-        Public Property CommandParameter As Object
         Public Property IsTabStop As Boolean = True
 
         Public Custom Event Click As RoutedEventHandler
@@ -42,12 +37,6 @@ Namespace DevExpress.Xpf.Editors
 
     Public Class ButtonInfo
         Inherits ButtonInfoBase
-    End Class
-
-    Public Class SpinButtonInfo
-        Inherits ButtonInfoBase
-
-        Public Property AllowSpin As Boolean = True
     End Class
 
     Public Class ClearButtonInfo

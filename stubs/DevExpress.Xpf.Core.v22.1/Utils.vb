@@ -15,9 +15,6 @@ Namespace DevExpress.Data
     ''' <summary>Data of a grid's CustomSummary event.</summary>
     Public Class CustomSummaryEventArgs
         Inherits EventArgs
-
-        Public Property FieldValue As Object
-        Public Property TotalValue As Object
     End Class
 
 End Namespace
@@ -25,10 +22,6 @@ End Namespace
 Namespace DevExpress.XtraEditors.DXErrorProvider
 
     Public Enum ErrorType
-        None
-        [Default]
-        Information
-        Warning
         Critical
     End Enum
 

@@ -7,14 +7,11 @@ Imports System.Windows.Controls
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/docking", "DevExpress.Xpf.Docking")>
-<Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/docking/themekeys", "DevExpress.Xpf.Docking.ThemeKeys")>
-<Assembly: XmlnsPrefix("http://schemas.devexpress.com/winfx/2008/xaml/docking", "dxdo")>
 
 Namespace DevExpress.Xpf.Docking
 
     Public Enum FloatingMode
         Window
-        Desktop
     End Enum
 
     ''' <summary>Base of every dock item: caption and the group that holds it.</summary>
@@ -54,22 +51,9 @@ Namespace DevExpress.Xpf.Docking
             Me(index).Parent = Nothing
             MyBase.RemoveItem(index)
         End Sub
-
-        Protected Overrides Sub SetItem(index As Integer, elemento As BaseLayoutItem)
-            Me(index).Parent = Nothing
-            elemento.Parent = _grupo
-            MyBase.SetItem(index, elemento)
-        End Sub
-
-        Protected Overrides Sub ClearItems()
-            For Each elemento In Me
-                elemento.Parent = Nothing
-            Next
-            MyBase.ClearItems()
-        End Sub
     End Class
 
-    ''' <summary>A group of dock items laid out in a row or a column.</summary>
+    ''' <summary>A group of dock items.</summary>
     <ContentProperty("Items")>
     Public Class LayoutGroup
         Inherits BaseLayoutItem
@@ -79,11 +63,6 @@ Namespace DevExpress.Xpf.Docking
         End Sub
 
         Public ReadOnly Property Items As BaseLayoutItemCollection
-        Public Property Orientation As Orientation
-
-        Public Sub Add(item As BaseLayoutItem)
-            Items.Add(item)
-        End Sub
     End Class
 
     ''' <summary>A group shown as tabs; the selected tab is SelectedTabIndex.</summary>
@@ -103,12 +82,6 @@ Namespace DevExpress.Xpf.Docking
             Set(value As Integer)
                 _seleccionada = If(value >= 0 AndAlso value < Items.Count, value, -1)
             End Set
-        End Property
-
-        Public ReadOnly Property SelectedItem As BaseLayoutItem
-            Get
-                Return If(_seleccionada >= 0 AndAlso _seleccionada < Items.Count, Items(_seleccionada), Nothing)
-            End Get
         End Property
 
         Private Sub ItemsCambiados(sender As Object, e As NotifyCollectionChangedEventArgs)
@@ -136,12 +109,6 @@ Namespace DevExpress.Xpf.Docking
 
     ''' <summary>Activates and closes the items of a DockLayoutManager.</summary>
     Public Class DockController
-        Public Sub New(manager As DockLayoutManager)
-            Me.Manager = manager
-        End Sub
-
-        Public ReadOnly Property Manager As DockLayoutManager
-
         ''' <summary>Selects the item's tab in its group.</summary>
         Public Sub Activate(item As BaseLayoutItem)
             Dim grupo = TryCast(item?.Parent, TabbedGroup)
@@ -161,11 +128,7 @@ Namespace DevExpress.Xpf.Docking
     Public Class DockLayoutManager
         Inherits Control
 
-        Public Sub New()
-            DockController = New DockController(Me)
-        End Sub
-
-        Public ReadOnly Property DockController As DockController
+        Public ReadOnly Property DockController As New DockController
         Public Property FloatingMode As FloatingMode
         Public Property LayoutRoot As LayoutGroup
     End Class

@@ -2,7 +2,6 @@
 ' behaviours of a grid and a tree list, with their events. Nothing is dragged by the stand-in.
 Namespace DevExpress.Xpf.Grid.DragDrop
 
-    Public Delegate Sub TreeListStartDragEventHandler(sender As Object, e As TreeListStartDragEventArgs)
     Public Delegate Sub TreeListDragOverEventHandler(sender As Object, e As TreeListDragOverEventArgs)
     Public Delegate Sub TreeListDropEventHandler(sender As Object, e As TreeListDropEventArgs)
 
@@ -33,21 +32,8 @@ Namespace DevExpress.Xpf.Grid.DragDrop
     Public Class TreeListDragDropManager
         Inherits DragDropManagerBase
 
-        Public Event StartDrag As TreeListStartDragEventHandler
         Public Event DragOver As TreeListDragOverEventHandler
         Public Event Drop As TreeListDropEventHandler
-
-        Protected Overridable Sub OnDragOver(e As TreeListDragOverEventArgs)
-            RaiseEvent DragOver(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnDrop(e As TreeListDropEventArgs)
-            RaiseEvent Drop(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnStartDrag(e As TreeListStartDragEventArgs)
-            RaiseEvent StartDrag(Me, e)
-        End Sub
     End Class
 
     Public Class TreeListHitInfo
@@ -65,8 +51,6 @@ Namespace DevExpress.Xpf.Grid.DragDrop
 
     Public Class TreeListStartDragEventArgs
         Inherits TreeListDragEventArgsBase
-
-        Public Property AllowDrag As Boolean = True
     End Class
 
     Public Class TreeListDragOverEventArgs

@@ -15,25 +15,18 @@ Namespace DevExpress.Xpf.Grid
 
     Public Enum ExceptionMode
         DisplayError
-        ThrowException
         NoAction
-        Ignore
     End Enum
 
     Public Class CurrentItemChangedEventArgs
         Inherits RoutedEventArgs
 
-        Public Sub New(source As Object, oldItem As Object, newItem As Object)
+        Public Sub New(source As Object)
             MyBase.New(Nothing, source)
-            Me.OldItem = oldItem
-            Me.NewItem = newItem
         End Sub
-
-        Public ReadOnly Property OldItem As Object
-        Public ReadOnly Property NewItem As Object
     End Class
 
-    ''' <summary>Value of an unbound column, asked (IsGetData) or given (IsSetData).</summary>
+    ''' <summary>Value of an unbound column, asked (IsGetData) or given.</summary>
     Public Class GridColumnDataEventArgs
         Inherits EventArgs
 
@@ -51,12 +44,6 @@ Namespace DevExpress.Xpf.Grid
         Public ReadOnly Property ListSourceRowIndex As Integer
         Public ReadOnly Property IsGetData As Boolean
         Public Property Value As Object
-
-        Public ReadOnly Property IsSetData As Boolean
-            Get
-                Return Not IsGetData
-            End Get
-        End Property
 
         Public Function GetListSourceFieldValue(fieldName As String) As Object
             Return DataControlBase.LeeCampo(_grid.GetRow(ListSourceRowIndex), fieldName)
@@ -109,10 +96,8 @@ Namespace DevExpress.Xpf.Grid
 
         Public ReadOnly Property Value As Object
         Public Property IsValid As Boolean = True
-        Public Property ErrorContent As Object
 
         Public Sub SetError(errorContent As Object)
-            Me.ErrorContent = errorContent
             IsValid = False
         End Sub
     End Class
@@ -120,13 +105,11 @@ Namespace DevExpress.Xpf.Grid
     Public Class GridCellValidationEventArgs
         Inherits GridRowValidationEventArgs
 
-        Public Sub New(source As Object, rowHandle As Integer, row As Object, column As GridColumn, value As Object, cellValue As Object)
+        Public Sub New(source As Object, rowHandle As Integer, row As Object, value As Object, cellValue As Object)
             MyBase.New(source, rowHandle, row, value)
-            Me.Column = column
             Me.CellValue = cellValue
         End Sub
 
-        Public ReadOnly Property Column As GridColumn
         ''' <summary>The value the cell holds before the edit.</summary>
         Public ReadOnly Property CellValue As Object
     End Class
@@ -146,26 +129,18 @@ Namespace DevExpress.Xpf.Grid
     Public Class EditorEventArgs
         Inherits RowEventArgs
 
-        Public Sub New(source As Object, rowHandle As Integer, row As Object, column As GridColumn, editor As Object)
+        Public Sub New(source As Object, rowHandle As Integer, row As Object)
             MyBase.New(source, rowHandle, row)
-            Me.Column = column
-            Me.Editor = editor
         End Sub
-
-        Public ReadOnly Property Column As GridColumn
-        Public ReadOnly Property Editor As Object
     End Class
 
     Public Class InvalidRowExceptionEventArgs
         Inherits RowEventArgs
 
-        Public Sub New(source As Object, rowHandle As Integer, row As Object, errorText As String)
+        Public Sub New(source As Object, rowHandle As Integer, row As Object)
             MyBase.New(source, rowHandle, row)
-            Me.ErrorText = errorText
         End Sub
 
-        Public Property ErrorText As String
-        Public Property WindowCaption As String
         Public Property ExceptionMode As ExceptionMode
     End Class
 
@@ -197,7 +172,7 @@ Namespace DevExpress.Xpf.Grid
             Me.View = view
             Me.Column = column
             Dim fila = If(view?.DataControl Is Nothing, Nothing, view.DataControl.GetRow(rowHandle))
-            RowData = New RowData With {.Row = fila, .RowHandle = rowHandle, .View = view}
+            RowData = New RowData With {.Row = fila}
             If column IsNot Nothing Then Value = DataControlBase.LeeCampo(fila, column.FieldName)
         End Sub
     End Class
@@ -206,8 +181,6 @@ Namespace DevExpress.Xpf.Grid
         Inherits DependencyObject
 
         Public Property Row As Object
-        Public Property RowHandle As Integer
-        Public Property View As DataViewBase
     End Class
 
 End Namespace

@@ -13,15 +13,12 @@ Namespace DevExpress.Xpf.Grid
     Public Enum AutoGenerateColumnsMode
         None
         AddNew
-        KeepOld
-        RemoveOld
     End Enum
 
     Public Enum MultiSelectMode
         None
         Row
         MultipleRow
-        Cell
     End Enum
 
     Public Enum ColumnFilterMode
@@ -32,19 +29,14 @@ Namespace DevExpress.Xpf.Grid
     Public Enum BestFitMode
         [Default]
         AllRows
-        VisibleRows
-        DistinctValues
         Smart
     End Enum
 
     Public Enum UnboundColumnType
         Bound
         [Integer]
-        [Decimal]
-        DateTime
         [String]
         [Boolean]
-        [Object]
     End Enum
 
     Public Enum ColumnSortOrder
@@ -55,12 +47,6 @@ Namespace DevExpress.Xpf.Grid
 
     Public Enum SummaryItemType
         Sum
-        Min
-        Max
-        Count
-        Average
-        Custom
-        None
     End Enum
 
     ''' <summary>Base of the grid controls: data source, rows, current item and selection.</summary>
@@ -74,8 +60,6 @@ Namespace DevExpress.Xpf.Grid
         Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = DependencyProperty.Register("ItemsSource", GetType(Object), GetType(DataControlBase))
         Public Shared ReadOnly CurrentItemProperty As DependencyProperty = DependencyProperty.Register("CurrentItem", GetType(Object), GetType(DataControlBase),
             New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf CurrentItemCambiado))
-        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = DependencyProperty.Register("SelectedItem", GetType(Object), GetType(DataControlBase),
-            New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault))
         Public Shared ReadOnly SelectedItemsProperty As DependencyProperty = DependencyProperty.Register("SelectedItems", GetType(IList), GetType(DataControlBase))
         Public Shared ReadOnly ViewProperty As DependencyProperty = DependencyProperty.Register("View", GetType(DataViewBase), GetType(DataControlBase),
             New PropertyMetadata(Nothing, AddressOf ViewCambiada))
@@ -99,15 +83,6 @@ Namespace DevExpress.Xpf.Grid
             End Get
             Set(value As Object)
                 SetValue(CurrentItemProperty, value)
-            End Set
-        End Property
-
-        Public Property SelectedItem As Object
-            Get
-                Return GetValue(SelectedItemProperty)
-            End Get
-            Set(value As Object)
-                SetValue(SelectedItemProperty, value)
             End Set
         End Property
 
@@ -142,7 +117,7 @@ Namespace DevExpress.Xpf.Grid
         Private Shared Sub CurrentItemCambiado(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
             Dim dc = CType(d, DataControlBase)
             If dc.View IsNot Nothing Then dc.View.SincronizaFoco(dc.IndiceDe(e.NewValue))
-            dc.OnCurrentItemChanged(New CurrentItemChangedEventArgs(dc, e.OldValue, e.NewValue))
+            dc.OnCurrentItemChanged(New CurrentItemChangedEventArgs(dc))
         End Sub
 
         Protected Overridable Sub OnCurrentItemChanged(e As CurrentItemChangedEventArgs)
@@ -308,20 +283,8 @@ Namespace DevExpress.Xpf.Grid
             End If
         End Sub
 
-        Public Overloads Function GetCellValue(rowHandle As Integer, column As GridColumn) As Object
-            Return GetCellValue(rowHandle, column.FieldName)
-        End Function
-
-        Public Overloads Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
-            SetCellValue(rowHandle, column.FieldName, value)
-        End Sub
-
         Protected Overridable Sub OnCustomUnboundColumnData(e As GridColumnDataEventArgs)
             RaiseEvent CustomUnboundColumnData(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnCustomSummary(e As DevExpress.Data.CustomSummaryEventArgs)
-            RaiseEvent CustomSummary(Me, e)
         End Sub
 
         Public Sub ExpandAllGroups()
@@ -441,10 +404,6 @@ Namespace DevExpress.Xpf.Grid
         Public Property SortOrder As ColumnSortOrder
 
         Public Event Validate As GridCellValidationEventHandler
-
-        Protected Friend Overridable Sub OnValidate(e As GridCellValidationEventArgs)
-            RaiseEvent Validate(Me, e)
-        End Sub
     End Class
 
     Public Class GridColumnBase
@@ -469,10 +428,6 @@ Namespace DevExpress.Xpf.Grid
             IsAuto = esAuto
             IsStar = esEstrella
         End Sub
-
-        Public Shared Widening Operator CType(valor As Double) As GridColumnWidth
-            Return New GridColumnWidth(valor)
-        End Operator
 
         Public Shared Function Parse(texto As String) As GridColumnWidth
             texto = texto.Trim()
@@ -549,10 +504,6 @@ Namespace DevExpress.Xpf.Grid
     ''' <summary>Attached editor options.</summary>
     Public Class Editor
         Public Shared ReadOnly ShowLineProperty As DependencyProperty = DependencyProperty.RegisterAttached("ShowLine", GetType(Boolean), GetType(Editor))
-
-        Public Shared Function GetShowLine(d As DependencyObject) As Boolean
-            Return d.GetValue(ShowLineProperty)
-        End Function
 
         Public Shared Sub SetShowLine(d As DependencyObject, value As Boolean)
             d.SetValue(ShowLineProperty, value)

@@ -16,12 +16,10 @@ Namespace DevExpress.Xpf.Grid
     Public Enum GridViewNavigationStyle
         Row
         Cell
-        None
     End Enum
 
     Public Enum ShowFilterPanelMode
         [Default]
-        ShowAlways
         Never
         ShowForFilteredColumns
     End Enum
@@ -35,14 +33,7 @@ Namespace DevExpress.Xpf.Grid
     <Flags>
     Public Enum ScrollBarAnnotationMode
         None = 0
-        FocusedRow = 1
-        SearchResult = 2
-        InvalidRows = 4
-        InvalidCells = 8
-        Selected = 16
-        Custom = 32
         DisplayColorAndLocation = 64
-        All = 127
     End Enum
 
     ''' <summary>Base of the views: the grid it shows, the focused row and editing.</summary>
@@ -136,38 +127,6 @@ Namespace DevExpress.Xpf.Grid
         Public Function IsRowSelected(rowHandle As Integer) As Boolean
             Return DataControl IsNot Nothing AndAlso DataControl.SelectedItems.Contains(DataControl.GetRow(rowHandle))
         End Function
-
-        Protected Overridable Sub OnInitNewRow(e As InitNewRowEventArgs)
-            RaiseEvent InitNewRow(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnRowUpdated(e As RowEventArgs)
-            RaiseEvent RowUpdated(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnCellValueChanging(e As CellValueChangedEventArgs)
-            RaiseEvent CellValueChanging(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnCellValueChanged(e As CellValueChangedEventArgs)
-            RaiseEvent CellValueChanged(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnValidateRow(e As GridRowValidationEventArgs)
-            RaiseEvent ValidateRow(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnShowingEditor(e As ShowingEditorEventArgs)
-            RaiseEvent ShowingEditor(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnShownEditor(e As EditorEventArgs)
-            RaiseEvent ShownEditor(Me, e)
-        End Sub
-
-        Protected Overridable Sub OnInvalidRowException(e As InvalidRowExceptionEventArgs)
-            RaiseEvent InvalidRowException(Me, e)
-        End Sub
     End Class
 
     Public Class GridViewBase
@@ -176,12 +135,6 @@ Namespace DevExpress.Xpf.Grid
         Public Property ShowGroupPanel As Boolean = True
         Public Property ShowGroupedColumns As Boolean
         Public ReadOnly Property GroupSummary As New GridSummaryItemCollection
-
-        Public ReadOnly Property Grid As GridControl
-            Get
-                Return TryCast(DataControl, GridControl)
-            End Get
-        End Property
     End Class
 
     Public Class TableView
@@ -205,22 +158,17 @@ Namespace DevExpress.Xpf.Grid
 
         Public Function GetNodeByRowHandle(rowHandle As Integer) As TreeListNode
             Dim fila = DataControl?.GetRow(rowHandle)
-            Return If(fila Is Nothing, Nothing, New TreeListNode With {.Content = fila, .RowHandle = rowHandle})
+            Return If(fila Is Nothing, Nothing, New TreeListNode With {.Content = fila})
         End Function
     End Class
 
     Public Class TreeListNode
         Public Property Content As Object
-        Public Property RowHandle As Integer
     End Class
 
     Public Enum DropTargetType
         None
-        InsertRowsBefore
-        InsertRowsAfter
         InsertRowsIntoNode
-        InsertRowsIntoGroup
-        DataArea
     End Enum
 
 End Namespace

@@ -4,7 +4,6 @@ Imports System.Windows.Controls
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "DevExpress.Xpf.LayoutControl")>
-<Assembly: XmlnsPrefix("http://schemas.devexpress.com/winfx/2008/xaml/layoutcontrol", "dxlc")>
 
 Namespace DevExpress.Xpf.LayoutControl
 
@@ -21,9 +20,7 @@ Namespace DevExpress.Xpf.LayoutControl
 
     Public Enum ScrollBars
         None
-        Horizontal
         Vertical
-        Both
     End Enum
 
     ''' <summary>A group of layout items, laid out in a row or a column, as a box or as tabs.</summary>
@@ -76,20 +73,8 @@ Namespace DevExpress.Xpf.LayoutControl
         Public Shared ReadOnly TabHeaderProperty As DependencyProperty = DependencyProperty.RegisterAttached("TabHeader", GetType(Object), GetType(LayoutControl))
         Public Shared ReadOnly AllowHorizontalSizingProperty As DependencyProperty = DependencyProperty.RegisterAttached("AllowHorizontalSizing", GetType(Boolean), GetType(LayoutControl))
 
-        Public Shared Function GetTabHeader(element As DependencyObject) As Object
-            Return element.GetValue(TabHeaderProperty)
-        End Function
-
         Public Shared Sub SetTabHeader(element As DependencyObject, value As Object)
             element.SetValue(TabHeaderProperty, value)
-        End Sub
-
-        Public Shared Function GetAllowHorizontalSizing(element As DependencyObject) As Boolean
-            Return element.GetValue(AllowHorizontalSizingProperty)
-        End Function
-
-        Public Shared Sub SetAllowHorizontalSizing(element As DependencyObject, value As Boolean)
-            element.SetValue(AllowHorizontalSizingProperty, value)
         End Sub
 
         Public Property AllowHorizontalSizing As Boolean

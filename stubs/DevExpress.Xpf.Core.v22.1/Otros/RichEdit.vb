@@ -13,26 +13,14 @@ Namespace DevExpress.Office.Services
 
     Public Interface IUriStreamService
         Sub RegisterProvider(provider As IUriStreamProvider)
-        Function GetStream(uri As String) As Stream
     End Interface
 
-    ''' <summary>Asks the registered providers, last registered first.</summary>
+    ''' <summary>Takes the providers; no image of a document is asked for here.</summary>
     Public Class UriStreamService
         Implements IUriStreamService
 
-        Private ReadOnly _proveedores As New List(Of IUriStreamProvider)
-
         Public Sub RegisterProvider(provider As IUriStreamProvider) Implements IUriStreamService.RegisterProvider
-            _proveedores.Insert(0, provider)
         End Sub
-
-        Public Function GetStream(uri As String) As Stream Implements IUriStreamService.GetStream
-            For Each p In _proveedores
-                Dim s = p.GetStream(uri)
-                If s IsNot Nothing Then Return s
-            Next
-            Return Nothing
-        End Function
     End Class
 
 End Namespace
@@ -42,7 +30,6 @@ Namespace DevExpress.XtraRichEdit.API.Native
     Public Enum MergeMode
         NewParagraph
         NewSection
-        JoinTables
     End Enum
 
     Public Class MailMergeOptions
@@ -56,27 +43,20 @@ Namespace DevExpress.XtraRichEdit
 
     Public Enum DocumentFormat
         Undefined
-        PlainText
-        Rtf
-        Html
         OpenXml
         Doc
         OpenDocument
-        WordML
-        Mht
     End Enum
 
-    ''' <summary>The document of a rich edit control: the bytes and format it was loaded with.</summary>
+    ''' <summary>The document of a rich edit control: the bytes it was loaded with.</summary>
     Friend Class DocumentoRichEdit
         Public Property Contenido As Byte() = {}
-        Public Property Formato As DocumentFormat = DocumentFormat.OpenXml
 
-        Public Sub Carga(stream As Stream, format As DocumentFormat)
+        Public Sub Carga(stream As Stream)
             Using ms As New MemoryStream
                 stream.CopyTo(ms)
                 Contenido = ms.ToArray()
             End Using
-            Formato = format
         End Sub
 
         Public Sub Guarda(stream As Stream)
@@ -94,13 +74,10 @@ Namespace DevExpress.XtraRichEdit
 
     ''' <summary>Rich text editor without a window (WinForms control).</summary>
     Public Class RichEditControl
-        Implements IDisposable
-
         Private ReadOnly _servicios As New Dictionary(Of Type, Object) From {
             {GetType(DevExpress.Office.Services.IUriStreamService), New DevExpress.Office.Services.UriStreamService}}
 
         Friend ReadOnly Property Documento As New DocumentoRichEdit
-        Public ReadOnly Property Options As New RichEditControlOptions
 
         Public Function GetService(Of T)() As T
             Dim s As Object = Nothing
@@ -108,11 +85,7 @@ Namespace DevExpress.XtraRichEdit
         End Function
 
         Public Sub LoadDocument(stream As Stream, documentFormat As DocumentFormat)
-            Documento.Carga(stream, documentFormat)
-        End Sub
-
-        Public Sub SaveDocument(stream As Stream, documentFormat As DocumentFormat)
-            Documento.Guarda(stream)
+            Documento.Carga(stream)
         End Sub
 
         Public Function CreateMailMergeOptions() As API.Native.MailMergeOptions
@@ -132,9 +105,6 @@ Namespace DevExpress.XtraRichEdit
 
         Public Sub ExportToPdf(stream As Stream)
         End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace
@@ -149,7 +119,7 @@ Namespace DevExpress.Xpf.RichEdit
         Public ReadOnly Property Options As New DevExpress.XtraRichEdit.RichEditControlOptions
 
         Public Sub LoadDocument(stream As Stream, documentFormat As DevExpress.XtraRichEdit.DocumentFormat)
-            Documento.Carga(stream, documentFormat)
+            Documento.Carga(stream)
         End Sub
 
         Public Sub SaveDocument(stream As Stream, documentFormat As DevExpress.XtraRichEdit.DocumentFormat)

@@ -11,14 +11,7 @@ Namespace DevExpress.XtraScheduler
 
     Public Enum SchedulerViewType
         Day
-        Week
-        Month
-        Timeline
         WorkWeek
-        FullWeek
-        Gantt
-        Agenda
-        Year
     End Enum
 
     Public Class CustomFieldCollection
@@ -53,14 +46,9 @@ Namespace DevExpress.XtraScheduler
         Property Start As DateTime
         Property [End] As DateTime
         Property Subject As String
-        Property Description As String
-        Property Location As String
     End Interface
 
     Public Interface IAppointmentLabel
-        ReadOnly Property Id As Object
-        Property DisplayName As String
-        Property MenuCaption As String
     End Interface
 
     Public Class AppointmentOperationEventArgs
@@ -77,12 +65,10 @@ Namespace DevExpress.XtraScheduler
     Public Class AppointmentResizeEventArgs
         Inherits EventArgs
 
-        Public Sub New(sourceAppointment As Appointment, editedAppointment As Appointment)
-            Me.SourceAppointment = sourceAppointment
+        Public Sub New(editedAppointment As Appointment)
             Me.EditedAppointment = editedAppointment
         End Sub
 
-        Public ReadOnly Property SourceAppointment As Appointment
         Public ReadOnly Property EditedAppointment As Appointment
         Public Property Allow As Boolean = True
         Public Property Handled As Boolean
@@ -91,15 +77,11 @@ Namespace DevExpress.XtraScheduler
     Public Class AppointmentDragEventArgs
         Inherits EventArgs
 
-        Public Sub New(sourceAppointment As Appointment, editedAppointment As Appointment)
-            Me.SourceAppointment = sourceAppointment
+        Public Sub New(editedAppointment As Appointment)
             Me.EditedAppointment = editedAppointment
         End Sub
 
-        Public ReadOnly Property SourceAppointment As Appointment
         Public ReadOnly Property EditedAppointment As Appointment
-        Public Property Allow As Boolean = True
-        Public Property Handled As Boolean
     End Class
 
     Public Delegate Sub AppointmentOperationEventHandler(sender As Object, e As AppointmentOperationEventArgs)
@@ -132,16 +114,13 @@ Namespace DevExpress.Xpf.Scheduler
         Public Property Start As DateTime Implements DevExpress.XtraScheduler.Appointment.Start
         Public Property [End] As DateTime Implements DevExpress.XtraScheduler.Appointment.End
         Public Property Subject As String Implements DevExpress.XtraScheduler.Appointment.Subject
-        Public Property Description As String Implements DevExpress.XtraScheduler.Appointment.Description
-        Public Property Location As String Implements DevExpress.XtraScheduler.Appointment.Location
 
         Public Function GetSourceObject(storage As Object) As Object Implements DevExpress.XtraScheduler.IPersistentObject.GetSourceObject
             Return _origen
         End Function
 
         Friend Function Copia() As AppointmentItem
-            Dim c As New AppointmentItem(_id, _origen) With {.Start = Start, .End = [End], .Subject = Subject, .Description = Description,
-                .Location = Location}
+            Dim c As New AppointmentItem(_id, _origen) With {.Start = Start, .End = [End], .Subject = Subject}
             c.CustomFields.CopiaDe(CustomFields)
             Return c
         End Function
@@ -150,40 +129,19 @@ Namespace DevExpress.Xpf.Scheduler
             Start = otra.Start
             [End] = otra.End
             Subject = otra.Subject
-            Description = otra.Description
-            Location = otra.Location
             CustomFields.CopiaDe(otra.CustomFields)
         End Sub
     End Class
 
     Public Class AppointmentLabel
         Implements DevExpress.XtraScheduler.IAppointmentLabel
-
-        Public Sub New(id As Object, displayName As String, menuCaption As String, color As Color)
-            _id = id
-            Me.DisplayName = displayName
-            Me.MenuCaption = menuCaption
-            Me.Color = color
-        End Sub
-
-        Private ReadOnly _id As Object
-
-        Public ReadOnly Property Id As Object Implements DevExpress.XtraScheduler.IAppointmentLabel.Id
-            Get
-                Return _id
-            End Get
-        End Property
-
-        Public Property DisplayName As String Implements DevExpress.XtraScheduler.IAppointmentLabel.DisplayName
-        Public Property MenuCaption As String Implements DevExpress.XtraScheduler.IAppointmentLabel.MenuCaption
-        Public Property Color As Color
     End Class
 
     Public Class AppointmentLabelCollection
         Inherits Collection(Of DevExpress.XtraScheduler.IAppointmentLabel)
 
         Public Function CreateNewLabel(id As Object, displayName As String, menuCaption As String, color As Color) As DevExpress.XtraScheduler.IAppointmentLabel
-            Return New AppointmentLabel(id, displayName, menuCaption, color)
+            Return New AppointmentLabel
         End Function
     End Class
 
@@ -199,8 +157,6 @@ Namespace DevExpress.Xpf.Scheduler
         Public Property Start As String
         Public Property [End] As String
         Public Property Subject As String
-        Public Property Description As String
-        Public Property Location As String
     End Class
 
     Public Class CustomFieldMapping
@@ -242,8 +198,6 @@ Namespace DevExpress.Xpf.Scheduler
             v = Lee(fila, Mappings.End)
             If TypeOf v Is DateTime Then cita.End = CDate(v)
             cita.Subject = Convert.ToString(Lee(fila, Mappings.Subject))
-            cita.Description = Convert.ToString(Lee(fila, Mappings.Description))
-            cita.Location = Convert.ToString(Lee(fila, Mappings.Location))
             For Each m In CustomFieldMappings
                 cita.CustomFields(m.Name) = Lee(fila, m.Member)
             Next
@@ -289,7 +243,6 @@ Namespace DevExpress.Xpf.Scheduler
 
         Public ReadOnly Property Appointment As DevExpress.XtraScheduler.Appointment
         Public Property Form As Control
-        Public Property Cancel As Boolean
     End Class
 
     Public Class SchedulerMenuEventArgs

@@ -6,9 +6,6 @@ Imports System.IO
 Namespace DevExpress.Office
     Public Enum DocumentUnit
         Document
-        Inch
-        Millimeter
-        Centimeter
         Point
     End Enum
 End Namespace
@@ -16,15 +13,12 @@ End Namespace
 Namespace DevExpress.Spreadsheet
 
     Public Enum DocumentFormat
-        Undefined
         Xlsx
         Xls
-        Csv
     End Enum
 
     Public Enum CalculationMode
         Automatic
-        AutomaticExceptTables
         Manual
     End Enum
 
@@ -33,22 +27,13 @@ Namespace DevExpress.Spreadsheet
         [Default] = 0
         SelectLockedCells = 1
         SelectUnlockedCells = 2
-        FormatCells = 4
-        FormatColumns = 8
-        FormatRows = 16
     End Enum
 
     ''' <summary>A libro: its worksheets and the bytes of the file it was loaded from.</summary>
     Public Class Workbook
-        Implements IDisposable
-
         Private _fichero As Byte() = {}
 
-        Public Sub New()
-            Worksheets = New WorksheetCollection(Me)
-        End Sub
-
-        Public ReadOnly Property Worksheets As WorksheetCollection
+        Public ReadOnly Property Worksheets As New WorksheetCollection
         Public ReadOnly Property DocumentSettings As New DocumentSettings
         Public Property Unit As DevExpress.Office.DocumentUnit
 
@@ -87,9 +72,6 @@ Namespace DevExpress.Spreadsheet
         Public Function SaveDocument(format As DocumentFormat) As Byte()
             Return CType(_fichero.Clone(), Byte())
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Class DocumentSettings
@@ -102,25 +84,14 @@ Namespace DevExpress.Spreadsheet
 
     ''' <summary>The sheets; a sheet is made the first time its index is used.</summary>
     Public Class WorksheetCollection
-        Private ReadOnly _libro As Workbook
         Private ReadOnly _hojas As New List(Of Worksheet)
-
-        Public Sub New(libro As Workbook)
-            _libro = libro
-        End Sub
 
         Default Public ReadOnly Property Item(index As Integer) As Worksheet
             Get
                 Do While _hojas.Count <= index
-                    _hojas.Add(New Worksheet(_libro, "Sheet" & (_hojas.Count + 1).ToString()))
+                    _hojas.Add(New Worksheet)
                 Loop
                 Return _hojas(index)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _hojas.Count
             End Get
         End Property
 
@@ -132,33 +103,26 @@ Namespace DevExpress.Spreadsheet
     Public Class Worksheet
         Private ReadOnly _filas As New Dictionary(Of Integer, Row)
 
-        Public Sub New(workbook As Workbook, name As String)
-            Me.Workbook = workbook
-            Me.Name = name
+        Public Sub New()
             Cells = New CellCollection(Me)
         End Sub
 
-        Public ReadOnly Property Workbook As Workbook
-        Public Property Name As String
         Public ReadOnly Property Cells As CellCollection
         Public ReadOnly Property Pictures As New PictureCollection
-        Friend Property Permisos As WorksheetProtectionPermissions?
 
         ''' <summary>Rows by zero-based index.</summary>
         Public ReadOnly Property Rows(index As Integer) As Row
             Get
-                If Not _filas.ContainsKey(index) Then _filas(index) = New Row With {.Index = index}
+                If Not _filas.ContainsKey(index) Then _filas(index) = New Row
                 Return _filas(index)
             End Get
         End Property
 
         Public Sub Protect(password As String, permissions As WorksheetProtectionPermissions)
-            Permisos = permissions
         End Sub
     End Class
 
     Public Class Row
-        Public Property Index As Integer
         Public Property Height As Double = 15
     End Class
 
@@ -190,7 +154,6 @@ Namespace DevExpress.Spreadsheet
 
     Public Interface Formatting
         Property NumberFormat As String
-        ReadOnly Property Protection As Protection
     End Interface
 
     Public Class Protection
@@ -225,7 +188,7 @@ Namespace DevExpress.Spreadsheet
         Public Property Value As CellValue = CellValue.Empty
         Public Property FillColor As System.Drawing.Color
         Public Property NumberFormat As String = "" Implements Formatting.NumberFormat
-        Public ReadOnly Property Protection As New Protection Implements Formatting.Protection
+        Public ReadOnly Property Protection As New Protection
         Public Property ColumnWidth As Double = 48
         Public Property RowHeight As Double = 15
 
@@ -258,7 +221,7 @@ Namespace DevExpress.Spreadsheet
         End Sub
     End Class
 
-    ''' <summary>The value of a cell; text, number, date or boolean.</summary>
+    ''' <summary>The value of a cell; text or number.</summary>
     Public Class CellValue
         Public Shared ReadOnly Empty As New CellValue(Nothing)
 
@@ -284,48 +247,25 @@ Namespace DevExpress.Spreadsheet
             Return FromObject(CDbl(valor))
         End Operator
 
-        Public Shared Widening Operator CType(valor As Double) As CellValue
-            Return FromObject(valor)
-        End Operator
-
-        Public Shared Widening Operator CType(valor As Decimal) As CellValue
-            Return FromObject(CDbl(valor))
-        End Operator
-
-        Public Shared Widening Operator CType(valor As DateTime) As CellValue
-            Return FromObject(valor)
-        End Operator
-
-        Public Shared Widening Operator CType(valor As Boolean) As CellValue
-            Return FromObject(valor)
-        End Operator
     End Class
 
     Public Class SpreadsheetImageSource
-        Private Sub New(contenido As Byte())
-            Me.Contenido = contenido
+        Private Sub New()
         End Sub
 
-        Friend ReadOnly Property Contenido As Byte()
-
         Public Shared Function FromStream(stream As Stream) As SpreadsheetImageSource
-            Using ms As New MemoryStream
-                stream.CopyTo(ms)
-                Return New SpreadsheetImageSource(ms.ToArray())
-            End Using
+            Return New SpreadsheetImageSource
         End Function
     End Class
 
     Public Class Picture
-        Friend Property Image As SpreadsheetImageSource
-        Friend Property Range As CellRange
     End Class
 
     Public Class PictureCollection
         Inherits List(Of Picture)
 
         Public Function AddPicture(source As SpreadsheetImageSource, targetRange As CellRange, lockAspectRatio As Boolean) As Picture
-            Dim p As New Picture With {.Image = source, .Range = targetRange}
+            Dim p As New Picture
             Add(p)
             Return p
         End Function

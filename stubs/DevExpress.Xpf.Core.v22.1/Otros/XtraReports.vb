@@ -8,10 +8,8 @@ Namespace DevExpress.XtraReports.Parameters
 
     Public Class Parameter
         Public Property Name As String
-        Public Property Description As String
         Public Property Value As Object
         Public Property Visible As Boolean = True
-        Public Property Type As Type = GetType(String)
     End Class
 
     Public Class ParameterCollection
@@ -24,7 +22,6 @@ Namespace DevExpress.XtraReports.UI
 
     ''' <summary>A report: its saved layout (REPX), parameters and data source.</summary>
     Public Class XtraReport
-        Implements IDisposable
 
         Private _disposicion As Byte() = {}
 
@@ -65,12 +62,6 @@ Namespace DevExpress.XtraReports.UI
 
         Public Sub ExportToPdf(stream As Stream)
         End Sub
-
-        Public Sub ExportToPdf(path As String)
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace
@@ -78,11 +69,9 @@ End Namespace
 Namespace DevExpress.XtraReports.UserDesigner
 
     Public Enum ReportCommand
-        None
         SaveFile
         SaveFileAs
         SaveAll
-        Closing
     End Enum
 
     ''' <summary>Handles designer commands (for example saving the report).</summary>
@@ -93,12 +82,6 @@ Namespace DevExpress.XtraReports.UserDesigner
 
     Public Class DesignerLoadedEventArgs
         Inherits EventArgs
-
-        Public Sub New(designerHost As Object)
-            Me.DesignerHost = designerHost
-        End Sub
-
-        Public ReadOnly Property DesignerHost As Object
     End Class
 
     Public Delegate Sub DesignerLoadedEventHandler(sender As Object, e As DesignerLoadedEventArgs)
@@ -108,34 +91,26 @@ Namespace DevExpress.XtraReports.UserDesigner
         Public Property Report As DevExpress.XtraReports.UI.XtraReport
     End Class
 
-    ''' <summary>Opens reports in design panels and keeps the command handlers registered on it.</summary>
+    ''' <summary>Opens reports in design panels.</summary>
     Public Class XRDesignMdiController
-        Private ReadOnly _manejadores As New List(Of ICommandHandler)
-
         Public Event DesignPanelLoaded As DesignerLoadedEventHandler
 
         ''' <summary>Puts the report in a new design panel, which raises DesignPanelLoaded.</summary>
         Public Sub OpenReport(report As DevExpress.XtraReports.UI.XtraReport)
-            RaiseEvent DesignPanelLoaded(New XRDesignPanel With {.Report = report}, New DesignerLoadedEventArgs(Nothing))
+            RaiseEvent DesignPanelLoaded(New XRDesignPanel With {.Report = report}, New DesignerLoadedEventArgs)
         End Sub
 
         Public Sub AddCommandHandler(handler As ICommandHandler)
-            _manejadores.Add(handler)
         End Sub
     End Class
 
     ''' <summary>The report designer window (WinForms form); nothing is shown.</summary>
     Public Class XRDesignForm
-        Implements IDisposable
-
         Public ReadOnly Property DesignMdiController As New XRDesignMdiController
 
         Public Function ShowDialog() As System.Windows.Forms.DialogResult
             Return System.Windows.Forms.DialogResult.None
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace
