@@ -150,16 +150,20 @@ Namespace DevExpress.Xpf.Scheduler
     End Class
 
     ''' <summary>Which member of a data-source row holds each appointment property.</summary>
-    Public Class AppointmentMappingInfo
+    Public Class AppointmentMapping
         Inherits DependencyObject
 
         Public Property AppointmentId As String
         Public Property Start As String
         Public Property [End] As String
         Public Property Subject As String
+        Public Property Description As String
+        Public Property Location As String
+        Public Property Label As String
+        Public Property Status As String
     End Class
 
-    Public Class CustomFieldMapping
+    Public Class SchedulerCustomFieldMapping
         Inherits DependencyObject
 
         Public Property Name As String
@@ -170,8 +174,8 @@ Namespace DevExpress.Xpf.Scheduler
         Inherits DependencyObject
 
         Public Property DataSource As Object
-        Public Property Mappings As New AppointmentMappingInfo
-        Public ReadOnly Property CustomFieldMappings As New ObservableCollection(Of CustomFieldMapping)
+        Public Property Mappings As New AppointmentMapping
+        Public ReadOnly Property CustomFieldMappings As New ObservableCollection(Of SchedulerCustomFieldMapping)
         Public ReadOnly Property Labels As New AppointmentLabelCollection
         Public ReadOnly Property Statuses As New AppointmentStatusCollection
 
