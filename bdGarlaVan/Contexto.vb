@@ -26,14 +26,17 @@ Partial Public Class m3academiaEntities
     End Sub
 
     ''' <summary>Modelo compilado (uno por proceso): una entidad por clase con atributo Table, tabla y
-    ''' conjunto con el nombre de la clase (salvo permiso, cuyo conjunto es permisos).</summary>
+    ''' conjunto con el nombre de la clase (salvo permiso, cuyo conjunto es permisos). Las relaciones
+    ''' obligatorias (clave ajena no anulable) borran en cascada: al borrar un registro se borran con
+    ''' él los hijos cargados (las líneas de una factura).</summary>
     Friend Shared Function Modelo(conexion As DbConnection) As DbCompiledModel
         SyncLock _Bloqueo
             If _Modelo Is Nothing Then
                 Dim mb As New DbModelBuilder()
                 mb.Conventions.Remove(Of PluralizingTableNameConvention)()
                 mb.Conventions.Remove(Of PluralizingEntitySetNameConvention)()
-                mb.Conventions.Remove(Of OneToManyCascadeDeleteConvention)()
+                ' La base común de las entidades (avisos de cambio) no es una entidad ni una tabla.
+                mb.Ignore(Of Entidad)()
                 Dim entidad = GetType(DbModelBuilder).GetMethod("Entity")
                 For Each t In TiposEntidad()
                     entidad.MakeGenericMethod(t).Invoke(mb, Nothing)

@@ -78,6 +78,31 @@ Partial Public Class alumnos
     End Sub
 End Class
 
+Partial Public Class alumnosclases
+    ''' <summary>Clase del alumno en el curso académico anterior al de esta clase (cada año del
+    ''' curso menos uno, como ucClase titula las columnas: "2023-2024" da "2022-2023"); la
+    ''' inscripción sin baja más reciente, o la más reciente si todas la tienen.</summary>
+    <NotMapped> Public ReadOnly Property ClaseAnterior As clases
+        Get
+            If clases Is Nothing OrElse clases.cursos Is Nothing OrElse alumnos Is Nothing Then Return Nothing
+            Dim partes = If(clases.cursos.CursoAcademico, "").Split("-"c)
+            Dim a1, a2 As Integer
+            If partes.Length < 2 OrElse Not Integer.TryParse(partes(0), a1) OrElse Not Integer.TryParse(partes(1), a2) Then Return Nothing
+            Dim anterior = (a1 - 1).ToString & "-" & (a2 - 1).ToString
+            Dim ac = alumnos.alumnosclases.Where(Function(x) Not x.ComoRefuerzo AndAlso x.clases IsNot Nothing AndAlso x.clases.cursos IsNot Nothing AndAlso x.clases.cursos.CursoAcademico = anterior).OrderBy(Function(x) x.FechaBaja.HasValue).ThenByDescending(Function(x) x.FechaInscripcion).FirstOrDefault
+            Return If(ac Is Nothing, Nothing, ac.clases)
+        End Get
+    End Property
+
+    ''' <summary>Libro de texto de ClaseAnterior.</summary>
+    <NotMapped> Public ReadOnly Property LibroAnterior As libros
+        Get
+            Dim c = ClaseAnterior
+            Return If(c Is Nothing, Nothing, c.libros)
+        End Get
+    End Property
+End Class
+
 Partial Public Class alumnosrefuerzos
     ''' <summary>Marca en memoria de las filas que se van a quitar (ucGrupoRefuerzo).</summary>
     <NotMapped> Public Property AEliminar As Boolean

@@ -938,6 +938,10 @@ CREATE TABLE `matriculas` (
   `PrecioTrinity` DECIMAL(12,2) NULL,
   `idNotaWritingAndReading` INT NULL,
   `idNotaListeningAndSpeaking` INT NULL,
+  `idNotaListening` INT NULL,
+  `idNotaSpeaking` INT NULL,
+  `idNotaWriting` INT NULL,
+  `idNotaReading` INT NULL,
   `idLibroEscolar` INT NULL,
   `idFacturaMatricula` INT NULL,
   `idFacturaTasasTrinity` INT NULL,
@@ -1144,6 +1148,7 @@ CREATE TABLE `profesores` (
   `Nombre` VARCHAR(255) NULL,
   `Apellidos` VARCHAR(255) NULL,
   `DocumentoIdentidad` VARCHAR(255) NULL,
+  `CodigoPostal` VARCHAR(255) NULL,
   `CodigoMunicipio` VARCHAR(255) NULL,
   `email1` VARCHAR(255) NULL,
   `email2` VARCHAR(255) NULL,
@@ -1317,7 +1322,8 @@ LEFT JOIN alumnosclases cp ON cp.idalumnoclase =
       ORDER BY x.FechaInscripcion DESC, x.idalumnoclase DESC LIMIT 1)
 LEFT JOIN clases c2 ON c2.idClase = cp.idClase;
 
--- Grupos de enumeraciones y las enumeraciones que el programa busca por código.
+-- Grupos de enumeraciones, las enumeraciones que el programa busca por código y las notas que
+-- ofrecen sus combos (CALIFICACIONES; RESTRI, resultados Trinity): no hay pantalla de enumeraciones.
 INSERT INTO `gruposenumeraciones` (`idGrupo`, `Grupo`, `Descripcion`) VALUES
 (1, 'CABACR', 'CABACR'),
 (2, 'CALIFICACIONES', 'CALIFICACIONES'),
@@ -1400,6 +1406,10 @@ INSERT INTO `enumeraciones` (`idEnumeracion`, `idGrupo`, `Codigo`, `Descripcion`
 (119, 11, 'GRUPLA.AV-CALIFICACIONES', 'INFORMES CALIFICACIONES', NULL, NULL, NULL),
 (120, 11, 'GRUPLA.AV-CALIFICACIONESPER', 'INFORMES CALIFICACIONESPER', NULL, NULL, NULL),
 (121, 11, 'GRUPLA.AV-ALBARANES', 'INFORMES ALBARANES', NULL, NULL, NULL),
+(125, 13, 'RESTRI.DISTINCTION', 'DISTINCTION', NULL, NULL, NULL),
+(126, 13, 'RESTRI.MERIT', 'MERIT', NULL, NULL, NULL),
+(127, 13, 'RESTRI.PASS', 'PASS', NULL, NULL, NULL),
+(128, 13, 'RESTRI.FAIL', 'FAIL', NULL, NULL, NULL),
 (130, 14, 'SEXO.HOMBRE', 'HOMBRE', NULL, NULL, NULL),
 (131, 14, 'SEXO.MUJER', 'MUJER', NULL, NULL, NULL),
 (140, 15, 'TIPCAJ.METALICO', 'METÁLICO', NULL, NULL, 1),
@@ -1553,6 +1563,6 @@ INSERT INTO `plantillas` (`Codigo`, `Descripcion`, `idGrupo`, `Oculta`, `TipoLis
 ('CALIFSG', 'CALIFICACIONES RUBRIC SS', 105, 0, 0),
 ('CALIFPER', 'EVALUACIÓN PERSONALIZADA', 120, 0, 0),
 ('FAM', 'FAMILIAS', 104, 0, 0),
-('PRCLRE', 'PREPARACIÓN / CLASE DE REFUERZO', 104, 0, 0),
+('PRCLRE', 'PREPARACIÓN / CLASE DE REFUERZO', 109, 0, 0),
 ('PROF.ME', 'MATERIAL ENTREGADO AL PROFESOR', 112, 0, 0),
 ('PROF.RM', 'RECOGIDA DE MATERIAL DEL PROFESOR', 112, 0, 0);

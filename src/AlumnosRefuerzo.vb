@@ -11,4 +11,18 @@ Public Class AlumnosRefuerzo
     Public Property HoraInicio As TimeSpan?
     Public Property HoraFin As TimeSpan?
     Public Property FueraDeHorario As Boolean
+    ''' <summary>
+    ''' The student's latest ordinary class other than Clase, taken as dxwAgregarAlumnos takes its
+    ''' ClaseAnterior; MatriculaAnterior is its enrolment. Both are Nothing when there is none.
+    ''' </summary>
+    Public ReadOnly Property ClaseAnterior As bdGarlaVan.alumnosclases
+        Get
+            Return Alumno.alumnosclases.Where(Function(ac) ac.ComoRefuerzo = False AndAlso ac.idClase <> Clase.idClase).OrderByDescending(Function(ac) ac.FechaInscripcion).FirstOrDefault
+        End Get
+    End Property
+    Public ReadOnly Property MatriculaAnterior As bdGarlaVan.matriculas
+        Get
+            Return If(ClaseAnterior Is Nothing, Nothing, ClaseAnterior.matriculas)
+        End Get
+    End Property
 End Class

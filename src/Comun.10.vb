@@ -50,8 +50,8 @@ Partial Public Class Comun
 
             For Each m As bdGarlaVan.matriculas In matriculasActuales
                 With m.alumnos
-                    If .matriculas.Any(Function(x) x.Cursos.idCentroAcademico = claseActual.idCentroAcademico) Then
-                        Dim matri As bdGarlaVan.matriculas = .matriculas.First(Function(x) x.Cursos.idCentroAcademico = claseActual.idCentroAcademico)
+                    If .matriculas.Any(Function(x) x.Cursos.idCentroAcademico = claseActual.idCentroAcademico AndAlso x.Cursos.CursoAcademico = CursoAcademicoActual) Then
+                        Dim matri As bdGarlaVan.matriculas = .matriculas.First(Function(x) x.Cursos.idCentroAcademico = claseActual.idCentroAcademico AndAlso x.Cursos.CursoAcademico = CursoAcademicoActual)
                         ' Students are copied only if they belong to the class's centre and are
                         ' not already in the new class, so repeated runs never enrol anyone twice.
                         If (.idCentroAcademico = claseActual.idCentroAcademico) And (Not .alumnosclases.Any(Function(x) x.clases.idClase = claseNueva.idClase)) Then

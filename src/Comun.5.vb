@@ -129,7 +129,7 @@ Partial Public Class Comun
             lstRecibo.Add(rcb)
 
             ' For example, centre 3 gives "RECIBO.3".
-            Dim TipoPlantilla As String = "RECIBO." & rcb.facturas.idCentroAcademico.Value.ToString
+            Dim TipoPlantilla As String = "RECIBO." & rcb.facturas.idCentroAcademico.ToString
             ' The centre template is used only when it exists and the invoice's own course
             ' description contains "TREE" in any letter case.
             If rcb.facturas.idCentroAcademico.HasValue AndAlso bd.plantillas.Any(Function(x) x.Codigo = TipoPlantilla) AndAlso rcb.facturas.matriculas IsNot Nothing AndAlso rcb.facturas.matriculas.cursos IsNot Nothing AndAlso rcb.facturas.matriculas.cursos.Descripcion.ToUpper.Contains("TREE") Then

@@ -266,7 +266,7 @@ Partial Public Class Comun
     End Function
 
     Public Shared Function ObtieneUltimaFechaFactura(bd As m3academiaEntities, idSerie As Integer) As DateTime
-        Dim ultimaFactura = From f In bd.facturas Where f.idSerieFactura = idSerie And CBool(f.NumeroFactura) Order By f.FechaFactura Descending
+        Dim ultimaFactura = From f In bd.facturas Where f.idSerieFactura = idSerie And f.NumeroFactura IsNot Nothing Order By f.FechaFactura Descending
         ' With no invoices in the series, the current time from AhoraMysql is returned.
         If ultimaFactura.Count > 0 Then
             Return ultimaFactura.First.FechaFactura

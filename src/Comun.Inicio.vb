@@ -1,6 +1,5 @@
 ''' <summary>
-''' Session state that the start (dxwInicio) fills after the login, and the shared members that
-''' the files call but no first-commit piece of Comun holds.
+''' Session state that the start (dxwInicio) fills after the login, and the row type w.
 ''' </summary>
 Partial Public Class Comun
     ''' <summary>

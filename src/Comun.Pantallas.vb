@@ -9,9 +9,9 @@ Partial Public Class Comun
     ''' <summary>
     ''' Opens a record screen in a new tab of GrupoDocumentos, on the record whose key is Id (Nothing:
     ''' a new record). When the same screen is already open on that record, its tab is brought to the
-    ''' front instead. dcfg, dcn and dsc default to the session's. Padre and Modo are accepted and
-    ''' unused (callers always pass Nothing and 0). A user without the screen's Consultar permission
-    ''' gets a message and no tab; any other failure while loading removes the tab and is thrown.
+    ''' front instead. dcfg, dcn and dsc default to the session's. A user without the screen's
+    ''' Consultar permission gets a message and no tab; any other failure while loading removes the
+    ''' tab and is thrown.
     ''' </summary>
     Public Shared Sub AbrirUcCL(uc As IApCabLin, GrupoDocumentos As DocumentGroup, Optional Padre As Object = Nothing,
                                 Optional dcfg As tsl5.Datos.DatosConfiguracionCliente = Nothing,
@@ -28,8 +28,7 @@ Partial Public Class Comun
     End Sub
 
     ''' <summary>
-    ''' Opens a list screen in a new tab of GrupoDocumentos, with the same rules as AbrirUcCL. The
-    ''' last three arguments are accepted and unused (their meaning is not visible from the callers).
+    ''' Opens a list screen in a new tab of GrupoDocumentos, with the same rules as AbrirUcCL.
     ''' </summary>
     Public Shared Sub AbrirUcL(uc As IApLineas, GrupoDocumentos As DocumentGroup,
                                dcfg As tsl5.Datos.DatosConfiguracionCliente, dcn As tsl5.Datos.DatosConexionCliente,
@@ -41,12 +40,12 @@ Partial Public Class Comun
 
     ''' <summary>Records an error that a record screen caught but could not handle.</summary>
     Public Shared Sub ErrorNoControladoApCL(apCL As ApCabLin, ex As Exception)
-        GeneraRegistroCorreoExcepcion(Nothing, ex, If(apCL?.Pantalla Is Nothing, "ApCabLin", apCL.Pantalla.GetType.Name))
+        GeneraRegistroCorreoExcepcion(Nothing, ex, apCL.Pantalla.GetType.Name)
     End Sub
 
     ''' <summary>Records an error that a list screen caught but could not handle.</summary>
     Public Shared Sub ErrorNoControladoApL(ApLineas As ApLineas, ex As Exception)
-        GeneraRegistroCorreoExcepcion(Nothing, ex, If(ApLineas?.Pantalla Is Nothing, "ApLineas", ApLineas.Pantalla.GetType.Name))
+        GeneraRegistroCorreoExcepcion(Nothing, ex, ApLineas.Pantalla.GetType.Name)
     End Sub
 
     ''' <summary>

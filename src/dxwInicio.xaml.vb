@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports DevExpress.Xpf.Core
 
 ''' <summary>
 ''' Main window. Every screen opens as a tab of grupodoc. The database is chosen and the user logs
@@ -74,7 +75,7 @@ Public Class dxwInicio
         Try
             metodo.Invoke(Nothing, args.ToArray)
         Catch ex As TargetInvocationException
-            MessageBox.Show(ex.InnerException.Message, CStr(mi.Header))
+            DXMessageBox.Show(ex.InnerException.Message, CStr(mi.Header))
         End Try
     End Sub
 

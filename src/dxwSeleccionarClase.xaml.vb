@@ -66,17 +66,17 @@ Partial Public Class dxwSeleccionarClase
                 End If
 
 
-            ' Both the centre and the teacher must match, so an empty idCentros lists no classes.
+            ' A class of an allowed centre or one of the teacher's own is shown, as in Comun.9.
             Case Else ' es profesor (otro filtro)
 
                 If cbIncluirTodas.IsChecked Then
                     clases1 = From c In _bd.clases
-                              Where idCentros.Contains(c.idCentroAcademico) AndAlso c.idProfesor = idProfesor
+                              Where idCentros.Contains(c.idCentroAcademico) OrElse c.idProfesor = idProfesor
                               Order By c.Descripcion
                               Select c
                 Else
                     clases1 = From c In _bd.clases
-                              Where idCentros.Contains(c.idCentroAcademico) AndAlso c.idProfesor = idProfesor AndAlso Not c.FechaBaja.HasValue AndAlso c.cursos.FechaFin >= adx
+                              Where (idCentros.Contains(c.idCentroAcademico) OrElse c.idProfesor = idProfesor) AndAlso Not c.FechaBaja.HasValue AndAlso c.cursos.FechaFin >= adx
                               Order By c.Descripcion
                               Select c
                 End If

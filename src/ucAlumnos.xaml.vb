@@ -997,8 +997,8 @@ Public Class ucAlumnos
                     m.HorarioNoDisponible = ve.HorarioNoDisponible
                 End If
 
-                bd.SaveChanges()
             Next
+            bd.SaveChanges()
 
         Catch ex As Exception
             Comun.ErrorNoControladoApL(ApLineas, ex)

@@ -74,10 +74,13 @@ Public Class ucCalificacionUnidad
                         End If
                         Dim alumnos = (From ac In bd.alumnosclases
                                       Where ac.idClase = agd.idClase And ac.FechaBaja Is Nothing).ToList
+                        ' The objectives are read by the new idUnidad: the unidades navigation is
+                        ' not set on a new record and still the old unit on a stored one.
+                        Dim objetivos = bd.objetivosunidades.Where(Function(x) x.idUnidad = agd.idUnidad).OrderBy(Function(x) x.Orden).ToList
                         For Each ac In alumnos
                             ' This makes one row per active student per objective, in objective
                             ' order. For example, 20 students and 5 objectives give 100 rows.
-                            For Each ou In agd.unidades.objetivosunidades.OrderBy(Function(x) x.Orden)
+                            For Each ou In objetivos
                                 Dim nl As New calificacionesobjetivosporalumno() With {.alumnos = ac.alumnos, .idObjetivo = ou.idObjetivoUnidad}
                                 agd.calificacionesobjetivosporalumno.Add(nl)
                             Next
@@ -136,9 +139,8 @@ Public Class ucCalificacionUnidad
     Private Sub btEnviarCorreos_Click(sender As Object, e As RoutedEventArgs)
         Dim agd As calificacionesporunidad = apCL.DataContext
 
-        ' The list has one entry per grade row, so each student appears once per objective. It is
-        ' not deduplicated here.
-        Dim alumnos = (From x In agd.calificacionesobjetivosporalumno Select alumno = x.alumnos).ToList
+        ' The grade rows hold one entry per student and objective; each student is mailed once.
+        Dim alumnos = (From x In agd.calificacionesobjetivosporalumno Select alumno = x.alumnos Distinct).ToList
         Comun.EnviaCorreos2(bd, tbAsuntoCorreo.Text.NothingAVacio, tbCuerpo.Text.NothingAVacio,
                             cbPlantilla.EditValue, RutaDocumentoAdjunto.Text.NothingAVacio,
                             alumnos, apCL.dsc.idUsuario, Nothing, "CALIFICACION_UNIDAD", agd.idCalificacion, True)
@@ -147,8 +149,8 @@ Public Class ucCalificacionUnidad
     Private Sub btEnviarMensaje_Click(sender As Object, e As RoutedEventArgs)
         Dim agd As calificacionesporunidad = apCL.DataContext
 
-        ' Same list as for emails: one entry per grade row, not deduplicated.
-        Dim alumnos = (From x In agd.calificacionesobjetivosporalumno Select alumno = x.alumnos).ToList
+        ' Same list as for emails: each student once.
+        Dim alumnos = (From x In agd.calificacionesobjetivosporalumno Select alumno = x.alumnos Distinct).ToList
         Comun.EnviaMensaje(bd, tbAsunto.Text.NothingAVacio,
                            alumnos, "CALIFICACION_UNIDAD", agd.idCalificacion, True)
     End Sub
@@ -182,7 +184,7 @@ Public Class ucCalificacionUnidad
             If ValorCampoIndice Is Nothing Then
                 ' For a new record the class comes from the constructor argument. First throws if
                 ' no class has that id.
-                agd = New calificacionesporunidad With {.clases = bd.clases.First(Function(x) x.idClase = _idClase)}
+                agd = New calificacionesporunidad With {.idClase = _idClase, .clases = bd.clases.First(Function(x) x.idClase = _idClase)}
             Else
                 idAgd = ValorCampoIndice
                 agd = bd.calificacionesporunidad.Where(Function(c) c.idCalificacion = idAgd).First
@@ -231,12 +233,4 @@ Public Class ucCalificacionUnidad
 
     End Sub
     Private _idClase As Integer?
-
-    ''' <summary>The default button of the attachment path picks the file to attach to the e-mails.</summary>
-    Private Sub RutaDocumentoAdjunto_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles RutaDocumentoAdjunto.DefaultButtonClick
-        Dim dialog As New Microsoft.Win32.OpenFileDialog()
-        dialog.CheckPathExists = True
-        dialog.Filter = "Todos los archivos|*.*"
-        If dialog.ShowDialog().GetValueOrDefault() Then RutaDocumentoAdjunto.EditValue = dialog.FileName
-    End Sub
 End Class

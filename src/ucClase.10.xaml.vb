@@ -210,31 +210,31 @@ Partial Public Class ucClase
         Dim cl As clases = apCL.DataContext
         If AgregarNuevoProfesorClase Then
             Dim fh = Comun.AhoraMysql(bd).Date
-            ' Later of today and the course start. Example: today 10 Sep and course start 1 Oct
-            ' give 1 Oct; today 15 Oct gives 15 Oct.
-            Dim FechaInicioCurso As Date = If(fh > cl.cursos.FechaInicio, fh, cl.cursos.FechaInicio)
+            ' Later of today and the course start (today for a class without course). Example:
+            ' today 10 Sep and course start 1 Oct give 1 Oct; today 15 Oct gives 15 Oct.
+            Dim FechaInicioCurso As Date = If(cl.cursos Is Nothing OrElse fh > cl.cursos.FechaInicio, fh, cl.cursos.FechaInicio)
+            ' A class without teacher opens no period; taking the teacher away closes the open ones.
             If Not cl.profesoresclases.Any Then
-                Dim profesorClase = New profesoresclases With {.idProfesor = cl.idProfesor, .idClase = cl.idClase, .FechaInicio = If(fh > cl.cursos.FechaInicio, fh, cl.cursos.FechaInicio)}
-                bd.profesoresclases.AddObject(profesorClase)
+                If cl.idProfesor.HasValue Then bd.profesoresclases.AddObject(New profesoresclases With {.idProfesor = cl.idProfesor, .idClase = cl.idClase, .FechaInicio = FechaInicioCurso})
             Else
                 ' The course has not started yet, so no period has been taught: the first period
-                ' only gets the new teacher, with no closing or opening of periods.
+                ' only gets the new teacher (or goes, without teacher), with no closing or opening
+                ' of periods.
                 If FechaInicioCurso > fh Then
 
-                    cl.profesoresclases.First.idProfesor = cl.idProfesor
+                    If cl.idProfesor.HasValue Then cl.profesoresclases.First.idProfesor = cl.idProfesor Else bd.profesoresclases.DeleteObject(cl.profesoresclases.First)
                 Else
                     ' A period already closed today is given the new teacher instead of closing
                     ' another one, so several changes on one day leave one period ending today.
-                    If cl.profesoresclases.Any(Function(x) x.FechaFin = fh) Then
-                        cl.profesoresclases.First(Function(x) x.FechaFin = fh).idProfesor = cl.idProfesor
+                    If cl.idProfesor.HasValue AndAlso cl.profesoresclases.Any(Function(x) Nullable.Equals(x.FechaFin, fh)) Then
+                        cl.profesoresclases.First(Function(x) Nullable.Equals(x.FechaFin, fh)).idProfesor = cl.idProfesor
                     Else
                         ' Every open period ends today and the new one starts today, so only one
                         ' period stays open.
                         For Each pro In cl.profesoresclases.Where(Function(x) Not x.FechaFin.HasValue)
                             pro.FechaFin = fh
                         Next
-                        Dim profesorClase = New profesoresclases With {.idProfesor = cl.idProfesor, .idClase = cl.idClase, .FechaInicio = fh}
-                        bd.profesoresclases.AddObject(profesorClase)
+                        If cl.idProfesor.HasValue Then bd.profesoresclases.AddObject(New profesoresclases With {.idProfesor = cl.idProfesor, .idClase = cl.idClase, .FechaInicio = fh})
                     End If
 
                 End If

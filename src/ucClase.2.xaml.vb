@@ -107,7 +107,7 @@ Partial Public Class ucClase
                 ' The original value comes from the context's change tracking. DBNull is mapped to
                 ' Nothing so it fits Integer?.
                 Dim idProfesorOriginal As Integer? = CType(If(bd.ObjectStateManager.GetObjectStateEntry(clase).OriginalValues("idProfesor") Is DBNull.Value, Nothing, bd.ObjectStateManager.GetObjectStateEntry(clase).OriginalValues("idProfesor")), Integer?)
-                If clase.idProfesor <> idProfesorOriginal Then AgregarNuevoProfesorClase = True
+                If Not Nullable.Equals(clase.idProfesor, idProfesorOriginal) Then AgregarNuevoProfesorClase = True
 
                 ' Closing a class also closes its active enrolments with the same date. Enrolments
                 ' that already have a FechaBaja keep their own date. This happens only when

@@ -35,7 +35,7 @@ Partial Public Class ucClase
                 Case "idprofesor"
                     ' An empty combo selection clears the teacher id instead of keeping the last
                     ' value.
-                    If cbProfesores.EditValue = "" Then
+                    If CStr(cbProfesores.EditValue) = "" Then
                         c.idProfesor = Nothing
                     End If
                 Case "idcurso"

@@ -93,9 +93,10 @@ Partial Public Class ucClase
             accsC.Add(New Accion With {.idAccion = 6, .Descripcion = "GENERAR CORREO DE CLASE ONLINE DE HOY PARA EL PROFESOR"})
             apCL.ContenedorCL.beAcciones.EditValue = accsC.First.idAccion
 
-            Dim tipsP = {"GRUPLA.AV-CLASES", "GRUPLA.ALUMNOS"}
+            Dim tipsP = {"GRUPLA.AV-CLASES", "GRUPLA.CLASES", "GRUPLA.ALUMNOS"}
             Dim plants = Comun.ObtienePlantillas(bd, tipsP, False)
             apCL.ContenedorCL.cbPlantillaAImprimir.ItemsSource = plants
+            cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
             ' With no templates the template editor keeps its previous value.
             If plants.Count > 0 Then
                 apCL.ContenedorCL.bePlantilla.EditValue = plants.First.idPlantilla

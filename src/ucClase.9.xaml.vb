@@ -88,6 +88,18 @@ Partial Public Class ucClase
                 gcPreevaluaciones.ItemsSource = cab.preevaluaciones.OrderByDescending(Function(x) x.Fecha).ToList
                 gcEvaluacionesPersonalizadas.ItemsSource = cab.evaluacionespersonalizadas.OrderByDescending(Function(x) x.Fecha).ToList
 
+                ' La agenda, como en ucClaseProfesor: un día por cada día del curso con clase que no la tenga ya.
+                If cab.cursos IsNot Nothing AndAlso cab.cursos.FechaInicio.HasValue AndAlso cab.cursos.FechaFin.HasValue Then
+                    Dim horas = {cab.HoraInicioLunes, cab.HoraInicioMartes, cab.HoraInicioMiercoles, cab.HoraInicioJueves, cab.HoraInicioViernes}
+                    Dim fa As Date = cab.cursos.FechaInicio.Value
+                    While fa <= cab.cursos.FechaFin.Value
+                        Dim dia = fa
+                        If fa.DayOfWeek >= DayOfWeek.Monday AndAlso fa.DayOfWeek <= DayOfWeek.Friday AndAlso horas(fa.DayOfWeek - 1).HasValue AndAlso Not cab.agenda.Any(Function(x) x.Fecha = dia) Then cab.agenda.Add(New agenda With {.Fecha = fa, .DiaNoLectivo = False})
+                        fa = fa.AddDays(1)
+                    End While
+                End If
+                gcAgenda.ItemsSource = cab.agenda.OrderBy(Function(x) x.Fecha).ToList
+
                 ' Recalculamos las facturas pendientes
                 Dim facturas = (From al In cab.alumnosclases Where al.FechaBaja Is Nothing).Select(Function(x) x.alumnos).ToList.SelectMany(Function(x) x.facturas).Where(Function(x) x.FechaPago Is Nothing).ToList
                 gcfacturas.ItemsSource = facturas

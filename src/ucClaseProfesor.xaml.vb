@@ -265,11 +265,9 @@ Partial Public Class ucClaseProfesor
                 FechaFinalMuestra = Cla.cursos.FechaFin
             End If
 
-            ' Only templates coded FAM are offered. The first one is preselected when there is
-            ' any.
-            Dim lp = (From X In bd.plantillas
-                      Where X.Codigo = "FAM"
-                      Select New Plantilla With {.idPlantilla = X.idPlantilla, .Descripcion = X.Descripcion}).ToList
+            ' The templates of the groups that ImprimirPlantilla prints are offered. The first one
+            ' is preselected when there is any.
+            Dim lp = Comun.ObtienePlantillas(bd, {"GRUPLA.AV-CLASES", "GRUPLA.CLASES", "GRUPLA.ALUMNOS"}, False)
             apCL.ContenedorCL.cbPlantillaAImprimir.ItemsSource = lp
             If lp.Count > 0 Then
                 apCL.ContenedorCL.bePlantilla.EditValue = lp.First.idPlantilla
@@ -507,6 +505,7 @@ Partial Public Class ucClaseProfesor
     End Sub
 
     Private Sub cbIncluirTodas_Cambiado(sender As Object, e As Windows.RoutedEventArgs)
+        If apCL Is Nothing Then Exit Sub ' IsChecked="True" of the XAML raises Checked inside InitializeComponent
         Dim cla As clases = apCL.DataContext
         gcAgenda.ItemsSource = ObtieneAgenda(cla)
     End Sub

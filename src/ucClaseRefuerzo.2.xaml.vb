@@ -150,6 +150,9 @@ Partial Public Class ucClaseRefuerzo
         Dim lAcc As New Generic.List(Of Accion)
 
         cbNota.ItemsSource = bd.enumeraciones.Where(Function(en) en.gruposenumeraciones.Grupo = "CALIFICACIONES").ToList
+        cbCausaBajaRefuerzo.ItemsSource = (From X In bd.enumeraciones Where X.gruposenumeraciones.Grupo = "CABACR").OrderBy(Function(X) X.Descripcion).ToList
+        ' Plantillas que el envío de correos (EnviaCorreos2) adjunta por alumno.
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
 
         ' Retired groups are hidden, except the one this class already uses, so an existing record
         ' still shows its value. ToList runs the query first, so sorting with NothingAVacio

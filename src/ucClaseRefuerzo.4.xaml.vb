@@ -24,7 +24,7 @@ Partial Public Class ucClaseRefuerzo
             If propts Is Nothing Then Exit Sub
 
             Select Case apCL.Estado
-                Case tsWPF.EstadosCablin.Consulta
+                Case tsWPF.EstadosCablin.Inicial
 
                 Case tsWPF.EstadosCablin.Edición, tsWPF.EstadosCablin.Insertando
                     Select Case propts.NombreCampo.ToLower

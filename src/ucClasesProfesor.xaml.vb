@@ -40,9 +40,9 @@ Public Class ucClasesProfesor : Implements IApLineas
                     .Include("aulas").Include("centrosacademicos").Include("cursos").ToList
             DataContext = cls
             gc.ItemsSource = cls
-            Dim plla = (From X In bd.plantillas Where X.Codigo = "FAM" Select New Plantilla With {.idPlantilla = X.idPlantilla, .Descripcion = X.Descripcion}).ToList
+            Dim plla = Comun.ObtienePlantillas(bd, {"GRUPLA.AV-CLASES", "GRUPLA.CLASES"}, False)
             ApLineas.ContenedorL.cbPlantillaAImprimir.ItemsSource = plla
-            ' The first FAM template is preselected; with none, the value is left as it was.
+            ' The first template is preselected; with none, the value is left as it was.
             If plla.Count > 0 Then ApLineas.ContenedorL.bePlantilla.EditValue = (From x As Plantilla In plla Select x).First.idPlantilla
         Catch ex As Exception
             MsgBox(ex.Message)

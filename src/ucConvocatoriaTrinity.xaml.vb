@@ -379,6 +379,8 @@ Partial Public Class ucConvocatoriaTrinity
 
 
         cbTipo.ItemsSource = tsl5.DescripcionValor.EnumADescripcionValor(GetType(TipoConvocatoriaEnum))
+        ' Plantillas que el envío de correos (EnviaCorreos2) adjunta por alumno.
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
 
         Dim listAcciones As New List(Of tsWPF.Accion)
         listAcciones.Add(New tsWPF.Accion With {.idAccion = 1, .Descripcion = "GENERAR EXCEL OFICIAL (TODOS)"})

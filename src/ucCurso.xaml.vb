@@ -123,6 +123,8 @@ Public Class ucCurso
 
     Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
         cbFormaCobro.ItemsSource = (From e In bd.enumeraciones Where e.gruposenumeraciones.Grupo = "FORCOB" Select e).ToList
+        cbCentroAcademico.ItemsSource = bd.centrosacademicos.ToList
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
     End Sub
     Public Function ObtieneDataContext(ValorCampoIndice As Object, Optional BackGround As Boolean = False) As Object Implements IApCabLin.ObtieneDataContext
         Dim cur As cursos

@@ -448,12 +448,4 @@ Partial Public Class ucEvaluacionPersonalizada
 #End Region
 
 
-
-    ''' <summary>The default button of the attachment path picks the file to attach to the e-mails.</summary>
-    Private Sub RutaDocumentoAdjunto_DefaultButtonClick(sender As Object, e As RoutedEventArgs) Handles RutaDocumentoAdjunto.DefaultButtonClick
-        Dim dialog As New Microsoft.Win32.OpenFileDialog()
-        dialog.CheckPathExists = True
-        dialog.Filter = "Todos los archivos|*.*"
-        If dialog.ShowDialog().GetValueOrDefault() Then RutaDocumentoAdjunto.EditValue = dialog.FileName
-    End Sub
 End Class

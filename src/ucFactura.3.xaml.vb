@@ -76,8 +76,8 @@ Partial Public Class ucFactura
         Dim f As facturas = DirectCast(apCL.DataContext, facturas)
 
         Select Case EstadoNuevo
-            Case EstadosCablin.Editando
-                ' Every switch into editing restamps FechaEmision with the server time.
+            Case EstadosCablin.Añadiendo
+                ' A new invoice is stamped with the server time as FechaEmision.
                 f.FechaEmision = AhoraMysql(bd)
                 cbSerieFactura.IsReadOnly = False
                 deFechaFactura.IsReadOnly = False

@@ -339,7 +339,7 @@ Public Class ucFacturas
                             Dim idSerieFactura As Integer?
                             ' A student's specific invoice series takes precedence over the cash
                             ' desk's series.
-                            If f.alumnos.idSerieFacturaEspecifica.HasValue Then
+                            If f.alumnos IsNot Nothing AndAlso f.alumnos.idSerieFacturaEspecifica.HasValue Then
                                 idSerieFactura = f.alumnos.idSerieFacturaEspecifica
                             Else
                                 idSerieFactura = caja.idSerieFactura

@@ -77,6 +77,7 @@ Public Class ucFaltasAsistenciaEF
         ' Set after the defaults because assigning them raises EditValueChanged. The guard skips
         ' those calls, so the next line loads only once.
         datacontextestablecido = True
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
         ObtieneFaltas(BackGround)
     End Sub
 
@@ -205,7 +206,7 @@ Public Class ucFaltasAsistenciaEF
         Return perm
     End Function
     Public Function ObtieneCampoIndice() As String Implements tsWPF.IApLineas.ObtieneCampoIndice
-        Return ""
+        Return "id"
     End Function
 
     ''' <summary>

@@ -234,6 +234,8 @@ Public Partial Class ucGrupoRefuerzo
         Me.cbLibros.ItemsSource = (From x In Me.bd.libros.ToList Where (x.enumeraciones.Codigo = "TIPLIB.ESCOLAR" Or x.enumeraciones.Codigo = "TIPLIB.TEXTO") And x.FechaBaja Is Nothing Or librosClases.Contains(x.idLibro)).ToList
         cbTipo.ItemsSource = (From X In Me.bd.enumeraciones Where X.gruposenumeraciones.Grupo = "TIPREF").OrderBy(Function(X) X.Descripcion).ToList
         cbCausaBajaRefuerzo.ItemsSource = (From X In Me.bd.enumeraciones Where X.gruposenumeraciones.Grupo = "CABACR").OrderBy(Function(X) X.Descripcion).ToList
+        ' Plantillas que el envío de correos (EnviaCorreos2) adjunta por alumno.
+        Me.cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
         Dim acciones = New List(Of Accion)
         acciones.Add(New Accion With {.idAccion = 1, .Descripcion = "AÑADIR ALUMNOS A ESTE GRUPO DE REFUERZO"})
         acciones.Add(New Accion With {.idAccion = 2, .Descripcion = "GENERAR EXCEL DEL GRUPO DE REFUERZO"})
@@ -531,7 +533,7 @@ Public Partial Class ucGrupoRefuerzo
                 Next
                 For Each ar In rm.alumnosgruporefuerzo.ToList
                     If Not cla.alumnosrefuerzos.Any(Function(x) x.idAlumno = ar.idAlumno) Then
-                        If ar.FechaBaja IsNot Nothing OrElse ar.alumnos.FechaBaja IsNot Nothing Then
+                        If ar.FechaBaja Is Nothing AndAlso ar.alumnos.FechaBaja Is Nothing Then
                             Dim nar = New alumnosrefuerzos
                             cla.alumnosrefuerzos.Add(nar)
                             nar.idAlumno = ar.idAlumno

@@ -183,9 +183,9 @@ Partial Public Class ucMatriculas
                     End Select
 
                 Case "cursoespecifico"
-                    ' Here sCurso is a course description, while the class lookups below compare
-                    ' it with CursoAcademico.
-                    sCurso = cData
+                    ' The class lookups below compare sCurso with CursoAcademico, so it holds the
+                    ' academic year of the chosen course.
+                    sCurso = bd.cursos.First(Function(x As cursos) x.Descripcion = cData).CursoAcademico.NothingAVacio
                     Select Case Comun.TipoFiltrado
                         Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                             alumnos = (From a In bd.alumnos
@@ -206,15 +206,15 @@ Partial Public Class ucMatriculas
                     Select Case Comun.TipoFiltrado
                         Case Enumeraciones.TipoFiltroProfesor.SIN_FILTRO
                             alumnos = (From a In bd.alumnos
-                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
+                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
                             alumnos = (From a In bd.alumnos
-                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
+                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Else
                             alumnos = (From a In bd.alumnos
-                                         Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
+                                         Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing)
                                          Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
 
                     End Select
@@ -270,7 +270,7 @@ Partial Public Class ucMatriculas
                                 ' throw here.
                                 .ClaseActual = If(query.Count > 0, query.First, Nothing)
                                 If cData <> "" Then
-                                    Dim query3 As IEnumerable(Of alumnosclases) = alumno.alumnosclases.Where(Function(uc) uc.clases.cursos.Descripcion = sCursoAnterior AndAlso Not uc.FechaBaja.HasValue).OrderByDescending(Function(x) x.FechaInscripcion)
+                                    Dim query3 As IEnumerable(Of alumnosclases) = alumno.alumnosclases.Where(Function(uc) uc.clases.cursos.CursoAcademico = sCursoAnterior AndAlso Not uc.FechaBaja.HasValue).OrderByDescending(Function(x) x.FechaInscripcion)
                                     If query3.Count > 0 Then
                                         If query3.Any(Function(x As alumnosclases) Not x.FechaBaja.HasValue) Then
                                             .ClaseAnterior = query3.First(Function(x As alumnosclases) Not x.FechaBaja.HasValue)

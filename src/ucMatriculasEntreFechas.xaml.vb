@@ -33,6 +33,11 @@ Partial Public Class ucMatriculasEntreFechas
         ' Each tab is hidden unless the user has the Otros permission for that kind of sending.
         If Not Comun.ObtienePermisos(bd, "ENVIOS.MENSAJES", ApLineas.dsc.idUsuario).Otros Then tcPestañas.HideTabItem(tiEnviosMensaje, True)
         If Not Comun.ObtienePermisos(bd, "ENVIOS.CORREOS", ApLineas.dsc.idUsuario).Otros Then tcPestañas.HideTabItem(tiEnviosCorreos, True)
+        ' Plantillas de los grupos que tratan ApLineas_ImprimirPlantilla y el envío de correos.
+        Dim plantillas = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"})
+        cbPlantilla.ItemsSource = plantillas
+        ApLineas.ContenedorL.cbPlantillaAImprimir.ItemsSource = plantillas
+        If plantillas.Count > 0 Then ApLineas.ContenedorL.bePlantilla.EditValue = plantillas.First.idPlantilla
     End Sub
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
@@ -58,7 +63,7 @@ Partial Public Class ucMatriculasEntreFechas
                     Dim uc As New ucAlumno
                     Dim Inicio As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
                     AbrirUcCL(uc, Inicio.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, a.idAlumno, True)
-                Case "alumnos.claseactual.clases.descripciondetallada"
+                Case "alumnos.claseactual.descripciondetallada"
                     Dim m = CType(CType(Celda, GridCellData).RowData.Row, matriculas)
                     Dim c = m.alumnos.ClaseActual
                     ' A student without a current class opens nothing.

@@ -137,6 +137,8 @@ Partial Public Class ucPreparacionExamen
         ' Establecemos la plantilla de impresión posible
         Dim pla = Comun.ObtienePlantillas(bd, {"GRUPLA.AV-PREPARACIONEXAMEN"}, False)
         apCL.ContenedorCL.cbPlantillaAImprimir.ItemsSource = pla
+        ' Plantillas que el envío de correos (EnviaCorreos2) adjunta por alumno.
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
         ' First() would throw on an empty list. With no template in the group, bePlantilla keeps
         ' whatever value it already had.
         If pla.Count > 0 Then apCL.ContenedorCL.bePlantilla.EditValue = pla.First().idPlantilla

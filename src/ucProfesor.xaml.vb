@@ -96,6 +96,7 @@ Partial Public Class ucProfesor
                 End If
                 p.idCuentaCorreo = bry.idCuentaCorreo
                 p.PermisoConexionesRemotas = bry.PermisoConexionesRemotas
+                p.TipoFiltrado = Me.cbTipoFiltro.EditValue
                 p.idGrupo = idGrupo
                 p.idGrupobd = idGrupoBD
             Else
@@ -120,6 +121,7 @@ Partial Public Class ucProfesor
                 If Me.pbeContraseña.EditValue IsNot Nothing Then p.SHA1Passwd = tsl5.crypt.SHA1("GarsaNor." & Me.pbeContraseña.EditValue.ToString)
                 p.idCuentaCorreo = bry.idCuentaCorreo
                 p.PermisoConexionesRemotas = bry.PermisoConexionesRemotas
+                p.TipoFiltrado = Me.cbTipoFiltro.EditValue
                 p.idGrupo = idGrupo
                 p.idGrupobd = idGrupoBD
             End If
@@ -216,6 +218,7 @@ Partial Public Class ucProfesor
     Private Sub Ap_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles apCL.Enlazar
         Select Case Celda.Column.FieldName.ToLower
             Case "descripcion"
+                If TypeOf Celda.RowData.Row IsNot clases Then Exit Select
                 Dim clase As clases = Celda.RowData.Row
                 Dim ucCL As New ucClase
                 Dim principal As dxwInicio = Window.GetWindow(Me)

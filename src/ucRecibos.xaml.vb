@@ -113,7 +113,7 @@ Partial Public Class ucRecibos
 			DatosCargados = True
 			' Runs the first query only after every filter holds its initial value.
 			Me.gc.ItemsSource = ObtieneRecibos()
-			DataContext = Me.gc.DataContext
+			DataContext = Me.gc.ItemsSource
 
 		Catch ex As Exception
 			MsgBox(ex.Message)

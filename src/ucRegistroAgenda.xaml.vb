@@ -64,6 +64,8 @@ Partial Public Class ucRegistroAgenda : Inherits System.Windows.Controls.UserCon
     Me.Controller = New CustomAppointmentFormController(control, apt)
     Appointment = apt
     FuncionDelegadoDespuesEditar = DelegadoDespuesEditar
+    ' The form's editors bind to Controller, so the form is their DataContext once Controller exists.
+    DataContext = Me
 
   End Sub
 
@@ -94,6 +96,8 @@ Partial Public Class ucRegistroAgenda : Inherits System.Windows.Controls.UserCon
     ' gives an End before Start. The display values then follow End.
     Controller.DisplayEnd = Controller.End
     Controller.DisplayEndDate = Controller.End
+    ' The rebuilt end is on the edited copy, so it is applied to the appointment too.
+    Me.Controller.ApplyChanges()
     Me.Controller.Control.Storage.EndUpdate()
 
     ' This callback is optional. It runs after EndUpdate and before the form closes.

@@ -116,6 +116,7 @@ Public Class ucTransporte
     Public Sub EstableceOrigenDatosAuxiliares(Optional BackGround As Boolean = False) Implements IApCabLin.EstableceOrigenDatosAuxiliares
         cbTipo.ItemsSource = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "TIPTRANS").ToList
         cbParada.ItemsSource = (From x In bd.enumeraciones Where x.gruposenumeraciones.Grupo = "PARADAS" Order By x.Descripcion).ToList
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
     End Sub
 
     Public Function ObtieneDataContext(ByVal ValorCampoIndice As Object, Optional ByVal BackGround As Boolean = False) As Object Implements IApCabLin.ObtieneDataContext

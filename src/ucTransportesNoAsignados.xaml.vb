@@ -27,6 +27,11 @@ Partial Public Class ucTransportesNoAsignados
         ' Each send tab is hidden when the user lacks the Otros permission for it.
         If Not Comun.ObtienePermisos(bd, "ENVIOS.MENSAJES", ApLineas.dsc.idUsuario).Otros Then tcPestañas.HideTabItem(tiEnviosMensaje, True)
         If Not Comun.ObtienePermisos(bd, "ENVIOS.CORREOS", ApLineas.dsc.idUsuario).Otros Then tcPestañas.HideTabItem(tiEnviosCorreos, True)
+        ' Plantillas de los grupos que trata ApLineas_ImprimirPlantilla; las del correo, por alumno.
+        Dim plantillas = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"})
+        ApLineas.ContenedorL.cbPlantillaAImprimir.ItemsSource = plantillas
+        cbPlantilla.ItemsSource = Comun.ObtienePlantillas(bd, {"GRUPLA.ALUMNOS", "GRUPLA.AV-ALUMNOS"}, False)
+        If plantillas.Count > 0 Then ApLineas.ContenedorL.bePlantilla.EditValue = plantillas.First.idPlantilla
     End Sub
 
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
@@ -213,7 +218,7 @@ Partial Public Class ucTransportesNoAsignados
             Case 1
                 Try
                     'borrar todas las asignaciones de transporte
-                    Dim ListaTransportes = bd.transportes.Include(Function(x) x.enumeraciones).ToList.Where(Function(x) tsl5.Utilidades.IntervalosFechasCoincidentes(x.FechaInicio.Value, x.FechaFin.Value, Date.Today, Date.Today) And Not x.FechaBaja.HasValue).ToList
+                    Dim ListaTransportes = bd.transportes.Include(Function(x) x.enumeraciones).ToList.Where(Function(x) tsl5.Utilidades.IntervalosFechasCoincidentes(x.FechaInicio, x.FechaFin, Date.Today, Date.Today) And Not x.FechaBaja.HasValue).ToList
                     ' Any failure while clearing is ignored, and assignment still runs on whatever
                     ' is in the context.
                     Try

@@ -562,7 +562,7 @@ Public Class Utilidades
                     If factura.FechaPago IsNot Nothing Then
                         .FechaPago = factura.FechaPago.Value.ToString("dd/MM/yyyy")
                     End If
-                    .ImporteIVA = factura.BaseImponible.ToString("N2")
+                    .ImporteIVA = factura.ImporteIVA.ToString("N2")
                     If factura.Mes IsNot Nothing AndAlso factura.Mes > 0 Then
                         ' Mes holds the year and month together. For Mes = 202403 this gives
                         ' MesCastellano(3) + " de 2024". The month part is at most 12, so CInt of
@@ -570,7 +570,7 @@ Public Class Utilidades
                         .Mes = tsl5.Utilidades.MesCastellano((factura.Mes Mod 100).Value) + " de " + CInt((factura.Mes / 100).Value).ToString
                     End If
 
-                    .NumeroFactura = factura.idFactura.ToString
+                    .NumeroFactura = factura.NumeroFactura
                     .Observaciones = factura.Observaciones
                     .Poblacion = factura.Municipio
                     .PorcentajeIVA = factura.PorcentajeIVA.ToString
@@ -638,7 +638,7 @@ Public Class Utilidades
                     End If
 
                     .FechaPago = Recibo.FechaPago.ToString("dd/MM/yyyy")
-                    .ImporteIVA = factura.BaseImponible.ToString("N2")
+                    .ImporteIVA = factura.ImporteIVA.ToString("N2")
                     If factura.Mes IsNot Nothing AndAlso factura.Mes > 0 Then
                         ' Int truncates Mes / 100, so 202411 gives the year 2024, the same as the
                         ' CInt used for invoices.
@@ -706,7 +706,7 @@ Public Class Utilidades
                     End If
                     .FechaRecibo = Recibo.FechaPago.ToString("dd/MM/yyyy")
                     .ImporteRecibo = Recibo.Importe.ToString("N2")
-                    .ObservacionesRecibo = Recibo.Observaciones
+                    .ObservacionesRecibo = (Recibo.Observaciones & " " & .ObservacionesRecibo).Trim
                     If Recibo.FechaDevolucion IsNot Nothing Then
                         .FechaDevolucion = Recibo.FechaDevolucion.Value.ToString("dd/MM/yyyy")
                     End If

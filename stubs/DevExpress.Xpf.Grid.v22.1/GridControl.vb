@@ -12,6 +12,7 @@ Namespace DevExpress.Xpf.Grid
 
     Public Enum AutoGenerateColumnsMode
         None
+        KeepOld
         AddNew
     End Enum
 
@@ -114,9 +115,14 @@ Namespace DevExpress.Xpf.Grid
 
         Public Event CurrentItemChanged As CurrentItemChangedEventHandler
 
+        ''' <summary>Without multiple selection (SelectionMode None) the selected row is the focused one.</summary>
         Private Shared Sub CurrentItemCambiado(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
             Dim dc = CType(d, DataControlBase)
             If dc.View IsNot Nothing Then dc.View.SincronizaFoco(dc.IndiceDe(e.NewValue))
+            If dc.SelectionMode = MultiSelectMode.None AndAlso dc.SelectedItems IsNot Nothing Then
+                dc.SelectedItems.Clear()
+                If e.NewValue IsNot Nothing Then dc.SelectedItems.Add(e.NewValue)
+            End If
             dc.OnCurrentItemChanged(New CurrentItemChangedEventArgs(dc))
         End Sub
 
@@ -251,6 +257,11 @@ Namespace DevExpress.Xpf.Grid
     <ContentProperty("Columns")>
     Public Class GridControl
         Inherits DataControlBase
+
+        ''' <summary>A grid given no view shows its rows in a TableView.</summary>
+        Public Sub New()
+            View = New TableView
+        End Sub
 
         Public ReadOnly Property Columns As New GridColumnCollection
 

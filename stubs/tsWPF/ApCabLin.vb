@@ -1,7 +1,8 @@
 ' Stand-in for tsWPF (tsWPF assembly): ApCabLin, the host of a record screen (IApCabLin). It puts
 ' the screen under a toolbar in a DocumentPanel, applies the screen's permissions, loads the record
-' (new or by key), and saves (AntesGuardar, SaveChanges, DespuesGuardar), deletes, prints templates
-' and runs actions, raising the events the screens handle.
+' (new or by key; a new one joins the screen's context at once), validates its fields, and saves
+' (AntesGuardar, refused while a validation error stands, SaveChanges, DespuesGuardar), deletes,
+' prints templates and runs actions, raising the events the screens handle.
 Imports System.Data
 Imports System.Data.Metadata.Edm
 Imports System.Data.Objects
@@ -157,8 +158,10 @@ Namespace tsWPF
         End Function
 
         ''' <summary>
-        ''' Loads a record through the screen, then its auxiliary data, sets the state (new when Id is
-        ''' Nothing, unless the screen set one) and raises EstadoCambiado, and updates the tab.
+        ''' Loads a record through the screen (a new one, when Id is Nothing, is added to its entity
+        ''' set and its references follow its ids; an unsaved new record shown before leaves the
+        ''' context), then its auxiliary data, sets the state (new when Id is Nothing, unless the
+        ''' screen set one) and raises EstadoCambiado, and updates the tab.
         ''' </summary>
         Private Sub CargaRegistro(Id As Object, BackGround As Boolean, Auxiliares As Boolean)
             Dim anterior = _Estado
@@ -167,7 +170,12 @@ Namespace tsWPF
             _SoloLectura = False
             ErroresValidacion.Errores.Clear()
             Try
+                DescartaNuevo()
                 DataContext = Pantalla.ObtieneDataContext(Id, BackGround)
+                If Id Is Nothing Then
+                    AgregaSiEsNuevo(DataContext)
+                    SigueReferencias()
+                End If
                 Dim fe = TryCast(Pantalla, FrameworkElement)
                 If fe IsNot Nothing Then fe.DataContext = DataContext
                 If Auxiliares Then Pantalla.EstableceOrigenDatosAuxiliares(BackGround)
@@ -190,7 +198,8 @@ Namespace tsWPF
         ''' <summary>
         ''' Upper-cases the text editors (unless OtrosParametros holds NOMAYUSCULIZAR), hooks the
         ''' editors of tsLayoutItems (Validate → ValidarControl, bound value stored → CampoActualizado)
-        ''' and the grids (context for row deletion, links → Enlazar).
+        ''' and the grids (context for row deletion, links → Enlazar, their ApLinBarButtonItems on
+        ''' the toolbar).
         ''' </summary>
         Private Sub PreparaControles()
             Dim uc = TryCast(Pantalla, FrameworkElement)
@@ -201,6 +210,7 @@ Namespace tsWPF
                 If gc IsNot Nothing Then
                     gc.Contexto = Contexto
                     AddHandler gc.EnlaceSolicitado, AddressOf Rejilla_EnlaceSolicitado
+                    ContenedorCL.AgregaBotonesRejilla(gc)
                 End If
                 Dim editor = TryCast(d, BaseEdit)
                 If editor IsNot Nothing AndAlso TypeOf LogicalTreeHelper.GetParent(editor) Is tsLayoutItem Then
@@ -276,25 +286,40 @@ Namespace tsWPF
 
 #Region " Editors and grids "
 
+        ''' <summary>
+        ''' The field's error (keyed by its item's NumeroObjeto or field name, or by the editor) goes,
+        ''' then ValidarControl runs: the error it gives (or the exception it throws) marks the value
+        ''' invalid until the field is validated again without one.
+        ''' </summary>
         Private Sub Editor_Validate(sender As Object, e As ValidationEventArgs)
             If Not ValidarControles Then Return
+            Dim item = TryCast(LogicalTreeHelper.GetParent(CType(sender, DependencyObject)), tsLayoutItem)
+            Dim p = If(item Is Nothing, Nothing, item.PropiedadesTS)
+            If p Is Nothing Then
+                ErroresValidacion.EliminaError(sender)
+            Else
+                ErroresValidacion.EliminaError(p.NumeroObjeto)
+                ErroresValidacion.EliminaError(p.NombreCampo.ToLower)
+            End If
             Dim ev As ErrorValidacion = Nothing
             Dim valor As Object = Nothing
             Try
                 RaiseEvent ValidarControl(sender, e, ev, valor)
             Catch ex As Exception
-                Dim item = TryCast(LogicalTreeHelper.GetParent(CType(sender, DependencyObject)), tsLayoutItem)
-                Dim p = If(item Is Nothing, Nothing, item.PropiedadesTS)
                 ev = New ErrorValidacion(If(p Is Nothing, CObj(sender), p.NombreCampo.ToLower), sender, ex.Message)
             End Try
             If ev IsNot Nothing Then ErroresValidacion.AgregaError(ev, e)
             If valor IsNot Nothing Then CType(sender, BaseEdit).EditValue = valor
         End Sub
 
+        ''' <summary>A field of the record was stored: a new record's references follow its ids, then CampoActualizado.</summary>
         Private Sub Editor_SourceUpdated(sender As Object, e As DataTransferEventArgs)
             If Not ValidarControles Then Return
             Dim fe = TryCast(e.TargetObject, FrameworkElement)
-            If fe IsNot Nothing AndAlso TypeOf fe.Parent Is tsLayoutItem Then RaiseEvent CampoActualizado(fe, e)
+            If fe IsNot Nothing AndAlso TypeOf fe.Parent Is tsLayoutItem Then
+                SigueReferencias()
+                RaiseEvent CampoActualizado(fe, e)
+            End If
         End Sub
 
         Private Sub Rejilla_EnlaceSolicitado(Celda As EditGridCellData, Defecto As Boolean)
@@ -315,11 +340,13 @@ Namespace tsWPF
         End Sub
 
         ''' <summary>
-        ''' Saves the record: AntesGuardar (any handler may cancel), a new record added to its entity
-        ''' set, SaveChanges on the screen's context, the state set to a stored record, DespuesGuardar,
-        ''' and the other tabs marked for reloading unless DeshabilitarRefrescarOtrasPestañas or
-        ''' SinRefrescarOtrasPestañas. Returns True when the record was NOT saved (cancelled, refused
-        ''' or failed), False when it was. SinConfirmacion is accepted for the callers (no step asks).
+        ''' Saves the record: a new record's references follow its ids, AntesGuardar (any handler may
+        ''' cancel), refused with their messages while validation errors stand (a field's, or those
+        ''' AntesGuardar added), SaveChanges on the screen's context, the state set to a stored
+        ''' record, DespuesGuardar, and the other tabs marked for reloading unless
+        ''' DeshabilitarRefrescarOtrasPestañas or SinRefrescarOtrasPestañas. Returns True when the
+        ''' record was NOT saved (cancelled, refused or failed), False when it was. SinConfirmacion is
+        ''' accepted for the callers (no step asks).
         ''' </summary>
         Public Function Guardar(Optional sender As Object = Nothing, Optional e As ItemClickEventArgs = Nothing,
                                 Optional SinConfirmacion As Boolean = False, Optional SinRefrescarOtrasPestañas As Boolean = False) As Boolean
@@ -332,12 +359,13 @@ Namespace tsWPF
             Dim cancelar As Boolean
             Dim mensajes As New Hashtable
             Try
+                AgregaSiEsNuevo(DataContext)
+                SigueReferencias()
                 RaiseEvent AntesGuardar(sender, e, cancelar, mensajes)
-                If cancelar Then
+                If cancelar OrElse ErroresValidacion.Errores.Count > 0 Then
                     MuestraErrores(mensajes)
                     Return True
                 End If
-                AgregaSiEsNuevo(DataContext)
                 Contexto.SaveChanges()
             Catch ex As Exception
                 Mensaje("No se ha podido guardar: " & TextoError(ex))
@@ -381,6 +409,45 @@ Namespace tsWPF
             End If
             Return Pantalla.NombreTablaBase
         End Function
+
+        ''' <summary>An unsaved new record about to be replaced leaves the context with what was added with it.</summary>
+        Private Sub DescartaNuevo()
+            Dim entrada As ObjectStateEntry = Nothing
+            If Contexto Is Nothing OrElse DataContext Is Nothing OrElse TypeOf DataContext Is IEnumerable OrElse
+               Not Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) OrElse entrada.State <> EntityState.Added Then Return
+            For Each añadida In Contexto.ObjectStateManager.GetObjectStateEntries(EntityState.Added).Where(Function(x) Not x.IsRelationship).ToList
+                Contexto.Detach(añadida.Entity)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' A new record's references follow its ids: each reference whose foreign key is set points
+        ''' at the record with that key (read from the database when the context does not hold it).
+        ''' </summary>
+        Private Sub SigueReferencias()
+            Dim entrada As ObjectStateEntry = Nothing
+            If Contexto Is Nothing OrElse DataContext Is Nothing OrElse TypeOf DataContext Is IEnumerable OrElse
+               Not Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) OrElse entrada.State <> EntityState.Added Then Return
+            Contexto.DetectChanges()
+            For Each nav In CType(entrada.EntitySet.ElementType, EntityType).NavigationProperties
+                Dim asociacion = CType(nav.RelationshipType, AssociationType)
+                Dim rc = asociacion.ReferentialConstraints.FirstOrDefault(Function(r) r.ToRole Is nav.FromEndMember)
+                If rc Is Nothing OrElse nav.ToEndMember.RelationshipMultiplicity = RelationshipMultiplicity.Many Then Continue For
+                Dim claves As New List(Of KeyValuePair(Of String, Object))
+                For i = 0 To rc.ToProperties.Count - 1
+                    Dim v = entrada.CurrentValues(rc.ToProperties(i).Name)
+                    If v Is Nothing OrElse IsDBNull(v) Then Exit For
+                    claves.Add(New KeyValuePair(Of String, Object)(rc.FromProperties(i).Name, v))
+                Next
+                If claves.Count < rc.ToProperties.Count Then Continue For
+                Dim conjunto = entrada.EntitySet.EntityContainer.BaseEntitySets.OfType(Of AssociationSet).
+                    First(Function(a) a.ElementType Is asociacion).AssociationSetEnds(rc.FromRole.Name).EntitySet
+                Dim principal As Object = Nothing
+                If Not Contexto.TryGetObjectByKey(New EntityKey(conjunto.EntityContainer.Name & "." & conjunto.Name, claves), principal) Then Continue For
+                Dim p = DataContext.GetType.GetProperty(nav.Name)
+                If p IsNot Nothing AndAlso p.CanWrite AndAlso p.GetValue(DataContext, Nothing) IsNot principal Then p.SetValue(DataContext, principal, Nothing)
+            Next
+        End Sub
 
         ''' <summary>
         ''' Deletes the record: AntesEliminar (may cancel), DeleteObject and SaveChanges, DespuesEliminar,
@@ -451,10 +518,20 @@ Namespace tsWPF
             Refrescar = False
         End Sub
 
-        ''' <summary>True when the context holds changes not yet saved.</summary>
-        Friend Function HayCambiosPendientes() As Boolean
-            If Contexto Is Nothing Then Return False
+        ''' <summary>True for a new record and when the context holds changes not yet saved.</summary>
+        Friend Function HayCambiosPendientes() As Boolean Implements IAnfitrion.HayCambiosPendientes
             If _Estado = EstadosCablin.Añadiendo Then Return True
+            Return CambiosPendientes(Contexto)
+        End Function
+
+        ''' <summary>
+        ''' True when the context holds changes not yet saved. The screens' entities are compared with
+        ''' their snapshots only on DetectChanges (which the screens' context runs in its own
+        ''' ObjectStateManager): without it no edit of a loaded entity would show.
+        ''' </summary>
+        Friend Shared Function CambiosPendientes(Contexto As ObjectContext) As Boolean
+            If Contexto Is Nothing Then Return False
+            Contexto.DetectChanges()
             Return Contexto.ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Modified Or EntityState.Deleted).Any
         End Function
 

@@ -1,13 +1,17 @@
 ' Stand-in for tsWPF (tsWPF assembly): ApLineas, the host of a list screen (IApLineas). It puts the
 ' screen under a toolbar in a DocumentPanel, applies the screen's permissions, makes the main grid
-' read-only with a selection column, loads the list (EstableceDataContext), and handles New, open
-' (Enlazar), delete, refresh, selection, export, print templates and actions.
+' read-only with a selection column, loads the list (EstableceDataContext), knows when the list
+' holds edits not yet saved, and handles New, open (Enlazar), delete, refresh, selection, export,
+' print templates and actions.
+Imports System.ComponentModel
 Imports System.Data
 Imports System.Data.Objects
+Imports DevExpress.Mvvm.UI.Interactivity
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Docking
 Imports DevExpress.Xpf.Grid
+Imports DevExpress.Xpf.Grid.DragDrop
 
 Namespace tsWPF
 
@@ -19,6 +23,7 @@ Namespace tsWPF
 
         Private _Rejilla As tsGridControl
         Private _ColumnaSeleccion As GridColumn
+        Private _ListaMovida As Boolean
 
         Public Event Cargado()
         Public Event Enlazar(Celda As EditGridCellData, Defecto As Boolean)
@@ -100,7 +105,10 @@ Namespace tsWPF
 
         ''' <summary>
         ''' The main grid: its columns read-only (Cargado handlers re-enable some), a hidden selection
-        ''' column (shown by btSeleccionar), links → Enlazar, deletion through the context.
+        ''' column (shown by btSeleccionar), links → Enlazar, deletion through the context, its
+        ''' ApLinBarButtonItems on the toolbar. A drop in a grid of the screen (rows the screen moves
+        ''' in memory until it saves them) leaves the list moved until the main grid gets its rows
+        ''' again.
         ''' </summary>
         Private Sub PreparaRejilla()
             If _Rejilla Is Nothing Then Return
@@ -117,7 +125,24 @@ Namespace tsWPF
             _ColumnaSeleccion.Visible = False
             AddHandler _Rejilla.CustomUnboundColumnData, AddressOf Rejilla_CustomUnboundColumnData
             AddHandler _Rejilla.EnlaceSolicitado, AddressOf Rejilla_EnlaceSolicitado
+            ContenedorL.AgregaBotonesRejilla(_Rejilla)
+            For Each gc In ApCabLin.Descendientes(CType(Pantalla, DependencyObject)).OfType(Of DataControlBase)()
+                For Each m In Interaction.GetBehaviors(gc).OfType(Of TreeListDragDropManager)()
+                    AddHandler m.Drop, AddressOf Rejilla_Drop
+                Next
+            Next
+            DependencyPropertyDescriptor.FromProperty(DataControlBase.ItemsSourceProperty, GetType(DataControlBase)).
+                AddValueChanged(_Rejilla, Sub() _ListaMovida = False)
         End Sub
+
+        Private Sub Rejilla_Drop(sender As Object, e As TreeListDropEventArgs)
+            _ListaMovida = True
+        End Sub
+
+        ''' <summary>True when rows were moved and not reloaded, or the context holds changes not yet saved.</summary>
+        Friend Function HayCambiosPendientes() As Boolean Implements IAnfitrion.HayCambiosPendientes
+            Return _ListaMovida OrElse ApCabLin.CambiosPendientes(Contexto)
+        End Function
 
         Private Sub AplicaPermisos()
             With ContenedorL

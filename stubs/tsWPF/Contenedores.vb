@@ -1,6 +1,6 @@
 ' Stand-in for tsWPF (tsWPF assembly): the containers of the hosts (ContenedorCL of ApCabLin,
-' ContenedorL of ApLineas): a toolbar (BarManager whose first bar holds the buttons and the
-' template and action pickers) above the screen.
+' ContenedorL of ApLineas): a toolbar (BarManager whose first bar holds the buttons, the template
+' and action pickers and the buttons the screen's grids bring) above the screen.
 Imports System.Windows.Controls
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Editors.Settings
@@ -33,6 +33,16 @@ Namespace tsWPF
             DockPanel.SetDock(BarraBotones, Dock.Top)
             Children.Add(BarraBotones)
             If Pantalla IsNot Nothing Then Children.Add(Pantalla)
+        End Sub
+
+        ''' <summary>Puts on the toolbar the bar items a grid brings (its ApLinBarButtonItems).</summary>
+        Friend Sub AgregaBotonesRejilla(Rejilla As tsGridControl)
+            Dim botones = Rejilla.ApLinBarButtonItems
+            If TypeOf botones Is BarItem Then
+                Agrega(CType(botones, BarItem))
+            ElseIf TypeOf botones Is IEnumerable Then
+                Agrega(CType(botones, IEnumerable).OfType(Of BarItem).ToArray)
+            End If
         End Sub
 
         ''' <summary>Adds the item to the manager and a link to it at the end of the first bar.</summary>

@@ -1,7 +1,8 @@
 ' Stand-in for tsWPF (tsWPF assembly): the controls the screens' XAML uses. tsGridControl (grid with
-' row deletion through the host's context, link cells raising the host's Enlazar, rows selected),
-' tsGridColumn, GridColumnSettings, tsTableView, tsLayoutItem (knows its editor's field),
-' tsTextEdit, the attached-property owners GridExportar and rOtroBut, grDocumentoXtraReports.
+' columns from its rows' properties when it declares none, row deletion through the host's context,
+' cells raising the host's Enlazar and the grid's cell command, rows selected), tsGridColumn,
+' GridColumnSettings, tsTableView, tsLayoutItem (knows its editor's field), tsTextEdit, the
+' attached-property owners GridExportar and rOtroBut, grDocumentoXtraReports.
 Imports System.Data
 Imports System.Data.Objects
 Imports System.Windows.Data
@@ -41,7 +42,7 @@ Namespace tsWPF
         Public Property PermiteImportarDesdeExcel As Boolean
         ''' <summary>Delete (without Ctrl) also deletes the current row.</summary>
         Public Property BorrarFilasConDelete As Boolean
-        ''' <summary>Bar items this grid adds to its host's toolbar.</summary>
+        ''' <summary>Bar items this grid adds to its host's toolbar (one BarItem or a list of them).</summary>
         Public Property ApLinBarButtonItems As Object
         ' View settings that the XAML sets on the grid itself.
         Public Property AllowBestFit As Boolean
@@ -61,9 +62,16 @@ Namespace tsWPF
         ''' <summary>The host's context: rows tracked by it are deleted through it.</summary>
         Friend Property Contexto As ObjectContext
 
-        ''' <summary>The grid comes with its context menu: screens add their own entries to it.</summary>
+        Private _ColumnasGeneradas As Boolean
+
+        ''' <summary>
+        ''' The grid comes with its context menu (screens add their own entries to it) and makes its
+        ''' columns from its rows when it declares none (AutoGenerateColumns KeepOld; a XAML None
+        ''' keeps it from that, AddNew adds the fields that have no column).
+        ''' </summary>
         Public Sub New()
             ContextMenu = New System.Windows.Controls.ContextMenu
+            AutoGenerateColumns = AutoGenerateColumnsMode.KeepOld
         End Sub
 
         Public Event AntesEliminar(gc As tsGridControl, ByRef Cancelar As Boolean)
@@ -101,28 +109,96 @@ Namespace tsWPF
         End Function
 
         ''' <summary>
-        ''' Activates the current cell: a link column raises the host's Enlazar; another column runs
-        ''' the cell command (ComandoDelegado or View.Tag) if there is one, else the host's Enlazar.
-        ''' Columns marked ApCabLin.Enlace="N" are no links.
+        ''' Activates the current cell (a double-click selects its row, as a plain click does). A link
+        ''' cell raises the host's Enlazar for its column (Defecto False). Any other cell raises
+        ''' Enlazar with Defecto (open the row's record) and then runs the grid's cell command
+        ''' (ComandoDelegado or View.Tag) if there is one, which handles the columns that open
+        ''' something else (a teacher...). Columns marked ApCabLin.Enlace="N" do nothing.
         ''' </summary>
         Public Sub ActivaEnlace()
             If CurrentItem Is Nothing OrElse View Is Nothing Then Return
             Dim columna As GridColumn = If(TryCast(CurrentColumn, GridColumn), Columns.FirstOrDefault(Function(c) c.Visible))
             If columna IsNot Nothing AndAlso ApCabLin.GetEnlace(columna) = "N" Then Return
+            If Not SelectedItems.Contains(CurrentItem) Then
+                SelectedItems.Clear()
+                SelectedItems.Add(CurrentItem)
+            End If
             Dim celda As New EditGridCellData(View, View.FocusedRowHandle, columna)
             Dim comando = If(ComandoDelegado, TryCast(View.Tag, ICommand))
-            If comando IsNot Nothing AndAlso Not EsColumnaEnlace(columna) Then
-                If comando.CanExecute(celda) Then comando.Execute(celda)
-                Return
-            End If
-            RaiseEvent EnlaceSolicitado(celda, Not EsColumnaEnlace(columna))
+            Dim enlace = EsEnlace(celda)
+            RaiseEvent EnlaceSolicitado(celda, Not enlace)
+            If Not enlace AndAlso comando IsNot Nothing AndAlso comando.CanExecute(celda) Then comando.Execute(celda)
         End Sub
 
-        Private Shared Function EsColumnaEnlace(columna As GridColumn) As Boolean
+        ''' <summary>
+        ''' A link cell: its column is marked ApCabLin.Enlace="S" or tsEditBehaviourType "abrir", or
+        ''' the cell holds an e-mail address (a mailto link).
+        ''' </summary>
+        Private Shared Function EsEnlace(Celda As EditGridCellData) As Boolean
+            Dim columna = TryCast(Celda.Column, GridColumn)
             If columna Is Nothing Then Return False
             If ApCabLin.GetEnlace(columna) = "S" Then Return True
             Dim c = TryCast(columna, tsGridColumn)
-            Return c IsNot Nothing AndAlso String.Equals(c.tsEditBehaviourType, "abrir", StringComparison.OrdinalIgnoreCase)
+            If c IsNot Nothing AndAlso String.Equals(c.tsEditBehaviourType, "abrir", StringComparison.OrdinalIgnoreCase) Then Return True
+            Return TypeOf Celda.Value Is String AndAlso CStr(Celda.Value) Like "?*@?*.?*"
+        End Function
+
+        Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
+            MyBase.OnPropertyChanged(e)
+            If e.Property Is ItemsSourceProperty Then GeneraColumnas()
+        End Sub
+
+        ''' <summary>
+        ''' Once the grid has rows of a known type, and unless AutoGenerateColumns is None or (KeepOld)
+        ''' it declares columns of its own (ApLineas' selection column aside): a read-only column for
+        ''' each simple property of the rows that has none, and, hidden (in the column chooser), one
+        ''' for each simple property of a record the rows refer to ("clases.DescripcionDetallada").
+        ''' </summary>
+        Private Sub GeneraColumnas()
+            If _ColumnasGeneradas OrElse AutoGenerateColumns = AutoGenerateColumnsMode.None Then Return
+            If AutoGenerateColumns = AutoGenerateColumnsMode.KeepOld AndAlso
+               Columns.Any(Function(c) Not String.Equals(c.FieldName, ApLineas.CampoSeleccion, StringComparison.OrdinalIgnoreCase)) Then Return
+            Dim tipo = TipoFilas()
+            If tipo Is Nothing Then Return
+            _ColumnasGeneradas = True
+            For Each p In Propiedades(tipo)
+                If EsSimple(p.PropertyType) Then
+                    AgregaColumna(p.Name, True)
+                ElseIf Not GetType(IEnumerable).IsAssignableFrom(p.PropertyType) Then
+                    For Each r In Propiedades(p.PropertyType).Where(Function(x) EsSimple(x.PropertyType))
+                        AgregaColumna(p.Name & "." & r.Name, False)
+                    Next
+                End If
+            Next
+        End Sub
+
+        Private Sub AgregaColumna(Campo As String, Visible As Boolean)
+            If Columns(Campo) IsNot Nothing Then Return
+            Columns.Add(New tsGridColumn With {.FieldName = Campo, .Header = Campo, .Visible = Visible, .ReadOnly = True,
+                                               .AllowEditing = DevExpress.Utils.DefaultBoolean.False})
+        End Sub
+
+        ''' <summary>The type of the rows: the element type of the source, else that of its first row.</summary>
+        Private Function TipoFilas() As Type
+            If ItemsSource Is Nothing Then Return Nothing
+            Dim t = ItemsSource.GetType
+            Dim lista = t.GetInterfaces.Concat({t}).FirstOrDefault(Function(i) i.IsGenericType AndAlso i.GetGenericTypeDefinition Is GetType(IEnumerable(Of )))
+            Dim tipo = If(lista Is Nothing, Nothing, lista.GetGenericArguments(0))
+            If tipo Is Nothing OrElse tipo Is GetType(Object) Then
+                Dim f = Filas()
+                tipo = If(f.Count = 0 OrElse f(0) Is Nothing, Nothing, f(0).GetType)
+            End If
+            Return tipo
+        End Function
+
+        Private Shared Function Propiedades(Tipo As Type) As IEnumerable(Of Reflection.PropertyInfo)
+            Return Tipo.GetProperties(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Where(Function(p) p.GetIndexParameters.Length = 0)
+        End Function
+
+        Private Shared Function EsSimple(Tipo As Type) As Boolean
+            Tipo = If(Nullable.GetUnderlyingType(Tipo), Tipo)
+            Return Tipo.IsPrimitive OrElse Tipo.IsEnum OrElse Tipo Is GetType(String) OrElse Tipo Is GetType(Decimal) OrElse
+                   Tipo Is GetType(Date) OrElse Tipo Is GetType(TimeSpan) OrElse Tipo Is GetType(Guid)
         End Function
 
         Private Sub tsGridControl_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseDoubleClick

@@ -81,9 +81,9 @@ Namespace tsWPF
         Friend ReadOnly Anfitriones As New List(Of IAnfitrion)
 
         ''' <summary>
-        ''' Reloads every open tab except the one whose DocPanel.Tag is Etiqueta: the lists at once,
-        ''' a record only when it has no unsaved changes (else it stays marked with Refrescar).
-        ''' Tabs no longer in a group are forgotten.
+        ''' Reloads every open tab except the one whose DocPanel.Tag is Etiqueta, when it has no
+        ''' changes not yet saved (a record's edits, a list's inline edits or moved rows): such a tab
+        ''' keeps them and stays marked with Refrescar. Tabs no longer in a group are forgotten.
         ''' </summary>
         Public Sub RefrescaAplicaciones(Contenedor As Object, Origen As Object, Etiqueta As String, Parametros As Object)
             For Each a In Anfitriones.ToList
@@ -95,11 +95,7 @@ Namespace tsWPF
                 a.Refrescar = True
                 Dim cl = TryCast(a, ApCabLin)
                 Try
-                    If cl Is Nothing Then
-                        a.RefrescaUC(False, True)
-                    ElseIf Not cl.HayCambiosPendientes Then
-                        a.RefrescaUC(True, False)
-                    End If
+                    If Not a.HayCambiosPendientes Then a.RefrescaUC(cl IsNot Nothing, cl Is Nothing)
                 Catch ex As Exception
                     ' A tab that cannot reload now (its record is gone...) keeps Refrescar set.
                 End Try
@@ -113,6 +109,7 @@ Namespace tsWPF
         ReadOnly Property DocPanel As DocumentPanel
         Property Refrescar As Boolean
         Sub RefrescaUC(p1 As Boolean, BackGround As Boolean)
+        Function HayCambiosPendientes() As Boolean
     End Interface
 
 End Namespace

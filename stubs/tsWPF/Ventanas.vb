@@ -1,6 +1,7 @@
-' Stand-in for tsWPF (tsWPF assembly): dxwEditor (modal rich-text editor that hands the document
-' back to a Guardar callback), ucListado (a read-only list of any data opened as a tab) and the
-' splash screens shown with DXSplashScreen (they show the state text they are given).
+' Stand-in for tsWPF (tsWPF assembly): dxwEditor (modal rich-text editor with DevExpress's ribbon,
+' mail-merge commands included, that hands the document back to a Guardar callback), ucListado (a
+' read-only list of any data opened as a tab) and the splash screens shown with DXSplashScreen (they
+' show the state text they are given).
 Imports System.IO
 Imports System.Windows.Controls
 Imports DevExpress.Xpf.Docking
@@ -20,8 +21,11 @@ Namespace tsWPF
         Private ReadOnly _Guardar As Guardar
         Private ReadOnly _FormatoGuardado As DocumentFormat
 
-        ''' <summary>The editor control.</summary>
-        Public ReadOnly Property Editor As New DevExpress.Xpf.RichEdit.RichEditControl
+        ''' <summary>
+        ''' The editor control under DevExpress's ribbon: its Mail Merge page inserts the fields of the
+        ''' data source that CargarDatos gives (Options.MailMerge.DataSource) and shows their results.
+        ''' </summary>
+        Public ReadOnly Property Editor As New DevExpress.Xpf.RichEdit.RichEditControl With {.CommandBarStyle = DevExpress.Xpf.RichEdit.CommandBarStyle.Ribbon}
         ''' <summary>True: the document may not be saved.</summary>
         Public ReadOnly Property SoloLectura As Boolean
 

@@ -1,7 +1,8 @@
 ' Stand-in for DevExpress.XtraRichEdit (RichEditControl, DocumentFormat), DevExpress.XtraRichEdit.API.Native
-' (MailMergeOptions, MergeMode), DevExpress.Xpf.RichEdit (RichEditControl) and DevExpress.Office.Services
-' (IUriStreamProvider, IUriStreamService). A document is kept as the bytes it was loaded from; a mail
-' merge writes the template to the output, and nothing is printed or exported.
+' (MailMergeOptions, MergeMode), DevExpress.Xpf.RichEdit (RichEditControl, CommandBarStyle) and
+' DevExpress.Office.Services (IUriStreamProvider, IUriStreamService). A document is kept as the bytes it
+' was loaded from; a mail merge writes the template to the output; the command bar is a stored choice,
+' and nothing is shown, printed or exported.
 Imports System.IO
 
 Namespace DevExpress.Office.Services
@@ -111,12 +112,20 @@ End Namespace
 
 Namespace DevExpress.Xpf.RichEdit
 
+    ''' <summary>The command bar built into the control.</summary>
+    Public Enum CommandBarStyle
+        Empty
+        Ribbon
+    End Enum
+
     ''' <summary>Rich text editor control of WPF.</summary>
     Public Class RichEditControl
         Inherits System.Windows.Controls.Control
 
         Friend ReadOnly Property Documento As New DevExpress.XtraRichEdit.DocumentoRichEdit
         Public ReadOnly Property Options As New DevExpress.XtraRichEdit.RichEditControlOptions
+        ''' <summary>Ribbon: the control shows DevExpress's ribbon, its Mail Merge page included.</summary>
+        Public Property CommandBarStyle As CommandBarStyle
 
         Public Sub LoadDocument(stream As Stream, documentFormat As DevExpress.XtraRichEdit.DocumentFormat)
             Documento.Carga(stream)

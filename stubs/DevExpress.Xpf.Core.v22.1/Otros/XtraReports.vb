@@ -1,6 +1,6 @@
-' Stand-in for DevExpress.XtraReports (XtraReports.UI.XtraReport, XtraReports.Parameters, and the
-' report designer of XtraReports.UserDesigner). A report keeps its layout, parameters and data source;
-' nothing is laid out, printed, exported or shown.
+' Stand-in for DevExpress.XtraReports (XtraReports.UI.XtraReport with its bands and labels,
+' XtraReports.Parameters, and the report designer of XtraReports.UserDesigner). A report keeps its
+' layout, bands, parameters and data source; nothing is laid out, printed, exported or shown.
 Imports System.Collections.ObjectModel
 Imports System.IO
 
@@ -26,6 +26,7 @@ Namespace DevExpress.XtraReports.UI
         Private _disposicion As Byte() = {}
 
         Public ReadOnly Property Parameters As New Parameters.ParameterCollection
+        Public ReadOnly Property Bands As New BandCollection
         Public Property DataSource As Object
         Public Property DisplayName As String
         Public Property Name As String
@@ -62,6 +63,62 @@ Namespace DevExpress.XtraReports.UI
 
         Public Sub ExportToPdf(stream As Stream)
         End Sub
+    End Class
+
+    ''' <summary>A part of the report (page header, detail...): its height and controls.</summary>
+    Public MustInherit Class Band
+        Public Property HeightF As Single
+        Public ReadOnly Property Controls As New XRControlCollection
+    End Class
+
+    Public Class PageHeaderBand
+        Inherits Band
+    End Class
+
+    ''' <summary>The band repeated for each row of the data source.</summary>
+    Public Class DetailBand
+        Inherits Band
+    End Class
+
+    Public Class BandCollection
+        Inherits Collection(Of Band)
+    End Class
+
+    ''' <summary>A report control: its text, place and size, format and bound expressions.</summary>
+    Public Class XRControl
+        Public Property Text As String
+        Public Property LeftF As Single
+        Public Property TopF As Single
+        Public Property WidthF As Single
+        Public Property HeightF As Single
+        Public Property TextFormatString As String
+        Public ReadOnly Property ExpressionBindings As New ExpressionBindingCollection
+    End Class
+
+    Public Class XRLabel
+        Inherits XRControl
+    End Class
+
+    Public Class XRControlCollection
+        Inherits Collection(Of XRControl)
+    End Class
+
+    ''' <summary>Sets a control property (PropertyName) from an expression over the current row
+    ''' (e.g. "[Alumno]") when the event EventName runs.</summary>
+    Public Class ExpressionBinding
+        Public Sub New(eventName As String, propertyName As String, expression As String)
+            Me.EventName = eventName
+            Me.PropertyName = propertyName
+            Me.Expression = expression
+        End Sub
+
+        Public Property EventName As String
+        Public Property PropertyName As String
+        Public Property Expression As String
+    End Class
+
+    Public Class ExpressionBindingCollection
+        Inherits Collection(Of ExpressionBinding)
     End Class
 
 End Namespace
