@@ -103,18 +103,11 @@ Namespace DevExpress.XtraReports.UI
         Inherits Collection(Of XRControl)
     End Class
 
-    ''' <summary>Sets a control property (PropertyName) from an expression over the current row
-    ''' (e.g. "[Alumno]") when the event EventName runs.</summary>
+    ''' <summary>Sets a control property from an expression over the current row (e.g. "[Alumno]");
+    ''' the stand-in renders nothing, so it keeps none of them.</summary>
     Public Class ExpressionBinding
         Public Sub New(eventName As String, propertyName As String, expression As String)
-            Me.EventName = eventName
-            Me.PropertyName = propertyName
-            Me.Expression = expression
         End Sub
-
-        Public Property EventName As String
-        Public Property PropertyName As String
-        Public Property Expression As String
     End Class
 
     Public Class ExpressionBindingCollection
