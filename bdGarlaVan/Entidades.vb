@@ -1,10 +1,12 @@
 ' Entidades de GarlaVan: una clase por tabla (y la vista vf_alumnosextendidos), con las claves,
 ' columnas y navegaciones que usa el programa. Las navegaciones son Overridable para que EF cree
-' proxies con carga diferida; las colecciones son ICollection (EntityCollection en los proxies).
+' proxies con carga diferida; las colecciones son ICollection que empiezan como ObservableCollection
+' (EF carga en ellas), y avisan a las rejillas de las filas añadidas o quitadas.
 ' Clave y clave ajena por atributo; el nombre de la tabla es el de la clase (<Table>).
 ' Cada propiedad mapeada se escribe igual: un campo privado y un Set que llama a Entidad.Asignar,
 ' que avisa del cambio (PropertyChanged) a las pantallas enlazadas.
 ' Los miembros calculados (no mapeados) están en EntidadesParciales.vb.
+Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 Imports System.ComponentModel.DataAnnotations.Schema
@@ -100,7 +102,7 @@ End Class
         End Set
     End Property
 
-    Private _objetivosdiarios As ICollection(Of objetivosdiarios) = New List(Of objetivosdiarios)
+    Private _objetivosdiarios As ICollection(Of objetivosdiarios) = New ObservableCollection(Of objetivosdiarios)
     <InverseProperty("agenda")> Public Overridable Property objetivosdiarios As ICollection(Of objetivosdiarios)
         Get
             Return _objetivosdiarios
@@ -318,7 +320,7 @@ End Class
         End Set
     End Property
 
-    Private _detallesfacturas As ICollection(Of detallesfacturas) = New List(Of detallesfacturas)
+    Private _detallesfacturas As ICollection(Of detallesfacturas) = New ObservableCollection(Of detallesfacturas)
     <InverseProperty("albaranestrabajo")> Public Overridable Property detallesfacturas As ICollection(Of detallesfacturas)
         Get
             Return _detallesfacturas
@@ -822,7 +824,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosclases As ICollection(Of alumnosclases) = New List(Of alumnosclases)
+    Private _alumnosclases As ICollection(Of alumnosclases) = New ObservableCollection(Of alumnosclases)
     <InverseProperty("alumnos")> Public Overridable Property alumnosclases As ICollection(Of alumnosclases)
         Get
             Return _alumnosclases
@@ -832,7 +834,7 @@ End Class
         End Set
     End Property
 
-    Private _matriculas As ICollection(Of matriculas) = New List(Of matriculas)
+    Private _matriculas As ICollection(Of matriculas) = New ObservableCollection(Of matriculas)
     <InverseProperty("alumnos")> Public Overridable Property matriculas As ICollection(Of matriculas)
         Get
             Return _matriculas
@@ -842,7 +844,7 @@ End Class
         End Set
     End Property
 
-    Private _facturas As ICollection(Of facturas) = New List(Of facturas)
+    Private _facturas As ICollection(Of facturas) = New ObservableCollection(Of facturas)
     <InverseProperty("alumnos")> Public Overridable Property facturas As ICollection(Of facturas)
         Get
             Return _facturas
@@ -852,7 +854,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New List(Of alumnosdegrupos)
+    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New ObservableCollection(Of alumnosdegrupos)
     <InverseProperty("alumnos")> Public Overridable Property alumnosdegrupos As ICollection(Of alumnosdegrupos)
         Get
             Return _alumnosdegrupos
@@ -862,7 +864,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosrefuerzos As ICollection(Of alumnosrefuerzos) = New List(Of alumnosrefuerzos)
+    Private _alumnosrefuerzos As ICollection(Of alumnosrefuerzos) = New ObservableCollection(Of alumnosrefuerzos)
     <InverseProperty("alumnos")> Public Overridable Property alumnosrefuerzos As ICollection(Of alumnosrefuerzos)
         Get
             Return _alumnosrefuerzos
@@ -872,7 +874,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo) = New List(Of alumnosgruporefuerzo)
+    Private _alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo) = New ObservableCollection(Of alumnosgruporefuerzo)
     <InverseProperty("alumnos")> Public Overridable Property alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo)
         Get
             Return _alumnosgruporefuerzo
@@ -882,7 +884,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes) = New List(Of alumnospreparacionesexamenes)
+    Private _alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes) = New ObservableCollection(Of alumnospreparacionesexamenes)
     <InverseProperty("alumnos")> Public Overridable Property alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes)
         Get
             Return _alumnospreparacionesexamenes
@@ -892,7 +894,7 @@ End Class
         End Set
     End Property
 
-    Private _correos As ICollection(Of correos) = New List(Of correos)
+    Private _correos As ICollection(Of correos) = New ObservableCollection(Of correos)
     <InverseProperty("alumnos")> Public Overridable Property correos As ICollection(Of correos)
         Get
             Return _correos
@@ -902,7 +904,7 @@ End Class
         End Set
     End Property
 
-    Private _mensajes As ICollection(Of mensajes) = New List(Of mensajes)
+    Private _mensajes As ICollection(Of mensajes) = New ObservableCollection(Of mensajes)
     <InverseProperty("alumnos")> Public Overridable Property mensajes As ICollection(Of mensajes)
         Get
             Return _mensajes
@@ -912,7 +914,7 @@ End Class
         End Set
     End Property
 
-    Private _informesacademicos As ICollection(Of informesacademicos) = New List(Of informesacademicos)
+    Private _informesacademicos As ICollection(Of informesacademicos) = New ObservableCollection(Of informesacademicos)
     <InverseProperty("alumnos")> Public Overridable Property informesacademicos As ICollection(Of informesacademicos)
         Get
             Return _informesacademicos
@@ -922,7 +924,7 @@ End Class
         End Set
     End Property
 
-    Private _expedientes As ICollection(Of expedientes) = New List(Of expedientes)
+    Private _expedientes As ICollection(Of expedientes) = New ObservableCollection(Of expedientes)
     <InverseProperty("alumnos")> Public Overridable Property expedientes As ICollection(Of expedientes)
         Get
             Return _expedientes
@@ -1156,7 +1158,7 @@ End Class
         End Set
     End Property
 
-    Private _faltasasistencias As ICollection(Of faltasasistencias) = New List(Of faltasasistencias)
+    Private _faltasasistencias As ICollection(Of faltasasistencias) = New ObservableCollection(Of faltasasistencias)
     <InverseProperty("alumnosclases")> Public Overridable Property faltasasistencias As ICollection(Of faltasasistencias)
         Get
             Return _faltasasistencias
@@ -1166,7 +1168,7 @@ End Class
         End Set
     End Property
 
-    Private _calificaciones As ICollection(Of calificaciones) = New List(Of calificaciones)
+    Private _calificaciones As ICollection(Of calificaciones) = New ObservableCollection(Of calificaciones)
     <InverseProperty("alumnosclases")> Public Overridable Property calificaciones As ICollection(Of calificaciones)
         Get
             Return _calificaciones
@@ -1176,7 +1178,7 @@ End Class
         End Set
     End Property
 
-    Private _precalificaciones As ICollection(Of precalificaciones) = New List(Of precalificaciones)
+    Private _precalificaciones As ICollection(Of precalificaciones) = New ObservableCollection(Of precalificaciones)
     <InverseProperty("alumnosclases")> Public Overridable Property precalificaciones As ICollection(Of precalificaciones)
         Get
             Return _precalificaciones
@@ -1320,7 +1322,7 @@ End Class
         End Set
     End Property
 
-    Private _documentosporalumno As ICollection(Of documentosporalumno) = New List(Of documentosporalumno)
+    Private _documentosporalumno As ICollection(Of documentosporalumno) = New ObservableCollection(Of documentosporalumno)
     <InverseProperty("alumnosdegrupos")> Public Overridable Property documentosporalumno As ICollection(Of documentosporalumno)
         Get
             Return _documentosporalumno
@@ -1658,7 +1660,7 @@ End Class
         End Set
     End Property
 
-    Private _documentoslistaespera As ICollection(Of documentoslistaespera) = New List(Of documentoslistaespera)
+    Private _documentoslistaespera As ICollection(Of documentoslistaespera) = New ObservableCollection(Of documentoslistaespera)
     <InverseProperty("alumnoslistaespera")> Public Overridable Property documentoslistaespera As ICollection(Of documentoslistaespera)
         Get
             Return _documentoslistaespera
@@ -1976,7 +1978,7 @@ End Class
         End Set
     End Property
 
-    Private _objetivosporalumnoclaserefuerzo As ICollection(Of objetivosporalumnoclaserefuerzo) = New List(Of objetivosporalumnoclaserefuerzo)
+    Private _objetivosporalumnoclaserefuerzo As ICollection(Of objetivosporalumnoclaserefuerzo) = New ObservableCollection(Of objetivosporalumnoclaserefuerzo)
     <InverseProperty("alumnosrefuerzos")> Public Overridable Property objetivosporalumnoclaserefuerzo As ICollection(Of objetivosporalumnoclaserefuerzo)
         Get
             Return _objetivosporalumnoclaserefuerzo
@@ -2624,7 +2626,7 @@ End Class
         End Set
     End Property
 
-    Private _recibos As ICollection(Of recibos) = New List(Of recibos)
+    Private _recibos As ICollection(Of recibos) = New ObservableCollection(Of recibos)
     <InverseProperty("cajas")> Public Overridable Property recibos As ICollection(Of recibos)
         Get
             Return _recibos
@@ -4020,7 +4022,7 @@ End Class
         End Set
     End Property
 
-    Private _calificacionesobjetivosporalumno As ICollection(Of calificacionesobjetivosporalumno) = New List(Of calificacionesobjetivosporalumno)
+    Private _calificacionesobjetivosporalumno As ICollection(Of calificacionesobjetivosporalumno) = New ObservableCollection(Of calificacionesobjetivosporalumno)
     <InverseProperty("calificacionesporunidad")> Public Overridable Property calificacionesobjetivosporalumno As ICollection(Of calificacionesobjetivosporalumno)
         Get
             Return _calificacionesobjetivosporalumno
@@ -4094,7 +4096,7 @@ End Class
         End Set
     End Property
 
-    Private _cajas As ICollection(Of cajas) = New List(Of cajas)
+    Private _cajas As ICollection(Of cajas) = New ObservableCollection(Of cajas)
     <InverseProperty("centrosacademicos")> Public Overridable Property cajas As ICollection(Of cajas)
         Get
             Return _cajas
@@ -4212,7 +4214,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnos As ICollection(Of alumnos) = New List(Of alumnos)
+    Private _alumnos As ICollection(Of alumnos) = New ObservableCollection(Of alumnos)
     <InverseProperty("centrosescolares")> Public Overridable Property alumnos As ICollection(Of alumnos)
         Get
             Return _alumnos
@@ -4696,7 +4698,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosclases As ICollection(Of alumnosclases) = New List(Of alumnosclases)
+    Private _alumnosclases As ICollection(Of alumnosclases) = New ObservableCollection(Of alumnosclases)
     <InverseProperty("clases")> Public Overridable Property alumnosclases As ICollection(Of alumnosclases)
         Get
             Return _alumnosclases
@@ -4706,7 +4708,7 @@ End Class
         End Set
     End Property
 
-    Private _profesoresclases As ICollection(Of profesoresclases) = New List(Of profesoresclases)
+    Private _profesoresclases As ICollection(Of profesoresclases) = New ObservableCollection(Of profesoresclases)
     <InverseProperty("clases")> Public Overridable Property profesoresclases As ICollection(Of profesoresclases)
         Get
             Return _profesoresclases
@@ -4716,7 +4718,7 @@ End Class
         End Set
     End Property
 
-    Private _expedientesclases As ICollection(Of expedientesclases) = New List(Of expedientesclases)
+    Private _expedientesclases As ICollection(Of expedientesclases) = New ObservableCollection(Of expedientesclases)
     <InverseProperty("clases")> Public Overridable Property expedientesclases As ICollection(Of expedientesclases)
         Get
             Return _expedientesclases
@@ -4726,7 +4728,7 @@ End Class
         End Set
     End Property
 
-    Private _evaluaciones As ICollection(Of evaluaciones) = New List(Of evaluaciones)
+    Private _evaluaciones As ICollection(Of evaluaciones) = New ObservableCollection(Of evaluaciones)
     <InverseProperty("clases")> Public Overridable Property evaluaciones As ICollection(Of evaluaciones)
         Get
             Return _evaluaciones
@@ -4736,7 +4738,7 @@ End Class
         End Set
     End Property
 
-    Private _preevaluaciones As ICollection(Of preevaluaciones) = New List(Of preevaluaciones)
+    Private _preevaluaciones As ICollection(Of preevaluaciones) = New ObservableCollection(Of preevaluaciones)
     <InverseProperty("clases")> Public Overridable Property preevaluaciones As ICollection(Of preevaluaciones)
         Get
             Return _preevaluaciones
@@ -4746,7 +4748,7 @@ End Class
         End Set
     End Property
 
-    Private _evaluacionespersonalizadas As ICollection(Of evaluacionespersonalizadas) = New List(Of evaluacionespersonalizadas)
+    Private _evaluacionespersonalizadas As ICollection(Of evaluacionespersonalizadas) = New ObservableCollection(Of evaluacionespersonalizadas)
     <InverseProperty("clases")> Public Overridable Property evaluacionespersonalizadas As ICollection(Of evaluacionespersonalizadas)
         Get
             Return _evaluacionespersonalizadas
@@ -4756,7 +4758,7 @@ End Class
         End Set
     End Property
 
-    Private _programacion As ICollection(Of programacion) = New List(Of programacion)
+    Private _programacion As ICollection(Of programacion) = New ObservableCollection(Of programacion)
     <InverseProperty("clases")> Public Overridable Property programacion As ICollection(Of programacion)
         Get
             Return _programacion
@@ -4766,7 +4768,7 @@ End Class
         End Set
     End Property
 
-    Private _calificacionesporunidad As ICollection(Of calificacionesporunidad) = New List(Of calificacionesporunidad)
+    Private _calificacionesporunidad As ICollection(Of calificacionesporunidad) = New ObservableCollection(Of calificacionesporunidad)
     <InverseProperty("clases")> Public Overridable Property calificacionesporunidad As ICollection(Of calificacionesporunidad)
         Get
             Return _calificacionesporunidad
@@ -4776,7 +4778,7 @@ End Class
         End Set
     End Property
 
-    Private _agenda As ICollection(Of agenda) = New List(Of agenda)
+    Private _agenda As ICollection(Of agenda) = New ObservableCollection(Of agenda)
     <InverseProperty("clases")> Public Overridable Property agenda As ICollection(Of agenda)
         Get
             Return _agenda
@@ -4990,7 +4992,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosrefuerzos As ICollection(Of alumnosrefuerzos) = New List(Of alumnosrefuerzos)
+    Private _alumnosrefuerzos As ICollection(Of alumnosrefuerzos) = New ObservableCollection(Of alumnosrefuerzos)
     <InverseProperty("clasesrefuerzo")> Public Overridable Property alumnosrefuerzos As ICollection(Of alumnosrefuerzos)
         Get
             Return _alumnosrefuerzos
@@ -5164,7 +5166,7 @@ End Class
         End Set
     End Property
 
-    Private _facturas As ICollection(Of facturas) = New List(Of facturas)
+    Private _facturas As ICollection(Of facturas) = New ObservableCollection(Of facturas)
     <InverseProperty("clientes")> Public Overridable Property facturas As ICollection(Of facturas)
         Get
             Return _facturas
@@ -5174,7 +5176,7 @@ End Class
         End Set
     End Property
 
-    Private _albaranestrabajo As ICollection(Of albaranestrabajo) = New List(Of albaranestrabajo)
+    Private _albaranestrabajo As ICollection(Of albaranestrabajo) = New ObservableCollection(Of albaranestrabajo)
     <InverseProperty("clientes")> Public Overridable Property albaranestrabajo As ICollection(Of albaranestrabajo)
         Get
             Return _albaranestrabajo
@@ -5376,7 +5378,7 @@ End Class
         End Set
     End Property
 
-    Private _matriculas As ICollection(Of matriculas) = New List(Of matriculas)
+    Private _matriculas As ICollection(Of matriculas) = New ObservableCollection(Of matriculas)
     <InverseProperty("convocatoriastrinity")> Public Overridable Property matriculas As ICollection(Of matriculas)
         Get
             Return _matriculas
@@ -5386,7 +5388,7 @@ End Class
         End Set
     End Property
 
-    Private _expedientesconvocatorias As ICollection(Of expedientesconvocatorias) = New List(Of expedientesconvocatorias)
+    Private _expedientesconvocatorias As ICollection(Of expedientesconvocatorias) = New ObservableCollection(Of expedientesconvocatorias)
     <InverseProperty("convocatoriastrinity")> Public Overridable Property expedientesconvocatorias As ICollection(Of expedientesconvocatorias)
         Get
             Return _expedientesconvocatorias
@@ -5748,7 +5750,7 @@ End Class
         End Set
     End Property
 
-    Private _matriculas As ICollection(Of matriculas) = New List(Of matriculas)
+    Private _matriculas As ICollection(Of matriculas) = New ObservableCollection(Of matriculas)
     <InverseProperty("cursos")> Public Overridable Property matriculas As ICollection(Of matriculas)
         Get
             Return _matriculas
@@ -5758,7 +5760,7 @@ End Class
         End Set
     End Property
 
-    Private _clases As ICollection(Of clases) = New List(Of clases)
+    Private _clases As ICollection(Of clases) = New ObservableCollection(Of clases)
     <InverseProperty("cursos")> Public Overridable Property clases As ICollection(Of clases)
         Get
             Return _clases
@@ -6440,7 +6442,7 @@ End Class
         End Set
     End Property
 
-    Private _calificaciones As ICollection(Of calificaciones) = New List(Of calificaciones)
+    Private _calificaciones As ICollection(Of calificaciones) = New ObservableCollection(Of calificaciones)
     <InverseProperty("evaluaciones")> Public Overridable Property calificaciones As ICollection(Of calificaciones)
         Get
             Return _calificaciones
@@ -6514,7 +6516,7 @@ End Class
         End Set
     End Property
 
-    Private _conceptosaevaluar As ICollection(Of conceptosaevaluar) = New List(Of conceptosaevaluar)
+    Private _conceptosaevaluar As ICollection(Of conceptosaevaluar) = New ObservableCollection(Of conceptosaevaluar)
     <InverseProperty("evaluacionespersonalizadas")> Public Overridable Property conceptosaevaluar As ICollection(Of conceptosaevaluar)
         Get
             Return _conceptosaevaluar
@@ -6524,7 +6526,7 @@ End Class
         End Set
     End Property
 
-    Private _calificacionesporalumnoyconcepto As ICollection(Of calificacionesporalumnoyconcepto) = New List(Of calificacionesporalumnoyconcepto)
+    Private _calificacionesporalumnoyconcepto As ICollection(Of calificacionesporalumnoyconcepto) = New ObservableCollection(Of calificacionesporalumnoyconcepto)
     <InverseProperty("evaluacionespersonalizadas")> Public Overridable Property calificacionesporalumnoyconcepto As ICollection(Of calificacionesporalumnoyconcepto)
         Get
             Return _calificacionesporalumnoyconcepto
@@ -6534,7 +6536,7 @@ End Class
         End Set
     End Property
 
-    Private _observacionesevaluacionespersonalizadas As ICollection(Of observacionesevaluacionespersonalizadas) = New List(Of observacionesevaluacionespersonalizadas)
+    Private _observacionesevaluacionespersonalizadas As ICollection(Of observacionesevaluacionespersonalizadas) = New ObservableCollection(Of observacionesevaluacionespersonalizadas)
     <InverseProperty("evaluacionespersonalizadas")> Public Overridable Property observacionesevaluacionespersonalizadas As ICollection(Of observacionesevaluacionespersonalizadas)
         Get
             Return _observacionesevaluacionespersonalizadas
@@ -7278,7 +7280,7 @@ End Class
         End Set
     End Property
 
-    Private _matriculas1 As ICollection(Of matriculas) = New List(Of matriculas)
+    Private _matriculas1 As ICollection(Of matriculas) = New ObservableCollection(Of matriculas)
     <InverseProperty("facturas1")> Public Overridable Property matriculas1 As ICollection(Of matriculas)
         Get
             Return _matriculas1
@@ -7288,7 +7290,7 @@ End Class
         End Set
     End Property
 
-    Private _detallesfacturas As ICollection(Of detallesfacturas) = New List(Of detallesfacturas)
+    Private _detallesfacturas As ICollection(Of detallesfacturas) = New ObservableCollection(Of detallesfacturas)
     <InverseProperty("facturas")> Public Overridable Property detallesfacturas As ICollection(Of detallesfacturas)
         Get
             Return _detallesfacturas
@@ -7298,7 +7300,7 @@ End Class
         End Set
     End Property
 
-    Private _recibos As ICollection(Of recibos) = New List(Of recibos)
+    Private _recibos As ICollection(Of recibos) = New ObservableCollection(Of recibos)
     <InverseProperty("facturas")> Public Overridable Property recibos As ICollection(Of recibos)
         Get
             Return _recibos
@@ -7308,7 +7310,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New List(Of alumnosdegrupos)
+    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New ObservableCollection(Of alumnosdegrupos)
     <InverseProperty("facturas")> Public Overridable Property alumnosdegrupos As ICollection(Of alumnosdegrupos)
         Get
             Return _alumnosdegrupos
@@ -7620,7 +7622,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New List(Of alumnosdegrupos)
+    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New ObservableCollection(Of alumnosdegrupos)
     <InverseProperty("familias")> Public Overridable Property alumnosdegrupos As ICollection(Of alumnosdegrupos)
         Get
             Return _alumnosdegrupos
@@ -7630,7 +7632,7 @@ End Class
         End Set
     End Property
 
-    Private _expedientesfamilias As ICollection(Of expedientesfamilias) = New List(Of expedientesfamilias)
+    Private _expedientesfamilias As ICollection(Of expedientesfamilias) = New ObservableCollection(Of expedientesfamilias)
     <InverseProperty("familias")> Public Overridable Property expedientesfamilias As ICollection(Of expedientesfamilias)
         Get
             Return _expedientesfamilias
@@ -7826,7 +7828,7 @@ End Class
         End Set
     End Property
 
-    Private _clasesrefuerzo As ICollection(Of clasesrefuerzo) = New List(Of clasesrefuerzo)
+    Private _clasesrefuerzo As ICollection(Of clasesrefuerzo) = New ObservableCollection(Of clasesrefuerzo)
     <InverseProperty("gruporefuerzo")> Public Overridable Property clasesrefuerzo As ICollection(Of clasesrefuerzo)
         Get
             Return _clasesrefuerzo
@@ -7836,7 +7838,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo) = New List(Of alumnosgruporefuerzo)
+    Private _alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo) = New ObservableCollection(Of alumnosgruporefuerzo)
     <InverseProperty("gruporefuerzo")> Public Overridable Property alumnosgruporefuerzo As ICollection(Of alumnosgruporefuerzo)
         Get
             Return _alumnosgruporefuerzo
@@ -7900,7 +7902,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New List(Of alumnosdegrupos)
+    Private _alumnosdegrupos As ICollection(Of alumnosdegrupos) = New ObservableCollection(Of alumnosdegrupos)
     <InverseProperty("gruposalumnos")> Public Overridable Property alumnosdegrupos As ICollection(Of alumnosdegrupos)
         Get
             Return _alumnosdegrupos
@@ -7910,7 +7912,7 @@ End Class
         End Set
     End Property
 
-    Private _documentosgruposalumnos As ICollection(Of documentosgruposalumnos) = New List(Of documentosgruposalumnos)
+    Private _documentosgruposalumnos As ICollection(Of documentosgruposalumnos) = New ObservableCollection(Of documentosgruposalumnos)
     <InverseProperty("gruposalumnos")> Public Overridable Property documentosgruposalumnos As ICollection(Of documentosgruposalumnos)
         Get
             Return _documentosgruposalumnos
@@ -7920,7 +7922,7 @@ End Class
         End Set
     End Property
 
-    Private _documentosporalumno As ICollection(Of documentosporalumno) = New List(Of documentosporalumno)
+    Private _documentosporalumno As ICollection(Of documentosporalumno) = New ObservableCollection(Of documentosporalumno)
     <InverseProperty("gruposalumnos")> Public Overridable Property documentosporalumno As ICollection(Of documentosporalumno)
         Get
             Return _documentosporalumno
@@ -7930,7 +7932,7 @@ End Class
         End Set
     End Property
 
-    Private _programacionpedagogica_ce As ICollection(Of programacionpedagogica_ce) = New List(Of programacionpedagogica_ce)
+    Private _programacionpedagogica_ce As ICollection(Of programacionpedagogica_ce) = New ObservableCollection(Of programacionpedagogica_ce)
     <InverseProperty("gruposalumnos")> Public Overridable Property programacionpedagogica_ce As ICollection(Of programacionpedagogica_ce)
         Get
             Return _programacionpedagogica_ce
@@ -7940,7 +7942,7 @@ End Class
         End Set
     End Property
 
-    Private _documentacioninternaviajes As ICollection(Of documentacioninternaviajes) = New List(Of documentacioninternaviajes)
+    Private _documentacioninternaviajes As ICollection(Of documentacioninternaviajes) = New ObservableCollection(Of documentacioninternaviajes)
     <InverseProperty("gruposalumnos")> Public Overridable Property documentacioninternaviajes As ICollection(Of documentacioninternaviajes)
         Get
             Return _documentacioninternaviajes
@@ -7950,7 +7952,7 @@ End Class
         End Set
     End Property
 
-    Private _informaciongeneralviajes As ICollection(Of informaciongeneralviajes) = New List(Of informaciongeneralviajes)
+    Private _informaciongeneralviajes As ICollection(Of informaciongeneralviajes) = New ObservableCollection(Of informaciongeneralviajes)
     <InverseProperty("gruposalumnos")> Public Overridable Property informaciongeneralviajes As ICollection(Of informaciongeneralviajes)
         Get
             Return _informaciongeneralviajes
@@ -7960,7 +7962,7 @@ End Class
         End Set
     End Property
 
-    Private _lugaresdeinteresgrupos As ICollection(Of lugaresdeinteresgrupos) = New List(Of lugaresdeinteresgrupos)
+    Private _lugaresdeinteresgrupos As ICollection(Of lugaresdeinteresgrupos) = New ObservableCollection(Of lugaresdeinteresgrupos)
     <InverseProperty("gruposalumnos")> Public Overridable Property lugaresdeinteresgrupos As ICollection(Of lugaresdeinteresgrupos)
         Get
             Return _lugaresdeinteresgrupos
@@ -7970,7 +7972,7 @@ End Class
         End Set
     End Property
 
-    Private _programaciondiaria_ce As ICollection(Of programaciondiaria_ce) = New List(Of programaciondiaria_ce)
+    Private _programaciondiaria_ce As ICollection(Of programaciondiaria_ce) = New ObservableCollection(Of programaciondiaria_ce)
     <InverseProperty("gruposalumnos")> Public Overridable Property programaciondiaria_ce As ICollection(Of programaciondiaria_ce)
         Get
             Return _programaciondiaria_ce
@@ -7980,7 +7982,7 @@ End Class
         End Set
     End Property
 
-    Private _mensajesagrupos As ICollection(Of mensajesagrupos) = New List(Of mensajesagrupos)
+    Private _mensajesagrupos As ICollection(Of mensajesagrupos) = New ObservableCollection(Of mensajesagrupos)
     <InverseProperty("gruposalumnos")> Public Overridable Property mensajesagrupos As ICollection(Of mensajesagrupos)
         Get
             Return _mensajesagrupos
@@ -7990,7 +7992,7 @@ End Class
         End Set
     End Property
 
-    Private _agendagruposalumnos As ICollection(Of agendagruposalumnos) = New List(Of agendagruposalumnos)
+    Private _agendagruposalumnos As ICollection(Of agendagruposalumnos) = New ObservableCollection(Of agendagruposalumnos)
     <InverseProperty("gruposalumnos")> Public Overridable Property agendagruposalumnos As ICollection(Of agendagruposalumnos)
         Get
             Return _agendagruposalumnos
@@ -8168,7 +8170,7 @@ End Class
         End Set
     End Property
 
-    Private _transportes As ICollection(Of transportes) = New List(Of transportes)
+    Private _transportes As ICollection(Of transportes) = New ObservableCollection(Of transportes)
     <InverseProperty("grupostransportes")> Public Overridable Property transportes As ICollection(Of transportes)
         Get
             Return _transportes
@@ -8404,7 +8406,7 @@ End Class
         End Set
     End Property
 
-    Private _unidades As ICollection(Of unidades) = New List(Of unidades)
+    Private _unidades As ICollection(Of unidades) = New ObservableCollection(Of unidades)
     <InverseProperty("libros")> Public Overridable Property unidades As ICollection(Of unidades)
         Get
             Return _unidades
@@ -8976,7 +8978,7 @@ End Class
         End Set
     End Property
 
-    Private _facturas As ICollection(Of facturas) = New List(Of facturas)
+    Private _facturas As ICollection(Of facturas) = New ObservableCollection(Of facturas)
     <InverseProperty("matriculas")> Public Overridable Property facturas As ICollection(Of facturas)
         Get
             Return _facturas
@@ -8986,7 +8988,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnosclases As ICollection(Of alumnosclases) = New List(Of alumnosclases)
+    Private _alumnosclases As ICollection(Of alumnosclases) = New ObservableCollection(Of alumnosclases)
     <InverseProperty("matriculas")> Public Overridable Property alumnosclases As ICollection(Of alumnosclases)
         Get
             Return _alumnosclases
@@ -9476,7 +9478,7 @@ End Class
         End Set
     End Property
 
-    Private _codigospostales As ICollection(Of codigospostales) = New List(Of codigospostales)
+    Private _codigospostales As ICollection(Of codigospostales) = New ObservableCollection(Of codigospostales)
     <InverseProperty("municipios")> Public Overridable Property codigospostales As ICollection(Of codigospostales)
         Get
             Return _codigospostales
@@ -9580,7 +9582,7 @@ End Class
         End Set
     End Property
 
-    Private _clases As ICollection(Of clases) = New List(Of clases)
+    Private _clases As ICollection(Of clases) = New ObservableCollection(Of clases)
     <InverseProperty("nivelestrinity")> Public Overridable Property clases As ICollection(Of clases)
         Get
             Return _clases
@@ -9590,7 +9592,7 @@ End Class
         End Set
     End Property
 
-    Private _unidades As ICollection(Of unidades) = New List(Of unidades)
+    Private _unidades As ICollection(Of unidades) = New ObservableCollection(Of unidades)
     <InverseProperty("nivelestrinity")> Public Overridable Property unidades As ICollection(Of unidades)
         Get
             Return _unidades
@@ -10374,7 +10376,7 @@ End Class
         End Set
     End Property
 
-    Private _precalificaciones As ICollection(Of precalificaciones) = New List(Of precalificaciones)
+    Private _precalificaciones As ICollection(Of precalificaciones) = New ObservableCollection(Of precalificaciones)
     <InverseProperty("preevaluaciones")> Public Overridable Property precalificaciones As ICollection(Of precalificaciones)
         Get
             Return _precalificaciones
@@ -10548,7 +10550,7 @@ End Class
         End Set
     End Property
 
-    Private _alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes) = New List(Of alumnospreparacionesexamenes)
+    Private _alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes) = New ObservableCollection(Of alumnospreparacionesexamenes)
     <InverseProperty("preparacionesexamenes")> Public Overridable Property alumnospreparacionesexamenes As ICollection(Of alumnospreparacionesexamenes)
         Get
             Return _alumnospreparacionesexamenes
@@ -10558,7 +10560,7 @@ End Class
         End Set
     End Property
 
-    Private _documentospreparacionesexamenes As ICollection(Of documentospreparacionesexamenes) = New List(Of documentospreparacionesexamenes)
+    Private _documentospreparacionesexamenes As ICollection(Of documentospreparacionesexamenes) = New ObservableCollection(Of documentospreparacionesexamenes)
     <InverseProperty("preparacionesexamenes")> Public Overridable Property documentospreparacionesexamenes As ICollection(Of documentospreparacionesexamenes)
         Get
             Return _documentospreparacionesexamenes
@@ -10702,7 +10704,7 @@ End Class
         End Set
     End Property
 
-    Private _movimientosproductos As ICollection(Of movimientosproductos) = New List(Of movimientosproductos)
+    Private _movimientosproductos As ICollection(Of movimientosproductos) = New ObservableCollection(Of movimientosproductos)
     <InverseProperty("productos")> Public Overridable Property movimientosproductos As ICollection(Of movimientosproductos)
         Get
             Return _movimientosproductos
@@ -10712,7 +10714,7 @@ End Class
         End Set
     End Property
 
-    Private _stocks As ICollection(Of stocks) = New List(Of stocks)
+    Private _stocks As ICollection(Of stocks) = New ObservableCollection(Of stocks)
     <InverseProperty("productos")> Public Overridable Property stocks As ICollection(Of stocks)
         Get
             Return _stocks
@@ -10936,7 +10938,7 @@ End Class
         End Set
     End Property
 
-    Private _clases As ICollection(Of clases) = New List(Of clases)
+    Private _clases As ICollection(Of clases) = New ObservableCollection(Of clases)
     <InverseProperty("profesores")> Public Overridable Property clases As ICollection(Of clases)
         Get
             Return _clases
@@ -10946,7 +10948,7 @@ End Class
         End Set
     End Property
 
-    Private _expedientesprofesores As ICollection(Of expedientesprofesores) = New List(Of expedientesprofesores)
+    Private _expedientesprofesores As ICollection(Of expedientesprofesores) = New ObservableCollection(Of expedientesprofesores)
     <InverseProperty("profesores")> Public Overridable Property expedientesprofesores As ICollection(Of expedientesprofesores)
         Get
             Return _expedientesprofesores
@@ -10956,7 +10958,7 @@ End Class
         End Set
     End Property
 
-    Private _faltasasistenciaprofesores As ICollection(Of faltasasistenciaprofesores) = New List(Of faltasasistenciaprofesores)
+    Private _faltasasistenciaprofesores As ICollection(Of faltasasistenciaprofesores) = New ObservableCollection(Of faltasasistenciaprofesores)
     <InverseProperty("profesores")> Public Overridable Property faltasasistenciaprofesores As ICollection(Of faltasasistenciaprofesores)
         Get
             Return _faltasasistenciaprofesores
@@ -10966,7 +10968,7 @@ End Class
         End Set
     End Property
 
-    Private _materialentregado As ICollection(Of materialentregado) = New List(Of materialentregado)
+    Private _materialentregado As ICollection(Of materialentregado) = New ObservableCollection(Of materialentregado)
     <InverseProperty("profesores")> Public Overridable Property materialentregado As ICollection(Of materialentregado)
         Get
             Return _materialentregado
@@ -10976,7 +10978,7 @@ End Class
         End Set
     End Property
 
-    Private _movimientosproductos As ICollection(Of movimientosproductos) = New List(Of movimientosproductos)
+    Private _movimientosproductos As ICollection(Of movimientosproductos) = New ObservableCollection(Of movimientosproductos)
     <InverseProperty("profesores")> Public Overridable Property movimientosproductos As ICollection(Of movimientosproductos)
         Get
             Return _movimientosproductos
@@ -11936,7 +11938,7 @@ End Class
         End Set
     End Property
 
-    Private _objetivosunidades As ICollection(Of objetivosunidades) = New List(Of objetivosunidades)
+    Private _objetivosunidades As ICollection(Of objetivosunidades) = New ObservableCollection(Of objetivosunidades)
     <InverseProperty("unidades")> Public Overridable Property objetivosunidades As ICollection(Of objetivosunidades)
         Get
             Return _objetivosunidades
@@ -12080,7 +12082,7 @@ End Class
         End Set
     End Property
 
-    Private _centrosacademicosautorizados As ICollection(Of centrosacademicosautorizados) = New List(Of centrosacademicosautorizados)
+    Private _centrosacademicosautorizados As ICollection(Of centrosacademicosautorizados) = New ObservableCollection(Of centrosacademicosautorizados)
     <InverseProperty("usuarios")> Public Overridable Property centrosacademicosautorizados As ICollection(Of centrosacademicosautorizados)
         Get
             Return _centrosacademicosautorizados
@@ -12090,7 +12092,7 @@ End Class
         End Set
     End Property
 
-    Private _profesores As ICollection(Of profesores) = New List(Of profesores)
+    Private _profesores As ICollection(Of profesores) = New ObservableCollection(Of profesores)
     <InverseProperty("usuarios")> Public Overridable Property profesores As ICollection(Of profesores)
         Get
             Return _profesores

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Session state that the start (dxwInicio) fills after the login, and the row type w.
+''' Session state that the start (dxwInicio) fills after the login, and w(Of T), a row that holds one value.
 ''' </summary>
 Partial Public Class Comun
     ''' <summary>

@@ -326,6 +326,9 @@ Partial Public Class ucClaseProfesor
 
 
             ObtieneAlumnos(Cla)
+            teTotalAlumnos.EditValue = ListAlumnos.Count
+            teTotalPlazasAula.EditValue = If(Cla.aulas Is Nothing, 0, Cla.aulas.NumeroPlazas)
+            tePlazasLibres.EditValue = teTotalPlazasAula.EditValue - teTotalAlumnos.EditValue
             ObtieneConvocatoriasTrinity(Cla)
             gcProgramacion.ItemsSource = Cla.programacion
 

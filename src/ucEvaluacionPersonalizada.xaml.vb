@@ -66,6 +66,8 @@ Partial Public Class ucEvaluacionPersonalizada
         Dim ra As evaluacionespersonalizadas
         Dim lcal As List(Of CalificacionPorAlumno)
         ra = DirectCast(apCL.DataContext, evaluacionespersonalizadas)
+        ' The cell being typed must reach its row before the values are read.
+        tvCalificaciones.CommitEditing()
         'aquí tiene que haber una validación respecto a si no se
         'indican más de las pruebas realizadas.
         lcal = DirectCast(gcCalificaciones.ItemsSource, List(Of bdGarlaVan.CalificacionPorAlumno))

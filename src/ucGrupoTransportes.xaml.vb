@@ -173,12 +173,9 @@ Public Class ucGrupoTransportes
                                                                  x.idTransporteEntregaViernes = pa.idTransporte
                                                         )).ToList).ToList
         Next
-        ' With no matching enrollments, the grid's ItemsSource is left as it was.
-        If alcl.Count > 0 Then
-            ' Keeps one enrollment per student. For example, a student with two enrollments that
-            ' both use stop 5 shows as one row.
-            gcAlumnos.ItemsSource = (From x In alcl Group By x.idAlumno Into Group Select Group.First).ToList
-        End If
+        ' Keeps one enrollment per student. For example, a student with two enrollments that
+        ' both use stop 5 shows as one row.
+        gcAlumnos.ItemsSource = (From x In alcl Group By x.idAlumno Into Group Select Group.First).ToList
     End Sub
 
 

@@ -159,6 +159,7 @@ Public Class ucModMovimientosCaja
     ''' checking clears both dates, so the pending view has no date limit.
     ''' </summary>
     Private Sub cbSoloPendientes_Checked(sender As Object, e As RoutedEventArgs)
+        If teFechaInicial Is Nothing Then Exit Sub ' IsChecked="True" of the XAML raises Checked inside InitializeComponent
         DatosCargados = False
         ' Now carries a time, but ObtieneMovimientos keeps only the day.
         If Not cbSoloPendientes.IsChecked And teFechaInicial.EditValue Is Nothing Then teFechaInicial.EditValue = Now

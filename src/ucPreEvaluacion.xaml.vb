@@ -295,9 +295,13 @@ Public Class ucPreEvaluacion
                     ' scores. Choosing a different class discards every existing row and score.
                     If (IsNothing(ErrorValidacion)) Then
                         If (IsNothing(e.Value)) Then
+                            bd.DetectChanges()
+                            For Each pc In clase.precalificaciones.ToList : bd.DeleteObject(pc) : Next
                             clase.precalificaciones.Clear()
                         Else
                             If (clase.idClase Is Nothing OrElse clase.idClase <> DirectCast(e.Value, Integer)) Then
+                                bd.DetectChanges()
+                                For Each pc In clase.precalificaciones.ToList : bd.DeleteObject(pc) : Next
                                 clase.precalificaciones.Clear()
                                 Dim idClaseNueva As Integer = CInt(e.Value)
                                 ' Only students still enrolled are included, meaning those with

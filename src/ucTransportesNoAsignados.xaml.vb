@@ -218,7 +218,7 @@ Partial Public Class ucTransportesNoAsignados
             Case 1
                 Try
                     'borrar todas las asignaciones de transporte
-                    Dim ListaTransportes = bd.transportes.Include(Function(x) x.enumeraciones).ToList.Where(Function(x) tsl5.Utilidades.IntervalosFechasCoincidentes(x.FechaInicio, x.FechaFin, Date.Today, Date.Today) And Not x.FechaBaja.HasValue).ToList
+                    Dim ListaTransportes = bd.transportes.Include(Function(x) x.enumeraciones).ToList.Where(Function(x) tsl5.Utilidades.IntervalosFechasCoincidentes(x.FechaInicio, x.FechaFin, Date.Today, Date.Today) And Not x.FechaBaja.HasValue And x.idLugar.HasValue).ToList
                     ' Any failure while clearing is ignored, and assignment still runs on whatever
                     ' is in the context.
                     Try

@@ -1,6 +1,6 @@
 ' Stand-in for tsWPF (tsWPF assembly): ApCabLin, the host of a record screen (IApCabLin). It puts
 ' the screen under a toolbar in a DocumentPanel, applies the screen's permissions, loads the record
-' (new or by key; a new one joins the screen's context at once), validates its fields, and saves
+' (new or by key; a new one joins the screen's context once loaded), validates its fields, and saves
 ' (AntesGuardar, refused while a validation error stands, SaveChanges, DespuesGuardar), deletes,
 ' prints templates and runs actions, raising the events the screens handle.
 Imports System.Data
@@ -158,10 +158,10 @@ Namespace tsWPF
         End Function
 
         ''' <summary>
-        ''' Loads a record through the screen (a new one, when Id is Nothing, is added to its entity
-        ''' set and its references follow its ids; an unsaved new record shown before leaves the
+        ''' Loads a record through the screen (an unsaved new record shown before leaves the
         ''' context), then its auxiliary data, sets the state (new when Id is Nothing, unless the
-        ''' screen set one) and raises EstadoCambiado, and updates the tab.
+        ''' screen set one) and raises EstadoCambiado; a new record is then added to its entity set
+        ''' and its references follow its ids; the tab is updated.
         ''' </summary>
         Private Sub CargaRegistro(Id As Object, BackGround As Boolean, Auxiliares As Boolean)
             Dim anterior = _Estado
@@ -172,10 +172,6 @@ Namespace tsWPF
             Try
                 DescartaNuevo()
                 DataContext = Pantalla.ObtieneDataContext(Id, BackGround)
-                If Id Is Nothing Then
-                    AgregaSiEsNuevo(DataContext)
-                    SigueReferencias()
-                End If
                 Dim fe = TryCast(Pantalla, FrameworkElement)
                 If fe IsNot Nothing Then fe.DataContext = DataContext
                 If Auxiliares Then Pantalla.EstableceOrigenDatosAuxiliares(BackGround)
@@ -186,6 +182,11 @@ Namespace tsWPF
             DocPanel.Tag = Etiqueta(Pantalla, ValorClave())
             AplicaPermisos()
             RaiseEvent EstadoCambiado(anterior, _Estado)
+            If Id Is Nothing Then
+                ' Joined after EstadoCambiado: what the screen attached first and replaced there stays out.
+                AgregaSiEsNuevo(DataContext)
+                SigueReferencias()
+            End If
             ActualizaPestaña()
         End Sub
 
@@ -312,7 +313,7 @@ Namespace tsWPF
             If valor IsNot Nothing Then CType(sender, BaseEdit).EditValue = valor
         End Sub
 
-        ''' <summary>A field of the record was stored: a new record's references follow its ids, then CampoActualizado.</summary>
+        ''' <summary>A field of the record was stored: references follow their ids, then CampoActualizado.</summary>
         Private Sub Editor_SourceUpdated(sender As Object, e As DataTransferEventArgs)
             If Not ValidarControles Then Return
             Dim fe = TryCast(e.TargetObject, FrameworkElement)
@@ -340,7 +341,7 @@ Namespace tsWPF
         End Sub
 
         ''' <summary>
-        ''' Saves the record: a new record's references follow its ids, AntesGuardar (any handler may
+        ''' Saves the record: references follow their ids, AntesGuardar (any handler may
         ''' cancel), refused with their messages while validation errors stand (a field's, or those
         ''' AntesGuardar added), SaveChanges on the screen's context, the state set to a stored
         ''' record, DespuesGuardar, and the other tabs marked for reloading unless
@@ -421,14 +422,20 @@ Namespace tsWPF
         End Sub
 
         ''' <summary>
-        ''' A new record's references follow its ids: each reference whose foreign key is set points
-        ''' at the record with that key (read from the database when the context does not hold it).
+        ''' References follow ids: once DetectChanges has seen the edits, each reference of a record
+        ''' added or changed in the context (the screen's record, stored or new, and the rows typed into
+        ''' its grids) whose foreign key is set points at the record with that key (read from the
+        ''' database when the context does not hold it).
         ''' </summary>
         Private Sub SigueReferencias()
-            Dim entrada As ObjectStateEntry = Nothing
-            If Contexto Is Nothing OrElse DataContext Is Nothing OrElse TypeOf DataContext Is IEnumerable OrElse
-               Not Contexto.ObjectStateManager.TryGetObjectStateEntry(DataContext, entrada) OrElse entrada.State <> EntityState.Added Then Return
+            If Contexto Is Nothing Then Return
             Contexto.DetectChanges()
+            For Each entrada In Contexto.ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Modified).Where(Function(x) Not x.IsRelationship AndAlso x.Entity IsNot Nothing).ToList
+                SigueReferencias(entrada)
+            Next
+        End Sub
+
+        Private Sub SigueReferencias(entrada As ObjectStateEntry)
             For Each nav In CType(entrada.EntitySet.ElementType, EntityType).NavigationProperties
                 Dim asociacion = CType(nav.RelationshipType, AssociationType)
                 Dim rc = asociacion.ReferentialConstraints.FirstOrDefault(Function(r) r.ToRole Is nav.FromEndMember)
@@ -444,8 +451,8 @@ Namespace tsWPF
                     First(Function(a) a.ElementType Is asociacion).AssociationSetEnds(rc.FromRole.Name).EntitySet
                 Dim principal As Object = Nothing
                 If Not Contexto.TryGetObjectByKey(New EntityKey(conjunto.EntityContainer.Name & "." & conjunto.Name, claves), principal) Then Continue For
-                Dim p = DataContext.GetType.GetProperty(nav.Name)
-                If p IsNot Nothing AndAlso p.CanWrite AndAlso p.GetValue(DataContext, Nothing) IsNot principal Then p.SetValue(DataContext, principal, Nothing)
+                Dim p = entrada.Entity.GetType.GetProperty(nav.Name)
+                If p IsNot Nothing AndAlso p.CanWrite AndAlso p.GetValue(entrada.Entity, Nothing) IsNot principal Then p.SetValue(entrada.Entity, principal, Nothing)
             Next
         End Sub
 

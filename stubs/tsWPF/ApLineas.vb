@@ -112,6 +112,7 @@ Namespace tsWPF
         ''' </summary>
         Private Sub PreparaRejilla()
             If _Rejilla Is Nothing Then Return
+            _Rejilla.SoloLectura = True
             _ColumnaSeleccion = _Rejilla.Columns.FirstOrDefault(Function(c) String.Equals(c.FieldName, CampoSeleccion, StringComparison.OrdinalIgnoreCase))
             If _ColumnaSeleccion Is Nothing Then
                 _ColumnaSeleccion = New GridColumn With {.FieldName = CampoSeleccion, .Header = "Seleccionar"}

@@ -61,6 +61,8 @@ Namespace tsWPF
 
         ''' <summary>The host's context: rows tracked by it are deleted through it.</summary>
         Friend Property Contexto As ObjectContext
+        ''' <summary>True for the list grid of an ApLineas: its generated columns are read-only.</summary>
+        Friend Property SoloLectura As Boolean
 
         Private _ColumnasGeneradas As Boolean
 
@@ -150,9 +152,11 @@ Namespace tsWPF
 
         ''' <summary>
         ''' Once the grid has rows of a known type, and unless AutoGenerateColumns is None or (KeepOld)
-        ''' it declares columns of its own (ApLineas' selection column aside): a read-only column for
-        ''' each simple property of the rows that has none, and, hidden (in the column chooser), one
-        ''' for each simple property of a record the rows refer to ("clases.DescripcionDetallada").
+        ''' it declares columns of its own (ApLineas' selection column aside): a column for each simple
+        ''' property of the rows that has none (editable where the property can be written, unless the
+        ''' grid is SoloLectura), and, hidden and read-only (in the column chooser), one for each simple
+        ''' property of a record the rows refer to ("clases.DescripcionDetallada"). Passwords and their
+        ''' hashes get no column.
         ''' </summary>
         Private Sub GeneraColumnas()
             If _ColumnasGeneradas OrElse AutoGenerateColumns = AutoGenerateColumnsMode.None Then Return
@@ -163,19 +167,19 @@ Namespace tsWPF
             _ColumnasGeneradas = True
             For Each p In Propiedades(tipo)
                 If EsSimple(p.PropertyType) Then
-                    AgregaColumna(p.Name, True)
+                    AgregaColumna(p.Name, True, SoloLectura OrElse Not p.CanWrite)
                 ElseIf Not GetType(IEnumerable).IsAssignableFrom(p.PropertyType) Then
                     For Each r In Propiedades(p.PropertyType).Where(Function(x) EsSimple(x.PropertyType))
-                        AgregaColumna(p.Name & "." & r.Name, False)
+                        AgregaColumna(p.Name & "." & r.Name, False, True)
                     Next
                 End If
             Next
         End Sub
 
-        Private Sub AgregaColumna(Campo As String, Visible As Boolean)
-            If Columns(Campo) IsNot Nothing Then Return
-            Columns.Add(New tsGridColumn With {.FieldName = Campo, .Header = Campo, .Visible = Visible, .ReadOnly = True,
-                                               .AllowEditing = DevExpress.Utils.DefaultBoolean.False})
+        Private Sub AgregaColumna(Campo As String, Visible As Boolean, SoloLectura As Boolean)
+            If Columns(Campo) IsNot Nothing OrElse Campo.IndexOf("passw", StringComparison.OrdinalIgnoreCase) >= 0 Then Return
+            Columns.Add(New tsGridColumn With {.FieldName = Campo, .Header = Campo, .Visible = Visible, .ReadOnly = SoloLectura,
+                                               .AllowEditing = If(SoloLectura, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.True)})
         End Sub
 
         ''' <summary>The type of the rows: the element type of the source, else that of its first row.</summary>
