@@ -134,6 +134,11 @@ Public Class ucPlantillas
             ' Guardar and the designer's SaveCommandHandler both write to PlantillaActual, so it
             ' must point at this template before any editor opens.
             PlantillaActual = Plantilla
+            ' A group chosen in the grid is known by its id until the row is saved: the group follows it.
+            If Plantilla.enumeraciones Is Nothing OrElse Plantilla.enumeraciones.idEnumeracion <> Plantilla.idGrupo Then
+                Dim idGrupo As Integer = Plantilla.idGrupo
+                Plantilla.enumeraciones = bd.enumeraciones.First(Function(x) x.idEnumeracion = idGrupo)
+            End If
             ' Mail-merge groups open the document editor with an empty list of the matching merge
             ' class, which supplies the field names. Every other group opens the report designer.
             Select Case Plantilla.enumeraciones.Codigo

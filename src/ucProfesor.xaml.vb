@@ -85,7 +85,7 @@ Partial Public Class ucProfesor
             Dim idGrupo As Integer = (From gu In bd.gruposusuarios Where gu.Descripcion = "PROFESORES").First.idGrupo
             Dim idGrupoBD As Integer = (From gB In bd.grupobd Where gB.Descripcion = "LECTURA/ESCRITURA").First.idGrupoBD
             If brx Is Nothing OrElse brx = "" Then
-                If bry.idUsuario Is Nothing Then
+                If bry.usuarios Is Nothing Then
                     bry.usuarios = New usuarios
                 End If
                 Dim p = bry.usuarios
@@ -112,7 +112,7 @@ Partial Public Class ucProfesor
                     apCL.ErroresValidacion.AgregaError(rp, Nothing)
                     Exit Sub
                 End If
-                If bry.idUsuario Is Nothing Then
+                If bry.usuarios Is Nothing Then
                     bry.usuarios = New usuarios
                 End If
                 Dim p = bry.usuarios

@@ -177,7 +177,7 @@ Namespace Convertidores
 
         Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements Windows.Data.IValueConverter.Convert
             Try
-                Dim alumnoClases As System.Data.Objects.DataClasses.EntityCollection(Of bdGarlaVan.alumnosclases) = CType(value, System.Data.Objects.DataClasses.EntityCollection(Of bdGarlaVan.alumnosclases))
+                Dim alumnoClases As IEnumerable(Of bdGarlaVan.alumnosclases) = CType(value, IEnumerable(Of bdGarlaVan.alumnosclases))
 
                 ' Only active enrolments that are not reinforcement are counted. The one with the
                 ' latest FechaInscripcion is shown.

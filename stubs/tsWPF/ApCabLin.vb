@@ -341,8 +341,9 @@ Namespace tsWPF
         End Sub
 
         ''' <summary>
-        ''' Saves the record: references follow their ids, AntesGuardar (any handler may
-        ''' cancel), refused with their messages while validation errors stand (a field's, or those
+        ''' Saves the record: rows being typed in its grids are committed, references follow their
+        ''' ids, AntesGuardar (any handler may cancel), refused with their messages while validation
+        ''' errors stand (a field's, or those
         ''' AntesGuardar added), SaveChanges on the screen's context, the state set to a stored
         ''' record, DespuesGuardar, and the other tabs marked for reloading unless
         ''' DeshabilitarRefrescarOtrasPestañas or SinRefrescarOtrasPestañas. Returns True when the
@@ -361,6 +362,7 @@ Namespace tsWPF
             Dim mensajes As New Hashtable
             Try
                 AgregaSiEsNuevo(DataContext)
+                TerminaEdicionRejillas()
                 SigueReferencias()
                 RaiseEvent AntesGuardar(sender, e, cancelar, mensajes)
                 If cancelar OrElse ErroresValidacion.Errores.Count > 0 Then
@@ -388,6 +390,15 @@ Namespace tsWPF
             End If
             Return False
         End Function
+
+        ''' <summary>A row still being typed in a grid of the screen (a toolbar click keeps the focus) is committed.</summary>
+        Private Sub TerminaEdicionRejillas()
+            Dim uc = TryCast(Pantalla, FrameworkElement)
+            If uc Is Nothing Then Return
+            For Each gc In Descendientes(uc).OfType(Of GridControl)().Where(Function(g) g.View IsNot Nothing)
+                gc.View.CommitEditing()
+            Next
+        End Sub
 
         ''' <summary>A record not yet tracked by the context is added to the entity set of its type.</summary>
         Private Sub AgregaSiEsNuevo(dc As Object)

@@ -153,10 +153,10 @@ Namespace tsWPF
         ''' <summary>
         ''' Once the grid has rows of a known type, and unless AutoGenerateColumns is None or (KeepOld)
         ''' it declares columns of its own (ApLineas' selection column aside): a column for each simple
-        ''' property of the rows that has none (editable where the property can be written, unless the
-        ''' grid is SoloLectura), and, hidden and read-only (in the column chooser), one for each simple
-        ''' property of a record the rows refer to ("clases.DescripcionDetallada"). Passwords and their
-        ''' hashes get no column.
+        ''' property of the rows that has none (editable where the property can be written and the view
+        ''' allows editing, unless the grid is SoloLectura), and, hidden and read-only (in the column
+        ''' chooser), one for each simple property of a record the rows refer to
+        ''' ("clases.DescripcionDetallada"). Passwords and their hashes get no column.
         ''' </summary>
         Private Sub GeneraColumnas()
             If _ColumnasGeneradas OrElse AutoGenerateColumns = AutoGenerateColumnsMode.None Then Return
@@ -179,7 +179,7 @@ Namespace tsWPF
         Private Sub AgregaColumna(Campo As String, Visible As Boolean, SoloLectura As Boolean)
             If Columns(Campo) IsNot Nothing OrElse Campo.IndexOf("passw", StringComparison.OrdinalIgnoreCase) >= 0 Then Return
             Columns.Add(New tsGridColumn With {.FieldName = Campo, .Header = Campo, .Visible = Visible, .ReadOnly = SoloLectura,
-                                               .AllowEditing = If(SoloLectura, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.True)})
+                                               .AllowEditing = If(SoloLectura, DevExpress.Utils.DefaultBoolean.False, DevExpress.Utils.DefaultBoolean.Default)})
         End Sub
 
         ''' <summary>The type of the rows: the element type of the source, else that of its first row.</summary>
