@@ -283,9 +283,9 @@ Public Class AgendaAcademia
                 If r.Fecha IsNot Nothing AndAlso r.HoraInicio IsNot Nothing AndAlso r.HoraFin IsNot Nothing Then
                     'Profesor Descripcion
                     DescripcionPreparacion = preparacionesexamenes.ObtieneListaAlumnos(r, ListaAlumnos)
-                    ' Centre and teacher are read directly with no placeholder text, so a
-                    ' preparation listed here needs both set.
-                    RegistrosAgenda.Add(CreaEvento("Preparación Exámen Alumnos ", DescripcionPreparacion, r.centrosacademicos.Descripcion, r.profesores.NombreCompleto, 2, CustomEvent.TipoAgenda.PREPARACION_EXAMEN_ALUMNOS, New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraInicio.Value.Hours, r.HoraInicio.Value.Minutes, 0), New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraFin.Value.Hours, r.HoraFin.Value.Minutes, 0), r.idPreparacionExamen))
+                    ' A missing centre or teacher is shown as placeholder text instead of being
+                    ' read through the navigation property.
+                    RegistrosAgenda.Add(CreaEvento("Preparación Exámen Alumnos ", DescripcionPreparacion, If(r.idCentroAcademico IsNot Nothing, r.centrosacademicos.Descripcion, "** SIN DEFINIR **"), If(r.idProfesor IsNot Nothing, r.profesores.NombreCompleto, "** SIN DEFINIR **"), 2, CustomEvent.TipoAgenda.PREPARACION_EXAMEN_ALUMNOS, New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraInicio.Value.Hours, r.HoraInicio.Value.Minutes, 0), New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraFin.Value.Hours, r.HoraFin.Value.Minutes, 0), r.idPreparacionExamen))
                 End If
             Next
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -323,7 +323,7 @@ Public Class AgendaAcademia
                     DescripcionRefuerzo = clasesrefuerzo.ObtieneListaAlumnos(r, ListaAlumnos)
                     ' The entry is marked REFUERZO_ALUMNOS, and that is what tells it apart from
                     ' preparations in Tipo.
-                    RegistrosAgenda.Add(CreaEvento("Preparación Exámen Alumnos ", DescripcionRefuerzo, r.centrosacademicos.Descripcion, r.profesores.NombreCompleto, 2, CustomEvent.TipoAgenda.REFUERZO_ALUMNOS, New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraInicio.Value.Hours, r.HoraInicio.Value.Minutes, 0), New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraFin.Value.Hours, r.HoraFin.Value.Minutes, 0), r.idClaseRefuerzo))
+                    RegistrosAgenda.Add(CreaEvento("Preparación Exámen Alumnos ", DescripcionRefuerzo, If(r.idCentroAcademico IsNot Nothing, r.centrosacademicos.Descripcion, "* No Asignado *"), If(r.idProfesor IsNot Nothing, r.profesores.NombreCompleto, "* No Asignado *"), 2, CustomEvent.TipoAgenda.REFUERZO_ALUMNOS, New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraInicio.Value.Hours, r.HoraInicio.Value.Minutes, 0), New Date(r.Fecha.Value.Year, r.Fecha.Value.Month, r.Fecha.Value.Day, r.HoraFin.Value.Hours, r.HoraFin.Value.Minutes, 0), r.idClaseRefuerzo))
                 End If
             Next
         Catch ex As Exception
