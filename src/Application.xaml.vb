@@ -49,7 +49,7 @@ Public Class Application
         Catch
         End Try
         Try
-            Dim ex As New Exception(e.Exception.Message + " -- " + e.Dispatcher.Thread.Name + " -- " + e.Exception.TargetSite.Name + " -- " + e.Exception.Source, e.Exception)
+            Dim ex As New Exception(e.Exception.Message + " -- " + e.Dispatcher.Thread.Name + " -- " + If(e.Exception.TargetSite Is Nothing, "", e.Exception.TargetSite.Name) + " -- " + e.Exception.Source, e.Exception)
             GeneraRegistroCorreoExcepcion(Nothing, ex, "UnhandledException", bs)
         Catch ex As Exception
         End Try
