@@ -35,7 +35,8 @@ Public Class ImageStreamProvider
         End If
 
         ' Throws if no student has this number.
-        Dim img = bd.alumnos.First(Function(x) x.idAlumno = idAlumno).ficheros.Fichero
+        Dim fic = bd.alumnos.First(Function(x) x.idAlumno = idAlumno).ficheros
+        Dim img = If(fic Is Nothing, Nothing, fic.Fichero)
         If img Is Nothing Then
             Return Nothing
         End If
@@ -46,6 +47,8 @@ Public Class ImageStreamProvider
         Dim mstream As New IO.MemoryStream
         ji.Save(mstream, Imaging.ImageFormat.Jpeg)
         img = mstream.ToArray
+        ji.Dispose()
+        im.Dispose()
 
         ' A new stream starts at position zero. The saved stream is left at its end.
         Return New IO.MemoryStream(img)
