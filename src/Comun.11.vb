@@ -11,10 +11,11 @@ Partial Public Class Comun
     ''' none matches, so nothing is saved.
     ''' </summary>
     Private Shared Sub DelegadoEliminarPlantilla(ByVal idDiseño As Integer)
-        Dim cnx As bdGarlaVan.calnoriaEntities = bdGarlaVan.Utilidades.NuevaConexion(bdGarlaVan.Utilidades.bbdd, False, False)
+        Using cnx As bdGarlaVan.calnoriaEntities = bdGarlaVan.Utilidades.NuevaConexion(bdGarlaVan.Utilidades.bbdd, False, False)
 
-        cnx.ficherosconfiguracion.DeleteObject((From x In cnx.ficherosconfiguracion Where x.idFicheroConfiguracion = idDiseño).First)
-        cnx.SaveChanges()
+            cnx.ficherosconfiguracion.DeleteObject((From x In cnx.ficherosconfiguracion Where x.idFicheroConfiguracion = idDiseño).First)
+            cnx.SaveChanges()
+        End Using
     End Sub
 
 #End Region
