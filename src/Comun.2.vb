@@ -27,9 +27,9 @@ Partial Public Class Comun
         ' has no row for this code.
         Dim P = From a In bd.autorizacionesusuarios Where (a.permisos.CodigoPermiso = Codigo And a.idUsuario = idUsuario)
         If P.Count = 0 Then
-            Dim idGrupo As Integer
-            ' Value throws if the user has no group.
-            idGrupo = bd.usuarios.Select(Function(u) u).First(Function(u) u.idUsuario = idUsuario).idGrupo.Value
+            Dim idGrupo As Integer?
+            ' A user with no group matches no group row, so has no rights.
+            idGrupo = bd.usuarios.Select(Function(u) u).First(Function(u) u.idUsuario = idUsuario).idGrupo
             Dim PG = From g In bd.autorizacionesgrupos Where (g.permisos.CodigoPermiso = Codigo And g.idGrupo = idGrupo)
             If PG.Count = 0 Then
                 Permisos.Consultar = False
@@ -88,8 +88,8 @@ Partial Public Class Comun
             Next
             Return PlantillasGrupos.OrderBy(Function(X) X.Descripcion).ToList
         Catch ex As Exception
-            ' Any failure returns Nothing, not an empty list.
-            Return Nothing
+            ' Any failure returns an empty list, which the callers' Count checks handle.
+            Return New List(Of Plantilla)
         End Try
     End Function
 
