@@ -101,7 +101,7 @@ Partial Public Class Comun
     Friend Shared Function GeneraNuevoFichero(ByVal Fichero As Byte(), NombreFichero As String, Descripcion As String, Tipo As Integer) As Integer
 
         Try
-            Dim db = Utilidades.NuevaConexion(Utilidades.bbdd)
+            Using db = Utilidades.NuevaConexion(Utilidades.bbdd)
             Dim NuevoFichero As New ficheros With {.Fecha = AhoraMysql(db),
                                                   .Descripcion = Descripcion,
                                                   .NombreFichero = NombreFichero,
@@ -112,6 +112,7 @@ Partial Public Class Comun
             ' The key is read after SaveChanges, when Entity Framework has filled in the
             ' generated id.
             Return NuevoFichero.idFichero
+            End Using
         Catch ex As Exception
             ' Keeps the original message and wraps the original exception as InnerException.
             Throw New Exception(ex.Message, ex)
