@@ -25,13 +25,16 @@ Partial Public Class Comun
     ''' including an unreachable server, falls back silently to this machine's local time.
     ''' </summary>
     Friend Shared Function AhoraMysql(Optional bdm3a As bdGarlaVan.m3academiaEntities = Nothing) As DateTime
+        Dim propia As Boolean = bdm3a Is Nothing
         Try
             ' With no context passed in, a new one is opened on the first configured database.
-            If bdm3a Is Nothing Then bdm3a = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
+            If propia Then bdm3a = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
             Dim fecha As DateTime = bdm3a.ExecuteStoreQuery(Of DateTime)("select now() as Ahora").First
             Return fecha
         Catch ex As Exception
             Return Now()
+        Finally
+            If propia AndAlso bdm3a IsNot Nothing Then bdm3a.Dispose()
         End Try
     End Function
 
@@ -80,7 +83,7 @@ Partial Public Class Comun
                 Dim ausu = From a In bd.autorizacionesusuarios Where (a.permisos.idPermiso = idPermiso) And (a.idUsuario = idUsuario)
                 If ausu.Count = 0 Then
                     'Si no tiene concedidos permisos para esta tarea busco los permisos del grupo al que pertenece
-                    Dim idGrupo As Integer = (From u In bd.usuarios Where u.idUsuario = idUsuario).First.idGrupo.Value
+                    Dim idGrupo As Integer? = (From u In bd.usuarios Where u.idUsuario = idUsuario).First.idGrupo
                     Dim ag = From g In bd.autorizacionesgrupos Where (g.permisos.idPermiso = idPermiso) And (g.idGrupo = idGrupo)
                     If ag.Count = 0 Then
                         Permisos.Consultar = False
@@ -143,7 +146,7 @@ Partial Public Class Comun
                 Dim ausu = From a In autorizacionesusuarios Where (a.permisos.idPermiso = idPermiso) And (a.idUsuario = idUsuario)
                 If ausu.Count = 0 Then
                     'Si no tiene concedidos permisos para esta tarea busco los permisos del grupo al que pertenece
-                    Dim idGrupo As Integer? = usuario.idGrupo.Value
+                    Dim idGrupo As Integer? = usuario.idGrupo
                     Dim ag = From g In autorizacionesgrupos Where (g.permisos.idPermiso = idPermiso) And (g.idGrupo = idGrupo)
                     If ag.Count = 0 Then
                         Permisos.Consultar = False

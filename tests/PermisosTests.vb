@@ -27,6 +27,9 @@ Public Class PermisosTests
         p = GarlaVan.Comun.ObtienePermisos(usuario, propias, grupo, Nothing, 2)
         Assert.False(p.Consultar)
 
+        p = GarlaVan.Comun.ObtienePermisos(New usuarios With {.idUsuario = 3, .Usuario = "luis"}, propias, grupo, 7, 3)
+        Assert.False(p.Consultar)
+
         p = GarlaVan.Comun.ObtienePermisos(New usuarios With {.Usuario = "Supervisor"}, New List(Of autorizacionesusuarios), New List(Of autorizacionesgrupos), Nothing, 1)
         Assert.True(p.Consultar AndAlso p.Exportar AndAlso p.Eliminar)
     End Sub
