@@ -42,7 +42,7 @@ Partial Public Class ucFactura
                     e.Cancel = True
                     e.Handled = True
                 End If
-            ElseIf e.Column.FieldName.ToLower = "fechadevolucion" And r.idMovimientoCierreDevolucion.HasValue OrElse r.idFicheroRemesa.HasValue Then
+            ElseIf e.Column.FieldName.ToLower = "fechadevolucion" AndAlso (r.idMovimientoCierreDevolucion.HasValue OrElse r.idFicheroRemesa.HasValue) Then
                 e.Cancel = True
                 e.Handled = True
             End If
@@ -111,7 +111,7 @@ Partial Public Class ucFactura
                     End If
                     ' A separate context lets the loaded copy be switched to Added and inserted as
                     ' a new invoice, while the original tracked in bd stays as it is.
-                    Dim bdnuevo = Utilidades.NuevaConexion(apCL.dcn.BasesDatos(0), False)
+                    Using bdnuevo = Utilidades.NuevaConexion(apCL.dcn.BasesDatos(0), False)
                     Dim bvtDif = (From fa In bdnuevo.facturas Where fa.idFactura = bvt.idFactura).First
                     ' Lines must be loaded before the state change so they are inserted with the
                     ' copy.
@@ -136,9 +136,9 @@ Partial Public Class ucFactura
                     bvtDif.Importe = bvtDif.Importe * -1
                     bvtDif.FechaPago = ahora
                     bvtDif.Observaciones = $"Devolución prefactura nº orden {bvt.idFactura.ToString}"
-                    ' Only a copy whose NumeroFactura is not Nothing gets a new number from the
+                    ' Only a copy whose NumeroFactura is neither Nothing nor empty gets a new number from the
                     ' original's series.
-                    If bvtDif.NumeroFactura IsNot Nothing OrElse bvtDif.NumeroFactura <> "" Then
+                    If bvtDif.NumeroFactura IsNot Nothing AndAlso bvtDif.NumeroFactura <> "" Then
                         bvtDif.NumeroFactura = Comun.ObtieneNumeroFactura(bvt.idSerieFactura, ahora)
                         bvtDif.FechaFactura = ahora
                         bvtDif.Observaciones = $"Devolución factura nº {bvt.NumeroFactura}"
@@ -149,12 +149,13 @@ Partial Public Class ucFactura
                     Dim win As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
                     ' Opens the negative copy for review.
                     Comun.AbrirUcCL(ucFact, win.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, bvtDif.idFactura, True)
-                    If bvtDif.NumeroFactura IsNot Nothing Then
+                    If bvtDif.NumeroFactura IsNot Nothing AndAlso bvtDif.NumeroFactura <> "" Then
                         bvt.Observaciones = $"Factura devuelta en factura nº {bvtDif.NumeroFactura}"
                     Else
                         bvt.Observaciones = $"Factura devuelta en prefactura nº orden {bvtDif.idFactura.ToString()}"
                     End If
                     bd.SaveChanges()
+                    End Using
                 End If
             End If
         Catch ex As Exception
