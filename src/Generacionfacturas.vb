@@ -244,7 +244,7 @@ Public Class Generacionfacturas
 
                         dfc.Precio = precio * pm
                         dfc.Importe = precio * pm
-                        dfc.Concepto = Prod.Descripcion & " Mensualidad " & tsl5.Utilidades.MesCastellano(Mes) & " " & String.Format("{0:0,0}", Año)
+                        dfc.Concepto = Prod.Descripcion & " Mensualidad " & tsl5.Utilidades.MesCastellano(Mes) & " " & String.Format("{0}", Año)
 
                         If matricula.alumnos.idTipoIRPF IsNot Nothing Then
                             fc.PorcentajeIRPF = matricula.alumnos.enumeraciones2.ValorNumerico1
