@@ -392,7 +392,7 @@ Public Class ucGrupoAlumnos
             go = (From g In bd.gruposalumnos Where g.idGrupo = idGrupo).First
             For Each a In (From x In go.alumnosdegrupos Where x.idFamilia IsNot Nothing AndAlso x.familias.FechaBaja IsNot Nothing).ToList
                 'añadir todas las familias a las que pertenezcan alguno de los alumnos asociados al grupo
-                familia.Add(a.familias)
+                If Not familia.Contains(a.familias) Then familia.Add(a.familias)
             Next
             Me.cbFamilia.ItemsSource = familia
         End If
@@ -465,7 +465,7 @@ Public Class ucGrupoAlumnos
             Comun.IniciaFichero(DocumentoActual.Fichero, DocumentoActual.NombreFichero)
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -533,7 +533,7 @@ Public Class ucGrupoAlumnos
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -546,7 +546,7 @@ Public Class ucGrupoAlumnos
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -563,7 +563,7 @@ Public Class ucGrupoAlumnos
                 gcDocumentacionInterna.RefreshRow(gcDocumentacionInterna.View.FocusedRowHandle)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -579,7 +579,7 @@ Public Class ucGrupoAlumnos
                 gcProgramacion.RefreshRow(gcProgramacion.View.FocusedRowHandle)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
