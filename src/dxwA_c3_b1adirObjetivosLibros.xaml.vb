@@ -36,11 +36,11 @@ Public Class dxwAñadirObjetivosLibros
             Next
 
             If _idNivelTrinity IsNot Nothing Then
-                ' Level objectives are appended after the book objectives, so an objective found
-                ' both ways appears twice.
+                ' Level objectives are appended after the book objectives, skipping any objective
+                ' already listed.
                 Dim _lous = _bd.objetivosunidades.Where(Function(x) x.unidades.idNivelTrinity = _idNivelTrinity).OrderBy(Function(x) x.unidades.Orden).ThenBy(Function(x) x.Orden).ToList
                 For Each lou In _lous
-                    lous.Add(lou)
+                    If Not lous.Any(Function(x) x.idObjetivoUnidad = lou.idObjetivoUnidad) Then lous.Add(lou)
                 Next
             End If
 
