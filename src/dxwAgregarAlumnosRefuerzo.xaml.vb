@@ -69,7 +69,7 @@ Public Class dxwAgregarAlumnosRefuerzo
 
             'Alumnos
             Dim Alumnos = (From x In _bd.alumnos
-                           Where x.FechaBaja Is Nothing).Include("alumnosclases.clases.profesores").Include("alumnosclases.clases.nivelestrinity").ToList.Where(Function(x) x.alumnosclases.Any(Function(ac) ac.FechaBaja Is Nothing And ac.ComoRefuerzo = False And idsClases.Contains(ac.idClase))).ToList()
+                           Where x.FechaBaja Is Nothing And x.idCentroAcademico = _idCentroAcademico).Include("alumnosclases.clases.profesores").Include("alumnosclases.clases.nivelestrinity").ToList.Where(Function(x) x.alumnosclases.Any(Function(ac) ac.FechaBaja Is Nothing And ac.ComoRefuerzo = False And idsClases.Contains(ac.idClase))).ToList()
 
             For Each alumno In Alumnos
                 Dim ar As New AlumnosRefuerzo
