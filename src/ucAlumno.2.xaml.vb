@@ -78,15 +78,16 @@ Partial Public Class ucAlumno
                 End If
             Else
                 Try
-                    Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(New MemoryStream(a.ficheros.Fichero))
+                    Using msOrigen As New MemoryStream(a.ficheros.Fichero), img As System.Drawing.Image = System.Drawing.Image.FromStream(msOrigen)
                     ' The image is resized if either side exceeds 300, for example 600x200. The
                     ' result is always re-saved as JPEG, whatever the original format.
                     If img.Width > 300 Or img.Height > 300 Then
-                        Dim im As System.Drawing.Image = ResizeImage(img, New System.Drawing.Size(300, 300), True)
-                        Dim ms As New System.IO.MemoryStream
+                        Using im As System.Drawing.Image = ResizeImage(img, New System.Drawing.Size(300, 300), True), ms As New System.IO.MemoryStream
                         im.Save(ms, ImageFormat.Jpeg)
                         a.ficheros.Fichero = ms.ToArray
+                        End Using
                     End If
+                    End Using
 
                 Catch ex As Exception
                     If Me.apCL.Estado = tsWPF.EstadosCablin.Insertar Then
