@@ -215,7 +215,7 @@ Partial Public Class ucAlumno
 
     ''' <summary>
     ''' Also called from the editor prompt with Nothing arguments, so it reads the grid's current
-    ''' item rather than the sender. Any error is swallowed without a message.
+    ''' item rather than the sender. Any error is shown as a message.
     ''' </summary>
     Private Sub VerDocumento(sender As Object, e As RoutedEventArgs)
         Dim doc As expedientes
@@ -225,7 +225,7 @@ Partial Public Class ucAlumno
             If doc Is Nothing Then Exit Sub
             IniciaFichero(doc.Fichero, doc.NombreFichero)
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Partial Public Class ucAlumno
             gcExpediente.View.CommitEditing()
             gcExpediente.RefreshRow(gcExpediente.View.FocusedRowHandle)
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 End Class
