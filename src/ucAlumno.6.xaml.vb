@@ -138,6 +138,8 @@ Partial Public Class ucAlumno
                     Dim ms As New MemoryStream
                     nBmp.Save(ms, ImageFormat.Jpeg)
                     Alumn.ficheros.Fichero = ms.ToArray
+                    nBmp.Dispose()
+                    bm.Dispose()
                     bm = Image.FromStream(New MemoryStream(Alumn.ficheros.Fichero))
                 End If
                 ' Each click turns the photo 90 degrees clockwise and saves it again as JPEG. Four
@@ -169,6 +171,7 @@ Partial Public Class ucAlumno
             Dim bitmap As Bitmap = Nothing
             bitmap = wcc.GetCurrentImage()
             bitmap.Save(ms, ImageFormat.Jpeg)
+            bitmap.Dispose()
             Dim bytes() As Byte
             bytes = ms.ToArray()
             ' A JPEG under 6144 bytes leads to one restart of the capture and a second grab. There
@@ -179,7 +182,9 @@ Partial Public Class ucAlumno
                 wcc.StartCapture(FoundDevices(FoundDevices.Count - 1))
                 System.Threading.Thread.Sleep(200)
                 bitmap = wcc.GetCurrentImage()
+                ms.SetLength(0)
                 bitmap.Save(ms, ImageFormat.Jpeg)
+                bitmap.Dispose()
                 bytes = ms.ToArray()
             End If
             Alumn.ficheros.Fichero = bytes
@@ -202,9 +207,9 @@ Partial Public Class ucAlumno
         Dim cColumn As String = e.Column.FieldName.ToLower
         Select Case cColumn
             Case "idniveltrinity"
-                ' Changing the Trinity level copies that level's price into the enrolment. First
-                ' throws if the level is not found.
-                Mat.PrecioTrinity = bd.nivelestrinity.First(Function(x) x.idNivel = Mat.idNivelTrinity).PrecioTrinity
+                ' Changing the Trinity level copies that level's price into the enrolment. A cleared
+                ' level keeps the price.
+                If Mat.idNivelTrinity.HasValue Then Mat.PrecioTrinity = bd.nivelestrinity.First(Function(x) x.idNivel = Mat.idNivelTrinity).PrecioTrinity
         End Select
     End Sub
 
