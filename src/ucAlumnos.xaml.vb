@@ -188,9 +188,9 @@ Public Class ucAlumnos
                             If hRecogida = t.Hora Then
                                 Recogida &= " Mar"
                             Else
-                                ' The "hh" format is a 12-hour clock, so a 15:30 transport is
-                                ' written as 03:30.
-                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm") & " Mar"
+                                ' The "HH" format is a 24-hour clock, so a 15:30 transport is
+                                ' written as 15:30.
+                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm") & " Mar"
                                 hRecogida = t.Hora
                             End If
                         End If
@@ -208,7 +208,7 @@ Public Class ucAlumnos
                                 Recogida &= " Mie"
                             Else
 
-                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm") & " Mie"
+                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm") & " Mie"
                                 hRecogida = t.Hora
                             End If
                         End If
@@ -225,7 +225,7 @@ Public Class ucAlumnos
                             If hRecogida = t.Hora Then
                                 Recogida &= " Jue"
                             Else
-                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm") & " Jue"
+                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm") & " Jue"
                                 hRecogida = t.Hora
                             End If
                         End If
@@ -235,19 +235,19 @@ Public Class ucAlumnos
                         Dim t = transportes.First(Function(x) x.idTransporte = ac.idTransporteRecogidaViernes)
                         If Recogida = "" Then
                             hRecogida = t.Hora
-                            If Recogida = "" Then Recogida = "Recogida: Vie " & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm")
+                            If Recogida = "" Then Recogida = "Recogida: Vie " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm")
                         Else
                             If hRecogida = t.Hora Then
-                                Recogida = Recogida & " Vie " & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm")
+                                Recogida = Recogida & " Vie " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm")
                             Else
-                                Recogida = Recogida & Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm") & " Vie"
+                                Recogida = Recogida & " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm") & " Vie"
                                 hRecogida = t.Hora
-                                Recogida &= Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm")
+                                Recogida &= " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm")
                             End If
                         End If
                     Else
                         If Recogida <> "" Then
-                            Recogida &= Date.Today.AddTicks(hRecogida.Ticks).ToString("hh:mm")
+                            Recogida &= " " & Date.Today.AddTicks(hRecogida.Ticks).ToString("HH:mm")
                         End If
                     End If
 
@@ -270,7 +270,7 @@ Public Class ucAlumnos
                             If hEntrega = t.Hora Then
                                 Entrega &= " Mar"
                             Else
-                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm") & " Mar"
+                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm") & " Mar"
                                 hEntrega = t.Hora
                             End If
                         End If
@@ -287,7 +287,7 @@ Public Class ucAlumnos
                             If hEntrega = t.Hora Then
                                 Entrega &= " Mie"
                             Else
-                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm") & " Mie"
+                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm") & " Mie"
                                 hEntrega = t.Hora
                             End If
                         End If
@@ -304,7 +304,7 @@ Public Class ucAlumnos
                             If hEntrega = t.Hora Then
                                 Entrega &= " Jue"
                             Else
-                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm") & " Jue"
+                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm") & " Jue"
                                 hEntrega = t.Hora
                             End If
                         End If
@@ -314,19 +314,19 @@ Public Class ucAlumnos
                         Dim t = transportes.First(Function(x) x.idTransporte = ac.idTransporteEntregaViernes)
                         If Entrega = "" Then
                             hEntrega = t.Hora
-                            If Entrega = "" Then Entrega = "Entrega: Vie " & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm")
+                            If Entrega = "" Then Entrega = "Entrega: Vie " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm")
                         Else
                             If hEntrega = t.Hora Then
-                                Entrega = Entrega & " Vie " & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm")
+                                Entrega = Entrega & " Vie " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm")
                             Else
-                                Entrega = Entrega & Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm") & " Vie"
+                                Entrega = Entrega & " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm") & " Vie"
                                 hEntrega = t.Hora
-                                Entrega &= Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm")
+                                Entrega &= " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm")
                             End If
                         End If
                     Else
                         If Entrega <> "" Then
-                            Entrega &= Date.Today.AddTicks(hEntrega.Ticks).ToString("hh:mm")
+                            Entrega &= " " & Date.Today.AddTicks(hEntrega.Ticks).ToString("HH:mm")
                         End If
                     End If
 
@@ -357,12 +357,12 @@ Public Class ucAlumnos
     End Sub
 
     ''' <summary>
-    ''' With Defecto set, the first selected row's student opens. Otherwise the clicked column
+    ''' With Defecto set, the clicked row's student opens. Otherwise the clicked column
     ''' decides what opens.
     ''' </summary>
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumno
+            Dim idAlumno As Integer = Celda.RowData.Row.idAlumno
             Comun.AbrirUcCL(New ucAlumno,
                             CType(Window.GetWindow(Me), dxwInicio).grupodoc,
                             Nothing,
@@ -377,7 +377,7 @@ Public Class ucAlumnos
             Select Case Celda.Column.FieldName.ToLower
                 Case "email1", "email2", "emailalumno"
                     ' Opens the system mail handler. Any failure to start it is ignored.
-                    Dim mailAddr = "mailto:" & Celda.Value.ToString
+                    Dim mailAddr = "mailto:" & Convert.ToString(Celda.Value)
                     Try
                         System.Diagnostics.Process.Start(mailAddr)
                     Catch
@@ -697,8 +697,8 @@ Public Class ucAlumnos
 
                     L.WriteLine("BEGIN:VCARD")
                     L.WriteLine("VERSION:3.0")
-                    L.WriteLine("N:" & alumno.Nombre & " " & alumno.Apellidos)
-                    L.WriteLine("FN:" & alumno.Apellidos & " " & alumno.Nombre & ";;;;")
+                    L.WriteLine("N:" & alumno.Apellidos & ";" & alumno.Nombre & ";;;")
+                    L.WriteLine("FN:" & alumno.Nombre & " " & alumno.Apellidos)
 
                     L.WriteLine("TEL;TYPE=CELL:" & tlf)
                     If alumno.email1.NothingAVacio <> "" Then
@@ -715,6 +715,7 @@ Public Class ucAlumnos
     End Sub
 
     Private Sub btEnviarCorreos_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim alumnos As List(Of alumnos) = ObtieneDataSource()
 
         Comun.EnviaCorreos2(bd,
@@ -728,6 +729,9 @@ Public Class ucAlumnos
               "ALUMNOS",
               Nothing,
               True)
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     ''' <summary>
@@ -824,10 +828,10 @@ Public Class ucAlumnos
     Private Function ObtieneDataSource() As List(Of alumnos)
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             ' In selection mode, the ticked rows are looked up over the whole loaded list, not
-            ' just the visible rows. The count check looks at the loaded list, so when rows
-            ' are loaded but none are ticked, an empty list is returned.
+            ' just the visible rows. The check requires at least one ticked row in the loaded
+            ' list.
             Dim dlg As List(Of vf_alumnosextendidos) = gc.DataContext
-            If dlg.Count = 0 Then
+            If dlg.Count = 0 OrElse Not dlg.Any(Function(x) ApLineas.ElementosSeleccionados.GetIsSelected(x.idAlumno)) Then
                 Throw New Exception("Marque primero los alumnos que quiere imprimir (Columna Seleccionar)")
             End If
 
@@ -869,6 +873,7 @@ Public Class ucAlumnos
     End Sub
 
     Private Sub btEnviarMensaje_Click(sender As Object, e As RoutedEventArgs)
+        Try
 
         Dim alumnos As List(Of alumnos) = ObtieneDataSource()
 
@@ -878,6 +883,9 @@ Public Class ucAlumnos
               "ALUMNOS",
               Nothing, True)
 
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
 
