@@ -27,15 +27,15 @@ Partial Public Class ucAlumnosListaEspera
     End Sub
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            ' Opens the waiting-list entry of the first selected row (the row has no student).
-            ' At least one row must be selected.
-            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumnoListaEspera
+            ' Opens the waiting-list entry of the clicked row (the row has no student).
+            Dim idAlumno As Integer = Celda.RowData.Row.idAlumnoListaEspera
             Dim uc As New ucAlumnoListaEspera
             Dim dxw As dxwInicio = DirectCast(Window.GetWindow(Me), dxwInicio)
             AbrirUcCL(uc, dxw.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, Nothing, ApLineas.dsc, OtrosParametros:=ApLineas.OtrosParametros, Id:=idAlumno)
         Else
             Select Case Celda.Column.FieldName.ToLower()
                 Case "email1"
+                    If Celda.Value Is Nothing Then Exit Select
                     Dim mailto As String = "mailto:" & Celda.Value.ToString
                     ' If no mail handler can be started, the error is swallowed and the user sees
                     ' nothing.
