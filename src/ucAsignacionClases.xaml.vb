@@ -216,9 +216,9 @@ Partial Public Class ucAsignacionClases
                 ' Observaciones matriculas
 
                 If cl.matriculas.Count > 0 Then
-                    ' Latest matricula by course start date. Guardar uses its idmatricula for new
-                    ' enrolments.
-                    Dim mf = CType(cl.matriculas.OrderByDescending(Function(x) x.cursos.FechaInicio).First, matriculas)
+                    ' Latest matricula of the selected course by course start date. Guardar uses its
+                    ' idmatricula for new enrolments.
+                    Dim mf = CType(cl.matriculas.Where(Function(x) x.cursos.Descripcion = CursoActual).OrderByDescending(Function(x) x.cursos.FechaInicio).First, matriculas)
                     auc4.Curso = mf.cursos.Descripcion
                     auc4.Observaciones = mf.Observaciones
                     auc4.MatriculaActual = mf
