@@ -19,11 +19,11 @@ Public Class ucAviso
         Dim reg As avisos = apCL.DataContext
 
         If apCL.Estado = EstadosCablin.AltaEnCurso Then
-            If reg.FechaProgramada.Value < Now Then
+            If Not reg.FechaProgramada.HasValue OrElse reg.FechaProgramada.Value < Now Then
                 ' As the first check, this starts a fresh error table. Later checks create one
                 ' only if it is still Nothing.
                 MensajesError = New Hashtable
-                MensajesError.Add("Almacenar-fechaprogramada", "La fecha programada no puede haber pasado.")
+                MensajesError.Add("Almacenar-fechaprogramada", If(reg.FechaProgramada.HasValue, "La fecha programada no puede haber pasado.", "La fecha programada es obligatoria."))
                 Cancelar = True
             End If
 
