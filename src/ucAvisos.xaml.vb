@@ -23,9 +23,9 @@ Public Class ucAvisos
     Public Sub EstableceDataContext(ByRef DataContext As Object, Optional BackGround As Boolean = False) Implements IApLineas.EstableceDataContext
         Try
             Dim cga As List(Of avisos)
-                ' When checked, only notices already due at the moment of the query are listed;
+                ' When unchecked, only notices already due at the moment of the query are listed;
                 ' each toggle reruns the query against the current time.
-                If cbIncluirTodos.IsChecked Then
+                If Not cbIncluirTodos.IsChecked.GetValueOrDefault() Then
                     ' ToList loads the rows here, so the grid gets an in-memory list.
                     cga = (From x In bd.avisos Where x.FechaProgramada <= Now).ToList
                 Else
