@@ -73,7 +73,7 @@ Public Class ucCalificacionUnidad
                             Next
                         End If
                         Dim alumnos = (From ac In bd.alumnosclases
-                                      Where ac.idClase = agd.idClase And ac.FechaBaja Is Nothing).ToList
+                                      Where ac.idClase = agd.idClase And ac.FechaBaja Is Nothing And ac.ComoRefuerzo = False).ToList
                         ' The objectives are read by the new idUnidad: the unidades navigation is
                         ' not set on a new record and still the old unit on a stored one.
                         Dim objetivos = bd.objetivosunidades.Where(Function(x) x.idUnidad = agd.idUnidad).OrderBy(Function(x) x.Orden).ToList
@@ -92,6 +92,7 @@ Public Class ucCalificacionUnidad
                 End Select
             End If
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -107,8 +108,8 @@ Public Class ucCalificacionUnidad
     Private Sub apCL_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles apCL.Enlazar
         Select Case Celda.Column.FieldName.ToLower
             Case "alumnos.nombrecompletomayusculas"
-                ' At least one grid row must be selected; only the first one is used.
-                Dim idAlumno = DirectCast(gcNotas.SelectedItems(0), bdGarlaVan.calificacionesobjetivosporalumno).idAlumno
+                ' The clicked row is used.
+                Dim idAlumno = DirectCast(Celda.RowData.Row, bdGarlaVan.calificacionesobjetivosporalumno).idAlumno
                 Dim uc As New ucAlumno
                 ' DirectCast throws if the host window is not a dxwInicio.
                 Dim v = DirectCast(Window.GetWindow(Me), dxwInicio)
