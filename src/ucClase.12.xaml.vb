@@ -38,6 +38,7 @@ Partial Public Class ucClase
         ' Only active enrolments (no FechaBaja) in this teacher's classes are used, ordered by
         ' first name and then surnames.
         With Comun.db.alumnosclases.Where(Function(e) e.FechaBaja Is Nothing AndAlso e.clases.idProfesor = idProfesor).OrderBy(Function(e) e.alumnoscaracteristicas.nombre + " " + e.alumnoscaracteristicas.apellidos1 + " " + e.alumnoscaracteristicas.apellidos2)
+            Dim totalAlumnos As Integer = .Count
             For Each ac As alumnosclases In .ToList
                 With ac.alumnos.evaluaciones.OrderByDescending(Function(e) e.Fecha)
                     ' A student is listed only when both the latest evaluation and the latest
@@ -49,7 +50,7 @@ Partial Public Class ucClase
                         ' The check runs after the increment, so with recuerda = 2 up to three
                         ' names are added before the "... +" line and the loop stops.
                         If cuenta > recuerda Then
-                            msg += "... + " & .Count - recuerda
+                            msg += "... + " & totalAlumnos - cuenta
                             Exit For
                         End If
                     End If
@@ -64,13 +65,14 @@ Partial Public Class ucClase
             Dim cuentaPersonalizada As Integer = 0
             msgPersonalizada = vbCrLf + "Alumnos con evaluación personalizada pendiente:" & vbCrLf
             With Comun.db.alumnosclases.Where(Function(e) e.FechaBaja Is Nothing AndAlso e.clases.idProfesor = idProfesor).OrderBy(Function(e) e.alumnoscaracteristicas.nombre + " " + e.alumnoscaracteristicas.apellidos1 + " " + e.alumnoscaracteristicas.apellidos2)
+                Dim totalAlumnosPersonalizada As Integer = .Count
                 For Each ac As alumnosclases In .ToList
                     With ac.alumnos.evaluacionespersonalizadas.OrderByDescending(Function(e) e.Fecha)
                         If .Count = 0 OrElse .First.Fecha < FechaEval Then
                             msgPersonalizada += ac.alumnosnombre + vbCrLf
                             cuentaPersonalizada += 1
                             If cuentaPersonalizada > recuerda Then
-                                msgPersonalizada += "... + " & .Count - recuerda
+                                msgPersonalizada += "... + " & totalAlumnosPersonalizada - cuentaPersonalizada
                                 Exit For
                             End If
                         End If
@@ -93,7 +95,7 @@ Partial Public Class ucClase
                 msgFacturas += ac.alumnos.alumno & vbCrLf
                 cuentaFacturas += 1
                 If cuentaFacturas > recuerda Then
-                    msgFacturas += "... + " & .Count - recuerda
+                    msgFacturas += "... + " & .Count - cuentaFacturas
                     Exit For
                 End If
             Next
@@ -137,7 +139,7 @@ Partial Public Class ucClase
                 msgExpediente += ac.alumnosnombre + vbCrLf
                 cuentaExpediente += 1
                 If cuentaExpediente > recuerda Then
-                    msgExpediente += "... + " & .Count - recuerda
+                    msgExpediente += "... + " & .Count - cuentaExpediente
                     Exit For
                 End If
             Next
@@ -149,7 +151,7 @@ Partial Public Class ucClase
         ' Buscamos alumnos activos que no se han matriculado en los últimos dos meses
         Dim qact = Comun.db.alumnosclases.Where(Function(e) e.FechaBaja Is Nothing AndAlso
                     (Not e.alumnos.matriculas.Any(Function(a) a.FechaMatricula > fechaLimiteMatricula) OrElse
-                    e.alumnos.matriculas.Any(Function(a) a.FechaMatricula > fechaLimiteMatricula AndAlso Not a.Confidencial))).Select(Function(ac) New With {Key .alumno = ac.idAlumno, Key .clase = ac.clases.Nombre, Key .confidencial = ac.clases.Confidencial}).Distinct
+                    Not e.alumnos.matriculas.Any(Function(a) a.FechaMatricula > fechaLimiteMatricula AndAlso Not a.Confidencial))).Select(Function(ac) New With {Key .alumno = ac.idAlumno, Key .clase = ac.clases.Nombre, Key .confidencial = ac.clases.Confidencial}).Distinct
         ' Eliminamos los alumnos a confidencial
         Dim alumnosConfidencial = qact _
             .Where(Function(e) e.confidencial).Select(Function(e) e.alumno).Distinct.ToArray
@@ -165,7 +167,7 @@ Partial Public Class ucClase
                 msgMatricula += A + vbCrLf
                 cuentaMatricula += 1
                 If cuentaMatricula > recuerda Then
-                    msgMatricula += "... + " & .Count - recuerda
+                    msgMatricula += "... + " & .Count - cuentaMatricula
                     Exit For
                 End If
             Next
@@ -188,13 +190,16 @@ Partial Public Class ucClase
                 .textBox7 = msgFicha
             }
                 Dim l As LayoutItem
+                Dim textos() As String = {msg, msgPersonalizada, msgFacturas, msgTipoNivel, msgExpediente, msgMatricula, msgFicha}
                 Dim cont As Integer = 0
                 While cont < 7
                     cont += 1
                     ' If any of li1 to li7 is not found, l is Nothing. The resulting error is
                     ' caught below.
                     l = aviso.FindName("li" + cont.ToString)
-                    l.Visibility = Visibility.Collapsed
+                    If String.IsNullOrEmpty(textos(cont - 1)) Then
+                        l.Visibility = Visibility.Collapsed
+                    End If
                 End While
                 ' This is modal: the call waits until the dialog is closed.
                 aviso.ShowDialog()
