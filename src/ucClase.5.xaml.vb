@@ -83,10 +83,12 @@ Partial Public Class ucClase
                 Dim ventana As dxwInicio = Window.GetWindow(Me)
                 Comun.AbrirUcCL(U, ventana.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, g_fila, True)
             Case "editar"
-                ' On the auto-filter row the row is read before committing. Otherwise pending
-                ' edits are committed first, so exp reflects them.
-                If gcExpediente.View.FocusedRowHandle = DevExpress.Xpf.Grid.GridControl.AutoFilterRowHandle Then
-                    exp = gcExpediente.GetRow(GridControl.AutoFilterRowHandle)
+                ' The auto-filter row has no data, so nothing is opened. On the new-item row the
+                ' row is read before committing. Otherwise pending edits are committed first, so
+                ' exp reflects them.
+                If gcExpediente.View.FocusedRowHandle = DevExpress.Xpf.Grid.GridControl.AutoFilterRowHandle Then Exit Sub
+                If gcExpediente.View.FocusedRowHandle = DevExpress.Xpf.Grid.GridControl.NewItemRowHandle Then
+                    exp = gcExpediente.GetRow(GridControl.NewItemRowHandle)
                     gcExpediente.View.CommitEditing(True)
                 Else
                     gcExpediente.View.CommitEditing(True)
