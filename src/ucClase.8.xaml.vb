@@ -87,10 +87,10 @@ Partial Public Class ucClase
             accsC.Add(New Accion With {.idAccion = 2, .Descripcion = "GENERAR EXCEL CALIFICACIONES PRIMER TRIMESTRE"})
             accsC.Add(New Accion With {.idAccion = 3, .Descripcion = "GENERAR EXCEL CALIFICACIONES SEGUNDO TRIMESTRE"})
             accsC.Add(New Accion With {.idAccion = 4, .Descripcion = "GENERAR EXCEL CALIFICACIONES TERCER TRIMESTRE"})
+            accsC.Add(New Accion With {.idAccion = 6, .Descripcion = "GENERAR CORREO DE CLASE ONLINE DE HOY PARA EL PROFESOR"})
             apCL.ContenedorCL.cbAcciones.ItemsSource = accsC
 
             ' Action 1 is the default because it is the first one added.
-            accsC.Add(New Accion With {.idAccion = 6, .Descripcion = "GENERAR CORREO DE CLASE ONLINE DE HOY PARA EL PROFESOR"})
             apCL.ContenedorCL.beAcciones.EditValue = accsC.First.idAccion
 
             Dim tipsP = {"GRUPLA.AV-CLASES", "GRUPLA.CLASES", "GRUPLA.ALUMNOS"}
