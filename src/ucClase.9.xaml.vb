@@ -108,9 +108,9 @@ Partial Public Class ucClase
             ' if it is the book already assigned, so a withdrawn current book still shows.
             cbLibroTexto.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.TEXTO" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroTexto).ToList
 
-            cbLibroLectura1.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroTexto).ToList
-            cbLibroLectura2.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroTexto).ToList
-            cbLibroLectura3.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroTexto).ToList
+            cbLibroLectura1.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroLectura1).ToList
+            cbLibroLectura2.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroLectura2).ToList
+            cbLibroLectura3.ItemsSource = bd.libros.Where(Function(x) x.enumeraciones.Codigo = "TIPLIB.LECTURA" And x.FechaBaja = Nothing Or x.idLibro = cab.idLibroLectura3).ToList
 
             ObtieneAlumnos(cab)
 
