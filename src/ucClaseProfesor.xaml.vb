@@ -523,6 +523,7 @@ Partial Public Class ucClaseProfesor
 
             Comun.IniciaFichero(p.Fichero, p.NombreFichero)
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
