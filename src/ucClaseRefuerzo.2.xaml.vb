@@ -42,13 +42,13 @@ Partial Public Class ucClaseRefuerzo
                 If cr.idGrupo.HasValue Then
                     ' The name is upper-cased, so both the accented and unaccented spellings are
                     ' tested.
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("CONVERSACION") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("CONVERSACIÓN") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("CONVERSACION") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("CONVERSACIÓN") Then
                         Tipo = "de conversacion"
                     End If
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("INTEGRACION") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("INTEGRACIÓN") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("COMPLEMENTARIA") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("COMPLEMENTARIA") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("INTEGRACION") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("INTEGRACIÓN") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("COMPLEMENTARIA") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("COMPLEMENTARIA") Then
                         Tipo = "complementaria"
                     End If
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("EXAMEN") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("EXAMEN") Then
                         Tipo = "de preparacion temas colegio"
                     End If
                 End If
@@ -78,7 +78,7 @@ Partial Public Class ucClaseRefuerzo
 
             Return EnviaMensaje(bd, Titulo, la, "CLASE_REFUERZO", cr.idClaseRefuerzo, MostrarMensajes)
         Catch ex As Exception
-            Throw New Exception
+            Throw New Exception(ex.Message, ex)
         End Try
     End Function
 
@@ -95,15 +95,15 @@ Partial Public Class ucClaseRefuerzo
                 Tipo = cr.enumeraciones.ValorAlfabetico1
             Else
                 If cr.idGrupo.HasValue Then
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("CONVERSACION") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("CONVERSACIÓN") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("CONVERSACION") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("CONVERSACIÓN") Then
                         ' Unlike the app-message texts, these type labels have no leading "de",
                         ' because the mail body adds " de " before Tipo.
                         Tipo = "conversacion"
                     End If
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("INTEGRACION") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("INTEGRACIÓN") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("COMPLEMENTARIA") Or cr.gruporefuerzo.Nombre.ToUpper.Contains("COMPLEMENTARIA") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("INTEGRACION") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("INTEGRACIÓN") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("COMPLEMENTARIA") Or cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("COMPLEMENTARIA") Then
                         Tipo = "complementaria"
                     End If
-                    If cr.gruporefuerzo.Nombre.ToUpper.Contains("EXAMEN") Then
+                    If cr.gruporefuerzo.Nombre.NothingAVacio.ToUpper.Contains("EXAMEN") Then
                         Tipo = "preparacion temas colegio"
                     End If
                 End If
