@@ -30,10 +30,9 @@ Partial Public Class ucClaseRefuerzo
                               Where c.idClaseRefuerzo = idClaseRefuerzo).First()
             Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
-                    ' Access is refused here only when the class is the current teacher's own and
-                    ' its centre is not among the user's centres. Any other class passes this
-                    ' check.
-                    If ClaseRefuerzoDevuelta.idProfesor = Comun.idProfesor And Not Comun.idCentros.Contains(ClaseRefuerzoDevuelta.idCentroAcademico) Then Throw New Exception("La clase no pertenece actualmente a su centro académico. Permiso Denegado")
+                    ' Access is refused here when the class's centre is not among the user's
+                    ' centres, unless the class is the current teacher's own.
+                    If Not (ClaseRefuerzoDevuelta.idProfesor.HasValue AndAlso ClaseRefuerzoDevuelta.idProfesor.Value = Comun.idProfesor) AndAlso Not Comun.idCentros.Contains(ClaseRefuerzoDevuelta.idCentroAcademico) Then Throw New Exception("La clase no pertenece actualmente a su centro académico. Permiso Denegado")
                 Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
                     If ClaseRefuerzoDevuelta.idProfesor <> Comun.idProfesor Then
                         ' A teacher viewing another teacher's class needs the "PROFESOR-AV"
