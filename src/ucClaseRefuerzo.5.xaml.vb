@@ -121,14 +121,15 @@ Partial Public Class ucClaseRefuerzo
                     Dim bmp As New Windows.Media.Imaging.RenderTargetBitmap(Convert.ToInt32(cx * 4 / 3) * 3, Convert.ToInt32(cy * 4 / 3) * 3, 96 * 3, 96 * 3, Windows.Media.PixelFormats.Pbgra32)
                     rect.Arrange(New Rect(New System.Windows.Point(0, 0), New System.Windows.Point(cx * 4 / 3, cy * 4 / 3)))
                     bmp.Render(rect)
+                    If ar.alumnos.ficheros IsNot Nothing AndAlso ar.alumnos.ficheros.Fichero IsNot Nothing Then
                     Dim ms2 As New MemoryStream(ar.alumnos.ficheros.Fichero)
                     Dim teacherImageSource = Spreadsheet.SpreadsheetImageSource.FromStream(ms2)
                     ms2.Position = 0
                     Dim col As Spreadsheet.Worksheet = workbook.Worksheets(0)
                     ' The photo is fitted to the range r returned by GetCellDimension for column
-                    ' C. Every listed student needs ficheros with file bytes, or this step throws
-                    ' and the whole export fails.
+                    ' C. Students without a stored photo file get no picture.
                     Dim img As Spreadsheet.Picture = col.Pictures.AddPicture(teacherImageSource, r, True)
+                    End If
 
                     workbook.Worksheets(0).Cells("D" & cont.ToString).Value = "START:"
                     workbook.Worksheets(0).Cells("D" & cont.ToString).FillColor = Color.SkyBlue
@@ -199,11 +200,13 @@ Partial Public Class ucClaseRefuerzo
                     Dim bmp As New Windows.Media.Imaging.RenderTargetBitmap(Convert.ToInt32(cx * 4 / 3) * 3, Convert.ToInt32(cy * 4 / 3) * 3, 96 * 3, 96 * 3, Windows.Media.PixelFormats.Pbgra32)
                     rect.Arrange(New Rect(New System.Windows.Point(0, 0), New System.Windows.Point(cx * 4 / 3, cy * 4 / 3)))
                     bmp.Render(rect)
+                    If ar.alumnos.ficheros IsNot Nothing AndAlso ar.alumnos.ficheros.Fichero IsNot Nothing Then
                     Dim ms2 As New MemoryStream(ar.alumnos.ficheros.Fichero)
                     Dim teacherImageSource = Spreadsheet.SpreadsheetImageSource.FromStream(ms2)
                     ms2.Position = 0
                     Dim col As Spreadsheet.Worksheet = workbook.Worksheets(0)
                     Dim img As Spreadsheet.Picture = col.Pictures.AddPicture(teacherImageSource, r, True)
+                    End If
 
                     If ar.HoraInicio.HasValue Then
                         workbook.Worksheets(0).Cells("D" & cont.ToString).Value = ar.HoraInicio.Value.Hours.ToString.PadLeft(2, "0") & ":" & ar.HoraInicio.Value.Minutes.ToString.PadLeft(2, "0")
