@@ -34,7 +34,7 @@ Partial Public Class ucClaseRefuerzo
                     Ar = New alumnosrefuerzos
                     ClaseActual.alumnosrefuerzos.Add(Ar)
                     Ar.idAlumno = Lar.idAlumno
-                    Ar.idMatricula = Lar.Alumno.MatriculaActual.idmatricula
+                    If Lar.Alumno.MatriculaActual IsNot Nothing Then Ar.idMatricula = Lar.Alumno.MatriculaActual.idmatricula
                     Ar.alumnos = bd.alumnos.First(Function(X) X.idAlumno = Lar.idAlumno)
                     Ar.clases = bd.clases.First(Function(X) X.idClase = Lar.Clase.idClase)
                     Ar.HaFaltado = False
@@ -77,7 +77,7 @@ Partial Public Class ucClaseRefuerzo
     Private Sub tvAlumnos_RowUpdated(sender As Object, e As RowEventArgs) Handles tvAlumnos.RowUpdated
         Dim AR As alumnosrefuerzos = e.Row
         Dim ClaseActual As clasesrefuerzo = apCL.DataContext
-        AR.FueraDeHorario = ClaseActual.HoraFin < AR.HoraFin OrElse ClaseActual.HoraInicio > AR.HoraFin
+        AR.FueraDeHorario = ClaseActual.HoraFin < AR.HoraFin OrElse ClaseActual.HoraInicio > AR.HoraInicio
     End Sub
 
     Private Sub ObtieneTodosRegistrosAgenda()
