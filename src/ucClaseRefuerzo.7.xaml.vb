@@ -85,10 +85,10 @@ Partial Public Class ucClaseRefuerzo
                         End If
                     End If
                     'Comprobamos que no tiene otras clases de refuerzo el mismo dia y a la misma hora
-                    If al.alumnos.alumnosrefuerzos.ToList.Any(Function(x) x.FechaBaja.HasValue = False AndAlso x.idTipoRefuerzo = ra.idTipoRefuerzo AndAlso x.Fecha = ra.Fecha AndAlso x.idClaseRefuerzo <> ra.idClaseRefuerzo AndAlso (x.clasesrefuerzo.HoraInicio < ra.HoraFin AndAlso x.clasesrefuerzo.HoraFin > ra.HoraInicio) AndAlso (x.clasesrefuerzo.HoraInicio.Value <> ra.HoraFin.Value AndAlso x.clasesrefuerzo.HoraFin.Value <> ra.HoraInicio.Value)) Then
+                    If al.alumnos.alumnosrefuerzos.ToList.Any(Function(x) x.FechaBaja.HasValue = False AndAlso x.Fecha = ra.Fecha AndAlso x.idClaseRefuerzo <> ra.idClaseRefuerzo AndAlso (x.clasesrefuerzo.HoraInicio < ra.HoraFin AndAlso x.clasesrefuerzo.HoraFin > ra.HoraInicio) AndAlso (x.clasesrefuerzo.HoraInicio.Value <> ra.HoraFin.Value AndAlso x.clasesrefuerzo.HoraFin.Value <> ra.HoraInicio.Value)) Then
                         ' This must use the same predicate as the Any above, or First can throw.
                         ' Only the first clashing class is reported even when there are several.
-                        Dim otraclase = al.alumnos.alumnosrefuerzos.ToList.First(Function(x) x.FechaBaja.HasValue = False AndAlso x.idTipoRefuerzo = ra.idTipoRefuerzo AndAlso x.Fecha = ra.Fecha AndAlso x.idClaseRefuerzo <> ra.idClaseRefuerzo AndAlso (x.clasesrefuerzo.HoraInicio < ra.HoraFin AndAlso x.clasesrefuerzo.HoraFin > ra.HoraInicio) AndAlso (x.clasesrefuerzo.HoraInicio.Value <> ra.HoraFin.Value AndAlso x.clasesrefuerzo.HoraFin.Value <> ra.HoraInicio.Value))
+                        Dim otraclase = al.alumnos.alumnosrefuerzos.ToList.First(Function(x) x.FechaBaja.HasValue = False AndAlso x.Fecha = ra.Fecha AndAlso x.idClaseRefuerzo <> ra.idClaseRefuerzo AndAlso (x.clasesrefuerzo.HoraInicio < ra.HoraFin AndAlso x.clasesrefuerzo.HoraFin > ra.HoraInicio) AndAlso (x.clasesrefuerzo.HoraInicio.Value <> ra.HoraFin.Value AndAlso x.clasesrefuerzo.HoraFin.Value <> ra.HoraInicio.Value))
                         ' These are TimeSpan values, so the format is "hh\:mm" with an escaped
                         ' colon, not the DateTime "HH:mm". For example, 17:30 prints as 17:30.
                         errores &= "El alumno " & al.alumnos.NombreCompleto & " tiene otras clases de refuerzo (Nº" & otraclase.idClaseRefuerzo.ToString & ") el día " & ra.Fecha.Value.ToString("dd/MM/yyyy") & " de " & otraclase.clasesrefuerzo.HoraInicio.Value.ToString("hh\:mm") & " a " & otraclase.clasesrefuerzo.HoraFin.Value.ToString("hh\:mm") & vbCrLf
@@ -163,8 +163,8 @@ Partial Public Class ucClaseRefuerzo
                     errores &= "El Profesor " & ra.profesores.NombreCompleto & " tiene otras clases de refuerzo el día " & ra.Fecha.Value.ToString("dd/MM/yyyy") & " de " & otraclase.HoraInicio.Value.ToString("hh\:mm") & " a " & otraclase.HoraFin.Value.ToString("hh\:mm") & vbCrLf
                 End If
                 'Comprobamos que no tiene otras clases de preparaciones de examen el mismo dia y a la misma hora del registro en curso
-                If bd.preparacionesexamenes.Any(Function(x) x.Fecha.HasValue = True AndAlso x.HoraInicio.HasValue = True AndAlso x.HoraFin.HasValue = True AndAlso x.idProfesor = ra.idProfesor AndAlso x.Fecha = ra.Fecha) Then
-                    Dim otraclase = bd.preparacionesexamenes.First(Function(x) x.Fecha.HasValue = True AndAlso x.HoraInicio.HasValue = True AndAlso x.HoraFin.HasValue = True AndAlso x.idProfesor = ra.idProfesor AndAlso x.Fecha = ra.Fecha)
+                If bd.preparacionesexamenes.Any(Function(x) x.Fecha.HasValue = True AndAlso x.HoraInicio.HasValue = True AndAlso x.HoraFin.HasValue = True AndAlso x.idProfesor = ra.idProfesor AndAlso x.Fecha = ra.Fecha AndAlso x.HoraInicio < ra.HoraFin AndAlso x.HoraFin > ra.HoraInicio) Then
+                    Dim otraclase = bd.preparacionesexamenes.First(Function(x) x.Fecha.HasValue = True AndAlso x.HoraInicio.HasValue = True AndAlso x.HoraFin.HasValue = True AndAlso x.idProfesor = ra.idProfesor AndAlso x.Fecha = ra.Fecha AndAlso x.HoraInicio < ra.HoraFin AndAlso x.HoraFin > ra.HoraInicio)
                     errores &= "El Profesor " & ra.profesores.NombreCompleto & " tiene otras clases de preparación de examen el día " & ra.Fecha.Value.ToString("dd/MM/yyyy") & " de " & otraclase.HoraInicio.Value.ToString("hh\:mm") & " a " & otraclase.HoraFin.Value.ToString("hh\:mm") & vbCrLf
                 End If
             End If
