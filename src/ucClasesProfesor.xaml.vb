@@ -18,7 +18,7 @@ Public Class ucClasesProfesor : Implements IApLineas
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         Select Case Celda.Column.FieldName.ToLower
         End Select
-        Dim idClase As Integer = gc.SelectedItems(0).idClase
+        Dim idClase As Integer = Celda.RowData.Row.idClase
         Dim uc As New ucClaseProfesor
         Dim ventana = CType(System.Windows.Window.GetWindow(Me), dxwInicio)
         Comun.AbrirUcCL(uc, ventana.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idClase, True)
@@ -122,10 +122,10 @@ Public Class ucClasesProfesor : Implements IApLineas
     Private Function ObtieneDataSource() As List(Of bdGarlaVan.clases)
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             Dim sel = DirectCast(gc.DataContext, List(Of bdGarlaVan.clases))
-            If sel.Count = 0 Then Throw New Exception("Marque primero las clases que quiere imprimir (Columna Seleccionar)")
             ' Only rows ticked in the Seleccionar column are kept; the ids are then reloaded from
             ' the database.
             Dim ids = (From c In sel.ToList Where ApLineas.ElementosSeleccionados.GetIsSelected(c.idClase) Select c.idClase).ToList
+            If ids.Count = 0 Then Throw New Exception("Marque primero las clases que quiere imprimir (Columna Seleccionar)")
             Return (From x In bd.clases Where ids.Contains(x.idClase)).ToList
         Else
             Dim ids As New List(Of Integer)
