@@ -35,8 +35,8 @@ Public Class ucClasesRefuerzo
     Private WithEvents ApLineas As tsWPF.ApLineas
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' This needs at least one selected row, and only the first selected row is opened.
-        Dim idcr As Integer = CType(gc.SelectedItems(0), bdGarlaVan.clasesrefuerzo).idClaseRefuerzo
+        ' The clicked row is opened.
+        Dim idcr As Integer = CType(Celda.RowData.Row, bdGarlaVan.clasesrefuerzo).idClaseRefuerzo
         Dim ucp As New ucClaseRefuerzo
 
         Dim vt As dxwInicio = Window.GetWindow(Me), grxdoc As grDocumentoXtraReports = vt.grupodoc
@@ -249,15 +249,17 @@ Public Class ucClasesRefuerzo
             End If
 
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message(), "Error")
 
         End Try
     End Sub
 
 
     Private Sub CancelarDocumentoAnotaciones(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        Dim clref As bdGarlaVan.clasesrefuerzo = Nothing, fic As bdGarlaVan.ficheros = Nothing
         Try
 
-            Dim clref = CType(gc.GetFocusedRow(), bdGarlaVan.clasesrefuerzo)
+            clref = CType(gc.GetFocusedRow(), bdGarlaVan.clasesrefuerzo)
 
 
             If clref IsNot Nothing AndAlso clref.ficheros IsNot Nothing AndAlso clref.ficheros.Fichero IsNot Nothing Then
@@ -269,6 +271,7 @@ Public Class ucClasesRefuerzo
                 End If
                 ' The file record is deleted and the link cleared before a single SaveChanges.
                 ' Then the cache is blanked so the column empties at once.
+                fic = clref.ficheros
                 bd.ficheros.DeleteObject(clref.ficheros)
                 clref.ficheros = Nothing
                 bd.SaveChanges()
@@ -280,7 +283,12 @@ Public Class ucClasesRefuerzo
             End If
 
         Catch ex As Exception
-
+            Dim ose As System.Data.Objects.ObjectStateEntry = Nothing
+            If fic IsNot Nothing AndAlso bd.ObjectStateManager.TryGetObjectStateEntry(fic, ose) AndAlso ose.State = System.Data.EntityState.Deleted Then
+                bd.ObjectStateManager.ChangeObjectState(fic, System.Data.EntityState.Unchanged)
+                clref.ficheros = fic
+            End If
+            DXMessageBox.Show(ex.Message(), "Error")
         End Try
     End Sub
 
@@ -290,8 +298,8 @@ Public Class ucClasesRefuerzo
     ''' file content is read into memory and stored in the database.
     ''' </summary>
     Private Sub Examinarexpediente(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btFicheroAnotaciones.DefaultButtonClick
+        Dim cls As bdGarlaVan.clasesrefuerzo = Nothing, fch As bdGarlaVan.ficheros = Nothing
         Try
-            Dim cls As bdGarlaVan.clasesrefuerzo
             If gc.View.FocusedRowHandle = GridControl.NewItemRowHandle Then
 
                 cls = gc.GetRow(GridControl.NewItemRowHandle)
@@ -306,8 +314,6 @@ Public Class ucClasesRefuerzo
             ' If no row is focused or the dialog is cancelled, nothing happens. A Nothing result
             ' from ShowDialog counts as False.
             If cls IsNot Nothing AndAlso dlg.ShowDialog Then
-                Dim fch As bdGarlaVan.ficheros
-
                 If cls.ficheros Is Nothing Then
                     'Guardamos un fichero nuevo
 
@@ -345,7 +351,19 @@ Public Class ucClasesRefuerzo
 
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message(), "Error")
+            Try
+                Dim ose As System.Data.Objects.ObjectStateEntry = Nothing
+                If fch IsNot Nothing AndAlso bd.ObjectStateManager.TryGetObjectStateEntry(fch, ose) Then
+                    If ose.State = System.Data.EntityState.Added Then
+                        cls.ficheros = Nothing
+                        bd.DeleteObject(fch)
+                    Else
+                        bd.Refresh(System.Data.Objects.RefreshMode.StoreWins, fch)
+                    End If
+                End If
+            Catch
+            End Try
         End Try
     End Sub
 
@@ -534,8 +552,7 @@ Public Class ucClasesRefuerzo
                     DXSplashScreen.SetState($"Enviado Mensajes ")
 
                     For Each rf In lst
-                        ' This total adds the SMS and the email counts for each class together.
-                        NumeroMensajesAlumnos += ucClaseRefuerzo.EnviaMensajesRefuerzoAAlumnos(bd, rf, False)
+                        ' This total adds up the email counts for each class.
                         NumeroMensajesAlumnos += ucClaseRefuerzo.EnviaCorreosRefuerzoAAlumnos(bd, rf, False)
                     Next
 
