@@ -264,7 +264,7 @@ Public Class ucCliente
 				Select Case Comun.TipoFiltrado
 					Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO, Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
 						'  Filtra los registros sólo a centros académicos autorizados
-						If Not Comun.idCentros.Contains(by.idCentroAcademico.Value) Then
+						If Not by.idCentroAcademico.HasValue OrElse Not Comun.idCentros.Contains(by.idCentroAcademico.Value) Then
 							Throw New Exception("El cliente no pertenece actualmente a sus centros académicos autorizados. Permiso Denegado")
 						End If
 				End Select
@@ -321,7 +321,7 @@ Public Class ucCliente
 			' The invoice is built and saved in its own context, not in bd. The save must finish
 			' before the form opens, because the form is opened by f.idFactura. RefrescaUC then
 			' reloads this screen so the invoiced notes leave the pending grid.
-			Dim bdt = Utilidades.NuevaConexion(Me.apCL.dcn.BasesDatos(0), False, False)
+			Using bdt = Utilidades.NuevaConexion(Me.apCL.dcn.BasesDatos(0), False, False)
 
 			Dim lab As New List(Of albaranestrabajo)
 			' The selected rows are copied into a plain list before they are handed to
@@ -340,6 +340,7 @@ Public Class ucCliente
 			Dim dxw As dxwInicio = Window.GetWindow(Me)
 			Comun.AbrirUcCL(ucf, dxw.grupodoc, Nothing, apCL.dcfg, apCL.dcn, 0, apCL.dsc, apCL.OtrosParametros, f.idFactura, True)
 			apCL.RefrescaUC(True, False)
+			End Using
 
 		Catch ex As Exception
 			DXMessageBox.Show(ex.Message, "Atención")
