@@ -311,24 +311,40 @@ Public Class ucConciliacionBancaria
     End Sub
 
     Private Sub teFechaInicial_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles teFechaInicial.EditValueChanged
-        ObtieneApuntes()
-        ' The data context follows the new list after each reload.
-        Me.DataContext = gc.ItemsSource
+        Try
+            ObtieneApuntes()
+            ' The data context follows the new list after each reload.
+            Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+        End Try
     End Sub
 
     Private Sub teFechaFinal_EditValueChanged(sender As Object, e As EditValueChangedEventArgs) Handles teFechaFinal.EditValueChanged
-        ObtieneApuntes()
-        Me.DataContext = gc.ItemsSource
+        Try
+            ObtieneApuntes()
+            Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+        End Try
     End Sub
 
     Private Sub cbIncluirSupervisados_Checked(sender As Object, e As Windows.RoutedEventArgs)
-        ObtieneApuntes()
-        Me.DataContext = gc.ItemsSource
+        Try
+            ObtieneApuntes()
+            Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+        End Try
     End Sub
 
     Private Sub cbIncluirSupervisados_Unchecked(sender As Object, e As Windows.RoutedEventArgs)
-        ObtieneApuntes()
-        Me.DataContext = gc.ItemsSource
+        Try
+            ObtieneApuntes()
+            Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+        End Try
     End Sub
 
     Private Sub Guardar_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
@@ -411,6 +427,10 @@ Public Class ucConciliacionBancaria
                         End If
                     End If
             End Select
+        Else
+            For rch = 0 To gc.GetChildRowCount(rw) - 1
+                EstableceConciliacion(gc.GetChildRowHandle(rw, rch), ahora)
+            Next
         End If
     End Sub
 End Class
