@@ -95,7 +95,7 @@ Partial Public Class ucConvocatoriaTrinity
                     ' Only students with at least one active class not taken as reinforcement are
                     ' checked. Students without a class are never reported.
                     If mt.alumnosclases.Where(Function(x) Not x.FechaBaja.HasValue And Not x.ComoRefuerzo).Any Then
-                        If mt.alumnosclases.ToList.Where(Function(x) Not x.FechaBaja.HasValue).OrderByDescending(Function(x) x.FechaInscripcion).First.clases.idNivelTrinity <> mt.idNivelTrinity Then
+                        If mt.alumnosclases.ToList.Where(Function(x) Not x.FechaBaja.HasValue And Not x.ComoRefuerzo).OrderByDescending(Function(x) x.FechaInscripcion).First.clases.idNivelTrinity <> mt.idNivelTrinity Then
                             Dim NivelClase As String = mt.alumnosclases.ToList.Where(Function(x) Not x.FechaBaja.HasValue And Not x.ComoRefuerzo).OrderByDescending(Function(x) x.FechaInscripcion).First.clases.nivelestrinity.Descripcion
                             If MensajeNivel = "" Then
                                 MensajeNivel = "Atención el nivel de la clase actual de los alumnos no coinciden con el nivel al que se presentan: " & vbCrLf
@@ -228,7 +228,7 @@ Partial Public Class ucConvocatoriaTrinity
                                 wb.Worksheets(0).Cells("M" & fila.ToString.Trim).Value = "Trinity Stars"
                                 ' Only the three STARS descriptions fill column N. Any other
                                 ' description leaves it empty.
-                                Select Case mt.nivelestrinity.Descripcion
+                                Select Case If(mt.idNivelTrinity.HasValue, mt.nivelestrinity.Descripcion, "")
                                     Case "STARS 1"
                                         wb.Worksheets(0).Cells("N" & fila.ToString.Trim).Value = "Trinity Stars Stage 1"
                                     Case "STARS 2"
@@ -568,7 +568,7 @@ Partial Public Class ucConvocatoriaTrinity
             End If
 
         Catch ex As Exception
-
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
@@ -596,6 +596,7 @@ Partial Public Class ucConvocatoriaTrinity
                 gcExpediente.RefreshRow(gcExpediente.View.FocusedRowHandle)
             End If
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Atención")
 
         End Try
     End Sub
@@ -617,8 +618,10 @@ Partial Public Class ucConvocatoriaTrinity
             Case "idniveltrinity"
                 ' Changing the level overwrites PrecioTrinity with that level's price, replacing
                 ' any price typed by hand.
-                M.PrecioTrinity = (From x In bd.nivelestrinity
+                If M.idNivelTrinity.HasValue Then
+                    M.PrecioTrinity = (From x In bd.nivelestrinity
                                                               Where x.idNivel = M.idNivelTrinity).First.PrecioTrinity
+                End If
                 CalculaTotales()
             Case "realizaexamenescrito", "realizaexamenoral"
                 CalculaTotales()
