@@ -171,6 +171,7 @@ Partial Public Class ucEvaluacion
 				End Select
 			End With
 		Catch ex As Exception
+			DXMessageBox.Show(ex.Message, "Error")
 		End Try
 	End Sub
 
