@@ -118,8 +118,8 @@ Partial Public Class ucEvaluacionPersonalizada
         columnName = Celda.Column.FieldName.ToLower
         Select Case columnName
             Case "alumno.nombrecompletomayusculas"
-                ' The student opened is the one in the first selected row.
-                idAlumno = DirectCast(gcCalificaciones.SelectedItems(0), bdGarlaVan.CalificacionPorAlumno).Alumno.idAlumno
+                ' The student opened is the one in the clicked row.
+                idAlumno = DirectCast(Celda.RowData.Row, bdGarlaVan.CalificacionPorAlumno).Alumno.idAlumno
 
                 Dim uc As New ucAlumno
                 Dim f As dxwInicio = DirectCast(Window.GetWindow(Me), dxwInicio)
@@ -265,7 +265,7 @@ Partial Public Class ucEvaluacionPersonalizada
             id = CInt(ValorCampoIndice)
             rma = (From e As bdGarlaVan.evaluacionespersonalizadas In bd.evaluacionespersonalizadas
                        Where e.idEvaluacion = id).First()
-            rma.Fecha = Now
+            If rma.Fecha Is Nothing Then rma.Fecha = Now
             ' Mark columns are set up here only for existing evaluations. Later they are updated
             ' when a concept row changes or is deleted.
             MuestraOcultaPruebas(rma)
@@ -323,6 +323,7 @@ Partial Public Class ucEvaluacionPersonalizada
 
         lcal = DirectCast(gcCalificaciones.ItemsSource, List(Of bdGarlaVan.CalificacionPorAlumno))
         For Each cal As CalificacionPorAlumno In lcal
+            Dim lnc As New List(Of calificacionesporalumnoyconcepto)
             For i = 0 To cl.conceptosaevaluar.Count - 1
                 Dim nc As calificacionesporalumnoyconcepto
                 nc = New bdGarlaVan.calificacionesporalumnoyconcepto
@@ -335,6 +336,7 @@ Partial Public Class ucEvaluacionPersonalizada
                 ' student gets one row per concept.
                 nc.PruebasCorrectas = DirectCast(cal.GetType.GetProperty("PruebasAcertadas" & (i + 1).ToString).GetValue(cal), Double?)
                 bd.calificacionesporalumnoyconcepto.AddObject(nc)
+                lnc.Add(nc)
 
             Next
             ' This reads as (value = "") = False, so only non-empty remarks create a row.
@@ -346,10 +348,9 @@ Partial Public Class ucEvaluacionPersonalizada
                 bd.observacionesevaluacionespersonalizadas.AddObject(ro)
             End If
 
-            ' This query filters on idAlumnoClase only, not on the evaluation. It runs before the
-            ' SaveChanges below.
-            cal.Calificaciones = (From x As calificacionesporalumnoyconcepto In bd.calificacionesporalumnoyconcepto
-                                  Where x.idAlumnoClase = cal.idAlumnoClase).ToList
+            ' The student's marks are the rows built above for this evaluation. They are set
+            ' before the SaveChanges below.
+            cal.Calificaciones = lnc
         Next
 
         ' The deletes and inserts above are written by this separate SaveChanges, not by the save
@@ -389,7 +390,7 @@ Partial Public Class ucEvaluacionPersonalizada
             End If
             pruebaBorrada = pruebaBorrada + 1
 
-            If pruebaBorrada > i And pruebaBorrada <= cl.conceptosaevaluar.Count Then
+            If pruebaBorrada > i + 1 And pruebaBorrada <= cl.conceptosaevaluar.Count Then
                 For ii = 0 To lcal.Count - 1
                     Dim v As Double?
                     ' Each pass copies column i+2 into column i+1. For example, at i=0 the values
