@@ -15,8 +15,8 @@ Public Class ucEvaluaciones
     End Property
 
     Private Sub ApLineas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' The first selected row is used, so a row must be selected when a linked cell is opened.
-        Dim evaluacion As bdGarlaVan.evaluaciones = CType(gc.SelectedItems(0), bdGarlaVan.evaluaciones)
+        ' The clicked row is used.
+        Dim evaluacion As bdGarlaVan.evaluaciones = CType(Celda.RowData.Row, bdGarlaVan.evaluaciones)
         Dim id As Integer
         ' FieldName is lowercased, so every Case value must be written in lower case.
         Select Case Celda.Column.FieldName.ToLower
@@ -206,11 +206,10 @@ Public Class ucEvaluaciones
                                             ' not covered by it.
                                             DevExpress.Xpf.Core.DXSplashScreen.Close()
                                             If DevExpress.Xpf.Core.DXMessageBox.Show("Ya existe una evaluación almacenada según los datos del fichero " & fichero & ". ¿Desea sobreescribir dicha evaluación", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                                                ' The existing evaluation is deleted and saved right
-                                                ' away, separately from the SaveChanges that stores
-                                                ' the new evaluation.
+                                                ' The existing evaluation is marked for deletion and
+                                                ' is saved by the same SaveChanges that stores the
+                                                ' new evaluation.
                                                 bdTemp.DeleteObject(bdTemp.evaluaciones.First(Function(x) x.idClase = idClaseFichero And x.idTipo = idTipoEvaluacion))
-                                                bdTemp.SaveChanges()
                                             Else
                                                 bExistia = False
                                             End If
@@ -279,6 +278,7 @@ Public Class ucEvaluaciones
                                         If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then
                                             DevExpress.Xpf.Core.DXSplashScreen.Close()
                                         End If
+                                        bdTemp = bdGarlaVan.Utilidades.NuevaConexion(ApLineas.dcn.BasesDatos(0), False, False)
                                         DevExpress.Xpf.Core.DXMessageBox.Show("Error en el fichero " & fichero & " " & ex.Message, "Error")
                                     End Try
                                 Next
@@ -320,11 +320,10 @@ Public Class ucEvaluaciones
                     End If
                 Case 2
                     ' Generar PDF's con la evaluación 
+                    bd.plantillas.MergeOption = Objects.MergeOption.OverwriteChanges
                     Dim pltE = bd.plantillas.First(Function(x) x.Codigo = "CALIF")
                     Dim pltER = bd.plantillas.First(Function(x) x.Codigo = "CALIFR")
                     Dim pltERCG = bd.plantillas.First(Function(x) x.Codigo = "CALIFRCG")
-
-                    bd.plantillas.MergeOption = Objects.MergeOption.OverwriteChanges
                     Dim lCalificaciones = ObtieneDataSource()
                     ' The sender account is the cuentascorreo row with Codigo "INFO". First throws
                     ' if it is absent.
