@@ -49,7 +49,9 @@ Partial Public Class ucFactura
                                 ' latest enrolment by Fecha decides whether the centre template is
                                 ' used.
                                 If r.facturas.idAlumno.HasValue Then mTre = r.facturas.alumnos.matriculas.OrderByDescending(Function(x) x.Fecha).FirstOrDefault()
-                                If Not mTre Is Nothing AndAlso Not mTre.cursos Is Nothing AndAlso mTre.cursos.Descripcion.ToUpper.Contains("TREE") Then
+                                Dim codigoAlumno As String = Nothing
+                                If Not mTre Is Nothing AndAlso r.facturas.alumnos.idCentroAcademico.HasValue Then codigoAlumno = "RECIBO." & r.facturas.alumnos.idCentroAcademico.Value.ToString
+                                If Not codigoAlumno Is Nothing AndAlso Not mTre.cursos Is Nothing AndAlso mTre.cursos.Descripcion.ToUpper.Contains("TREE") AndAlso bd.plantillas.Any(Function(x) x.Codigo = codigoAlumno) Then
                                     CombinacionCorrespondencia.Utilidades.ImprimePlantillaFusionada("RECIBO." & r.facturas.alumnos.idCentroAcademico.Value.ToString, CombinacionCorrespondencia.Utilidades.ObtieneCCRecibos(rs), False)
                                 Else
                                     ' Invoices with a Mes print with "RECIBOSI", the rest with the
@@ -205,13 +207,14 @@ Partial Public Class ucFactura
                         ' The warning is skipped when the student's centre owns this cash desk, or
                         ' when the student's centre is one of the listed names and the desk's
                         ' centre contains "PALACIOS".
-                        If Not f.alumnos.centrosacademicos.cajas.Any(Function(x) x.idCaja = idCaja) And
-                            Not ((f.alumnos.centrosacademicos.Descripcion.Contains("MARIBAÑEZ") Or
-                                  f.alumnos.centrosacademicos.Descripcion.Contains("LA NANA") Or
-                                  f.alumnos.centrosacademicos.Descripcion.Contains("MARISMILLAS") Or
-                                  f.alumnos.centrosacademicos.Descripcion.Contains("TORREALBA") Or
-                                  f.alumnos.centrosacademicos.Descripcion.Contains("TROBAL") Or
-                                  f.alumnos.centrosacademicos.Descripcion.Contains("ISIDRO")) And
+                        If (f.alumnos.centrosacademicos Is Nothing OrElse Not f.alumnos.centrosacademicos.cajas.Any(Function(x) x.idCaja = idCaja)) AndAlso
+                            Not (Not f.alumnos.centrosacademicos Is Nothing AndAlso
+                                 (f.alumnos.centrosacademicos.Descripcion.Contains("MARIBAÑEZ") OrElse
+                                  f.alumnos.centrosacademicos.Descripcion.Contains("LA NANA") OrElse
+                                  f.alumnos.centrosacademicos.Descripcion.Contains("MARISMILLAS") OrElse
+                                  f.alumnos.centrosacademicos.Descripcion.Contains("TORREALBA") OrElse
+                                  f.alumnos.centrosacademicos.Descripcion.Contains("TROBAL") OrElse
+                                  f.alumnos.centrosacademicos.Descripcion.Contains("ISIDRO")) AndAlso
                                  bd.cajas.First(Function(x) x.idCaja = idCaja).centrosacademicos.Descripcion.Contains("PALACIOS")) Then
                             If DXMessageBox.Show("Atención, existen facturas de alumnos que pertenecen a otro centro académico. ¿Desea continuar de todos modos?", "Atención", System.Windows.MessageBoxButton.YesNo) = System.Windows.MessageBoxResult.No Then
                                 continuar = False
