@@ -113,6 +113,7 @@ Partial Public Class ucFactura
     Private Sub apCL_DespuesGuardar(sender As Object, e As ItemClickEventArgs, Cancelar As Boolean) Handles apCL.DespuesGuardar
         Try
             Dim fra = DirectCast(apCL.DataContext, facturas)
+            Try
             'asegurarnos que existe el cliente y si no lo creamos SOLO SI ES UN CIF DE EMPRESA
             If Not fra.idCliente.HasValue Then
                 ' Matches an existing client by CIF equal to the invoice's identity document.
@@ -140,11 +141,15 @@ Partial Public Class ucFactura
                                 .idCentroAcademico = fra.idCentroAcademico
                             End With
                             bd.AddToclientes(nuevoCliente)
+                            fra.clientes = nuevoCliente
                             bd.SaveChanges()
                         End If
                     End If
                 End If
             End If
+            Catch ex As Exception
+                DXMessageBox.Show(ex.Message, "Atención")
+            End Try
             'ok, seguimos
             'update de stock si se ha modificado
             For Each dt In fra.detallesfacturas
