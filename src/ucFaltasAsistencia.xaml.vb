@@ -7,6 +7,7 @@ Public Class ucFaltasAsistencia
 
 #Region "Variables"
     Private bd As bdGarlaVan.calnoriaEntities
+    Private bdContexto As bdGarlaVan.calnoriaEntities
     Private WithEvents apCL As tsWPF.ApCabLin
     Private ListadoFaltasAsistencia As New List(Of AlumnoFaltaAsistencia)
     Private idClase As Integer?
@@ -35,6 +36,7 @@ Public Class ucFaltasAsistencia
 
     Public Function ObtieneContexto(dcn As tsl5.Datos.DatosConexionCliente) As System.Data.Objects.ObjectContext Implements tsWPF.IApCabLin.ObtieneContexto
         bd = bdGarlaVan.Utilidades.NuevaConexion(dcn.BasesDatos(0), False, False)
+        bdContexto = bd
         Return bd
     End Function
 
@@ -96,6 +98,7 @@ Public Class ucFaltasAsistencia
                     ' A fresh context on each load drops entities from the previous class or date.
                     ' Guardar saves through this same context, so the alumnosclases held in the
                     ' list must come from here.
+                    Dim bdAnterior As bdGarlaVan.calnoriaEntities = bd
                     bd = bdGarlaVan.Utilidades.NuevaConexion(apCL.dcn.BasesDatos(0), False, False)
                     idClase = leClase.EditValue
                     Fecha = teFecha.EditValue.Date
@@ -172,6 +175,7 @@ Public Class ucFaltasAsistencia
                     gcAsistenciaSM.ItemsSource = (From asm In bd.asistenciassinmatricula
                                                   Where asm.Fecha = Me.Fecha And
                                                         asm.idClase = Me.idClase)
+                    If bdAnterior IsNot Nothing AndAlso bdAnterior IsNot bdContexto Then bdAnterior.Dispose()
                 End If
             End If
         Catch ex As Exception
