@@ -202,10 +202,11 @@ Public Class ucFamilia
                 exp = CType(gcExpediente.GetFocusedRow, expedientesfamilias)
             End If
             ' Nothing happens when there is no row, no file name or no content. Errors from
-            ' opening the file are swallowed.
+            ' opening the file are shown.
             If exp Is Nothing OrElse exp.NombreFichero Is Nothing OrElse exp.Fichero Is Nothing Then Exit Sub
             Comun.IniciaFichero(exp.Fichero, exp.NombreFichero)
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -261,6 +262,7 @@ Public Class ucFamilia
 
             End If
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show("No se pudo leer el fichero: " & ex.Message, "Atención")
         End Try
     End Sub
 
