@@ -338,10 +338,10 @@ Public Class ucGeneracionSEPA
                         Bancos.SEPA.Utilidades.GeneraFichero19_14(DatosFichero, ficheroSistemaTexto)
 
                         ' FileMode.Create overwrites an existing file with the chosen name.
-                        Dim streamFichero As New FileStream(dlg.FileName, FileMode.Create, FileAccess.Write)
                         Dim datos() As Byte = ficheroSistemaTexto.ToArray
-                        streamFichero.Write(datos, 0, datos.Length)
-                        streamFichero.Close()
+                        Using streamFichero As New FileStream(dlg.FileName, FileMode.Create, FileAccess.Write)
+                            streamFichero.Write(datos, 0, datos.Length)
+                        End Using
                         fichero.Fichero = datos
                         ' This save stores the file content and the last invoice's FechaPago.
                         bd.SaveChanges()
@@ -360,8 +360,7 @@ Public Class ucGeneracionSEPA
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            ' This expects at least one selected row.
-            Dim idFactura As Integer = gc.SelectedItems(0).idFactura
+            Dim idFactura As Integer = Celda.RowData.Row.idFactura
             Dim oApLineas As New ucFactura
             Dim w As dxwInicio = Window.GetWindow(Me)
             AbrirUcCL(oApLineas, w.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idFactura, True)
