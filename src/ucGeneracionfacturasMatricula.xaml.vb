@@ -170,6 +170,9 @@ Public Class ucGeneracionfacturasMatricula
             bd.Connection.Close()
         Catch ex As Exception
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
+            For Each entrada In bd.ObjectStateManager.GetObjectStateEntries(System.Data.EntityState.Added).ToList
+                If Not entrada.IsRelationship Then bd.Detach(entrada.Entity)
+            Next
             DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
