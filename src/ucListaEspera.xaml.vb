@@ -152,7 +152,7 @@ Public Class ucAlumnoListaEspera
                 Dim tipoFiltro As Enumeraciones.TipoFiltroProfesor = Comun.TipoFiltrado
                 Select Case tipoFiltro
                     Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO, Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
-                        If Not Comun.idCentros.Contains(Reg.idCentroAcademico.Value) Then
+                        If Not Reg.idCentroAcademico.HasValue OrElse Not Comun.idCentros.Contains(Reg.idCentroAcademico.Value) Then
                             Throw New Exception("El alumno no pertenece actualmente a sus centros académicos autorizados. Permiso Denegado")
                         End If
                 End Select
@@ -179,7 +179,7 @@ Public Class ucAlumnoListaEspera
             Dim but As documentoslistaespera = gcDocumentosListaEspera.GetFocusedRow
             Comun.IniciaFichero(but.Fichero, but.NombreFichero)
         Catch ex As Exception
-
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
     Private Sub Examinar(sender As Object, e As System.Windows.RoutedEventArgs) Handles btFichero.DefaultButtonClick
