@@ -337,7 +337,11 @@ Public Class ucMovimientosCaja
 
                             Else
                                 If rec.facturas.detallesfacturas.Count > 1 Then
-                                    mov.Descripcion += " (" + (rec.facturas.detallesfacturas.First.productos.Descripcion + " " + rec.facturas.detallesfacturas.First.Concepto).Trim + " + OTROS)"
+                                    If rec.facturas.detallesfacturas.First.idProducto IsNot Nothing Then
+                                        mov.Descripcion += " (" + (rec.facturas.detallesfacturas.First.productos.Descripcion + " " + rec.facturas.detallesfacturas.First.Concepto).Trim + " + OTROS)"
+                                    Else
+                                        mov.Descripcion += " (" + rec.facturas.detallesfacturas.First.Concepto.Trim + " + OTROS)"
+                                    End If
                                 End If
                             End If
                         End If
@@ -482,13 +486,21 @@ Public Class ucMovimientosCaja
 
 
     Private Sub teFechaInicial_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles teFechaInicial.EditValueChanged
+        Try
         gc.ItemsSource = ObtieneMovimientos()
         Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub teFechaFinal_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles teFechaFinal.EditValueChanged
+        Try
         gc.ItemsSource = ObtieneMovimientos()
         Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub cbCaja_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs) Handles cbCaja.EditValueChanged
@@ -527,7 +539,7 @@ Public Class ucMovimientosCaja
 
             ' New rows are written through this separate context bmc, and bd is only read in this
             ' method.
-            Dim bmc As calnoriaEntities = NuevaConexion(ApLineas.dcn.BasesDatos(0), False, False)
+            Using bmc As calnoriaEntities = NuevaConexion(ApLineas.dcn.BasesDatos(0), False, False)
 
 
             Dim idCaja As Integer? = cbCaja.EditValue
@@ -723,6 +735,7 @@ Public Class ucMovimientosCaja
             teImporte.EditValue = 0
             teDescripcion.EditValue = ""
             deFecha.EditValue = Comun.AhoraMysql(bd)
+            End Using
 
         Catch ex As Exception
             DXMessageBox.Show(ex.Message, "Atención", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -777,6 +790,7 @@ Public Class ucMovimientosCaja
     ''' through its own handler.
     ''' </summary>
     Private Sub cbSoloPendientes_Checked(sender As Object, e As RoutedEventArgs)
+        Try
         If Not cbSoloPendientes.IsChecked AndAlso teFechaInicial.EditValue Is Nothing Then
             teFechaInicial.EditValue = Now
         End If
@@ -792,6 +806,9 @@ Public Class ucMovimientosCaja
 
         gc.ItemsSource = ObtieneMovimientos()
         Me.DataContext = gc.ItemsSource
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub _ImprimeMovimientoCierre(sender As Object, e As RoutedEventArgs)
