@@ -148,13 +148,13 @@ Public Class ucPreEvaluacion
     End Sub
 
     ''' <summary>
-    ''' Clicking the student name opens that student's record in a new tab. It uses the first
-    ''' selected row and requires the host window to be a dxwInicio.
+    ''' Clicking the student name opens that student's record in a new tab. It uses the clicked
+    ''' row and requires the host window to be a dxwInicio.
     ''' </summary>
     Private Sub apCL_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles apCL.Enlazar
         Select Case Celda.Column.FieldName.ToLower
             Case "alumnosclases.alumnos.nombrecompletomayusculas"
-                Dim calificacion As bdGarlaVan.precalificaciones = gcCalificaciones.SelectedItems(0)
+                Dim calificacion As bdGarlaVan.precalificaciones = Celda.RowData.Row
                 Dim idAlumno As Integer = calificacion.alumnosclases.idAlumno
                 Dim ca As New ucAlumno
                 Dim vwP As dxwInicio = Window.GetWindow(Me)
@@ -574,6 +574,7 @@ Public Class ucPreEvaluacion
                 Comun.IniciaFichero(doc.ficheros.Fichero, doc.ficheros.NombreFichero)
             End If
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -667,6 +668,7 @@ Public Class ucPreEvaluacion
                 End If
             End If
         Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 End Class
