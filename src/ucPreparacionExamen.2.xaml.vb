@@ -27,8 +27,8 @@ Partial Public Class ucPreparacionExamen
             asd = (From c In bd.preparacionesexamenes Where c.idPreparacionExamen = asc).First
             Select Case Comun.TipoFiltrado
                 Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
-                    ' La clase no pertenece al centro academico del profesor.
-                    If asd.idProfesor = Comun.idProfesor AndAlso Not (Comun.idCentros.Contains(asd.idCentroAcademico)) Then
+                    ' La clase no pertenece al centro academico del profesor ni es suya.
+                    If Not (asd.idProfesor = Comun.idProfesor) AndAlso Not (Comun.idCentros.Contains(asd.idCentroAcademico)) Then
                         Throw New System.Exception("La clase no pertenece actualmente a su centro académico. Permiso Denegado")
                     End If
                 Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_SUS_CLASES
