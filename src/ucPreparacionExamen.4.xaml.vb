@@ -71,7 +71,7 @@ Partial Public Class ucPreparacionExamen
             Dim doc As documentospreparacionesexamenes = gcDetalle.GetFocusedRow
             IniciaFichero(doc.Fichero, doc.NombreFichero)
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
