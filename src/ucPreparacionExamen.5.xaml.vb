@@ -66,8 +66,8 @@ Partial Public Class ucPreparacionExamen
 
                     ' Here a match needs only the same date; the times are not compared. Only the
                     ' first such session is named, even if the student has several that day.
-                    If apa.alumnos.alumnospreparacionesexamenes.Any(Function(x) x.preparacionesexamenes.Fecha.Value = aps.Fecha.Value) Then
-                        Dim OtraClase = apa.alumnos.alumnospreparacionesexamenes.First(Function(x) x.preparacionesexamenes.Fecha.Value = aps.Fecha.Value)
+                    If apa.alumnos.alumnospreparacionesexamenes.Any(Function(x) x.idPreparacionExamen <> aps.idPreparacionExamen AndAlso x.preparacionesexamenes.Fecha.Value = aps.Fecha.Value) Then
+                        Dim OtraClase = apa.alumnos.alumnospreparacionesexamenes.First(Function(x) x.idPreparacionExamen <> aps.idPreparacionExamen AndAlso x.preparacionesexamenes.Fecha.Value = aps.Fecha.Value)
                         msg &= "El alumno " & apa.alumnos.NombreCompleto & " tiene otras clases de preparación de examen (Nº" & OtraClase.idPreparacionExamen.ToString() & ") este día de " &
                                 OtraClase.preparacionesexamenes.HoraInicio.Value.ToString("hh\:mm") & " a " &
                                 OtraClase.preparacionesexamenes.HoraFin.Value.ToString("hh\:mm") & vbNewLine
