@@ -49,13 +49,15 @@ Partial Public Class ucProfesor
 
             Dim bry As profesores = apCL.DataContext
             If bry.ficheros IsNot Nothing AndAlso bry.ficheros.Fichero IsNot Nothing Then
-                Dim iimagen As Image = Image.FromStream(New System.IO.MemoryStream(bry.ficheros.Fichero))
-                If iimagen.Width > 300 Or iimagen.Height > 300 Then
-                    Dim imagenp As Image = Imagen.ResizeImage(iimagen, New System.Drawing.Size(300, 300), True)
-                    Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream()
-                    imagenp.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    bry.ficheros.Fichero = ms.ToArray
-                End If
+                Using iimagen As Image = Image.FromStream(New System.IO.MemoryStream(bry.ficheros.Fichero))
+                    If iimagen.Width > 300 Or iimagen.Height > 300 Then
+                        Using imagenp As Image = Imagen.ResizeImage(iimagen, New System.Drawing.Size(300, 300), True)
+                            Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream()
+                            imagenp.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            bry.ficheros.Fichero = ms.ToArray
+                        End Using
+                    End If
+                End Using
             End If
 
             brx = TryCast(Me.teCodigoUsuario.EditValue, String)
@@ -91,7 +93,7 @@ Partial Public Class ucProfesor
                 Dim p = bry.usuarios
                 p.Usuario = Nothing
                 p.Nombre = bry.Nombre & " " & bry.Apellidos
-                If Me.pbeContraseña.EditValue IsNot Nothing Then
+                If Me.pbeContraseña.EditValue IsNot Nothing AndAlso Me.pbeContraseña.EditValue.ToString <> "" Then
                     p.SHA1Passwd = tsl5.crypt.SHA1("GarsaNor." & Me.pbeContraseña.EditValue.ToString)
                 End If
                 p.idCuentaCorreo = bry.idCuentaCorreo
@@ -118,7 +120,7 @@ Partial Public Class ucProfesor
                 Dim p = bry.usuarios
                 p.Usuario = Me.teCodigoUsuario.EditValue.ToString
                 p.Nombre = bry.Nombre & " " & bry.Apellidos
-                If Me.pbeContraseña.EditValue IsNot Nothing Then p.SHA1Passwd = tsl5.crypt.SHA1("GarsaNor." & Me.pbeContraseña.EditValue.ToString)
+                If Me.pbeContraseña.EditValue IsNot Nothing AndAlso Me.pbeContraseña.EditValue.ToString <> "" Then p.SHA1Passwd = tsl5.crypt.SHA1("GarsaNor." & Me.pbeContraseña.EditValue.ToString)
                 p.idCuentaCorreo = bry.idCuentaCorreo
                 p.PermisoConexionesRemotas = bry.PermisoConexionesRemotas
                 p.TipoFiltrado = Me.cbTipoFiltro.EditValue
@@ -126,6 +128,7 @@ Partial Public Class ucProfesor
                 p.idGrupobd = idGrupoBD
             End If
         Catch ex As Exception
+            Cancelar = True
             MsgBox(ex.Message)
         End Try
     End Sub
@@ -332,11 +335,12 @@ Partial Public Class ucProfesor
         Dim bry As profesores = apCL.DataContext
         If bry.ficheros IsNot Nothing AndAlso bry.ficheros.Fichero IsNot Nothing Then
             Try
-                Dim iimagen As Image = Image.FromStream(New System.IO.MemoryStream(bry.ficheros.Fichero))
-                iimagen.RotateFlip(RotateFlipType.Rotate90FlipNone)
-                Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream()
-                iimagen.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
-                bry.ficheros.Fichero = ms.ToArray
+                Using iimagen As Image = Image.FromStream(New System.IO.MemoryStream(bry.ficheros.Fichero))
+                    iimagen.RotateFlip(RotateFlipType.Rotate90FlipNone)
+                    Dim ms As System.IO.MemoryStream = New System.IO.MemoryStream()
+                    iimagen.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    bry.ficheros.Fichero = ms.ToArray
+                End Using
             Catch ex As Exception
                 DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
             End Try
@@ -355,6 +359,7 @@ Partial Public Class ucProfesor
             Dim bmp As Bitmap = Nothing
             bmp = wcc.GetCurrentImage()
             bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+            bmp.Dispose()
             Dim b As Byte() = ms.ToArray()
             If b.Length < 6144 Then
                 wcc.StopCapture()
@@ -364,6 +369,7 @@ Partial Public Class ucProfesor
                 bmp = wcc.GetCurrentImage()
                 ms.SetLength(0)
                 bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+                bmp.Dispose()
                 b = ms.ToArray
             End If
             cliente.ficheros.Fichero = b
@@ -414,7 +420,7 @@ Partial Public Class ucProfesor
                 Comun.IniciaFichero(exp.Fichero, exp.NombreFichero)
             End If
         Catch ex As Exception
-
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -436,7 +442,7 @@ Partial Public Class ucProfesor
                 Me.gcExpediente.RefreshRow(Me.gcExpediente.View.FocusedRowHandle)
             End If
         Catch ex As Exception
-
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
