@@ -24,8 +24,8 @@ Public Class ucProfesores
     End Property
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Opens the first selected row; this needs at least one row selected.
-        Dim idProf As Integer = CType(gc.SelectedItems(0), bdGarlaVan.profesores).idProfesor
+        ' Opens the clicked row.
+        Dim idProf As Integer = CType(Celda.RowData.Row, bdGarlaVan.profesores).idProfesor
         Dim uc = New ucProfesor()
         Dim vtn = CType(Window.GetWindow(Me), dxwInicio)
         Comun.AbrirUcCL(uc, vtn.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idProf, True)
@@ -146,9 +146,8 @@ Public Class ucProfesores
     Private Function ObtieneDataSource() As List(Of bdGarlaVan.profesores)
         If Me.ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             Dim ListaDevuelta = CType(gc.DataContext, List(Of bdGarlaVan.profesores))
-            ' The error fires only when the grid list is empty; with rows but none marked, an
-            ' empty list is returned.
-            If ListaDevuelta.Count = 0 Then
+            ' The error fires when no row of the grid list is marked.
+            If Not ListaDevuelta.Any(Function(c) ApLineas.ElementosSeleccionados.GetIsSelected(c.idProfesor)) Then
                 Throw New Exception("Marque primero los profesores que quiere imprimir (Columna Seleccionar)")
             End If
             Dim listaId = (From c As bdGarlaVan.profesores In ListaDevuelta.ToList()
