@@ -200,20 +200,21 @@ Public Class ucTransporte
 
     Private Sub gcAlumnos_AntesEliminar(gc As tsGridControl, ByRef Cancelar As Boolean) Handles gcAlumnos.AntesEliminar
         ' Deleting a row would remove the student's class record, so the delete is cancelled and
-        ' only the ten transport fields are cleared; this takes the student off every pick-up and
-        ' drop-off slot, including slots on other routes.
+        ' only the transport fields pointing to this route are cleared; slots on other routes
+        ' are kept.
         Cancelar = True
         Dim alc = CType(gc.CurrentItem, bdGarlaVan.alumnosclases)
-        alc.idTransporteRecogidaLunes = Nothing
-        alc.idTransporteRecogidaMartes = Nothing
-        alc.idTransporteRecogidaMiercoles = Nothing
-        alc.idTransporteRecogidaJueves = Nothing
-        alc.idTransporteRecogidaViernes = Nothing
-        alc.idTransporteEntregaLunes = Nothing
-        alc.idTransporteEntregaMartes = Nothing
-        alc.idTransporteEntregaMiercoles = Nothing
-        alc.idTransporteEntregaJueves = Nothing
-        alc.idTransporteEntregaViernes = Nothing
+        Dim idT = CType(apCL.DataContext, bdGarlaVan.transportes).idTransporte
+        If alc.idTransporteRecogidaLunes = idT Then alc.idTransporteRecogidaLunes = Nothing
+        If alc.idTransporteRecogidaMartes = idT Then alc.idTransporteRecogidaMartes = Nothing
+        If alc.idTransporteRecogidaMiercoles = idT Then alc.idTransporteRecogidaMiercoles = Nothing
+        If alc.idTransporteRecogidaJueves = idT Then alc.idTransporteRecogidaJueves = Nothing
+        If alc.idTransporteRecogidaViernes = idT Then alc.idTransporteRecogidaViernes = Nothing
+        If alc.idTransporteEntregaLunes = idT Then alc.idTransporteEntregaLunes = Nothing
+        If alc.idTransporteEntregaMartes = idT Then alc.idTransporteEntregaMartes = Nothing
+        If alc.idTransporteEntregaMiercoles = idT Then alc.idTransporteEntregaMiercoles = Nothing
+        If alc.idTransporteEntregaJueves = idT Then alc.idTransporteEntregaJueves = Nothing
+        If alc.idTransporteEntregaViernes = idT Then alc.idTransporteEntregaViernes = Nothing
         apCL.Guardar(Nothing, Nothing, False, False)
         ' Reloads the list so the student just cleared, who no longer matches any slot, drops out
         ' of the grid.
