@@ -36,13 +36,14 @@ Partial Public Class ucTransportesNoAsignados
 
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            ' This opens the first selected row's student, so at least one row must be selected.
-            Dim idAlumno As Integer = gc.SelectedItems(0).idAlumno
+            ' This opens the clicked row's student.
+            Dim idAlumno As Integer = Celda.RowData.Row.idAlumno
             Comun.AbrirUcCL(New ucAlumno, CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idAlumno, True)
         Else
             ' Field names are compared in lower case, so each Case must be written in lower case.
             Select Case Celda.Column.FieldName.ToLower
                 Case "email1"
+                    If Celda.Value Is Nothing Then Exit Select
                     Dim mailto_string As String = "mailto:" & Celda.Value.ToString()
                     ' If no mail program is registered, Process.Start throws and the error is
                     ' ignored.
@@ -228,9 +229,8 @@ Partial Public Class ucTransportesNoAsignados
                                                                                                                                       And x.RequiereTransporte).ToList
                         For Each ma In ListaMatriculas
                             If ma.alumnosclases.Any(Function(z) Not z.FechaBaja.HasValue) Then
-                                ' Only the first active class row of each enrolment is cleared
-                                ' here.
-                                Dim ac = ma.alumnosclases.First(Function(z) Not z.FechaBaja.HasValue)
+                                ' Every active class row of each enrolment is cleared here.
+                                For Each ac In ma.alumnosclases.Where(Function(z) Not z.FechaBaja.HasValue)
                                 With ac
                                     .idTransporteRecogidaLunes = Nothing
                                     .idTransporteRecogidaMartes = Nothing
@@ -243,6 +243,7 @@ Partial Public Class ucTransportesNoAsignados
                                     .idTransporteEntregaJueves = Nothing
                                     .idTransporteEntregaViernes = Nothing
                                 End With
+                                Next
                             End If
                         Next
                         ' The cleared routes are saved before any new ones are worked out. If the
