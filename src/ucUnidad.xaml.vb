@@ -179,7 +179,12 @@ Public Class ucUnidad
 
             End If
 
-            ud.Orden = bd.unidades.Count(Function(x) x.idLibro = ud.idLibro) + 1
+            If _idLibro IsNot Nothing Then
+                ud.Orden = bd.unidades.Count(Function(x) x.idLibro = ud.idLibro) + 1
+            Else
+                Dim idNiv = ud.idNivelTrinity
+                ud.Orden = bd.unidades.Count(Function(x) x.idNivelTrinity = idNiv) + 1
+            End If
 
         Else
             idUd = CInt(ValorCampoIndice)
