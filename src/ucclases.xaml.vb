@@ -146,9 +146,9 @@ Public Class ucClases
                                 ' \ / are replaced because they cannot appear in a file name
                                 ' inside the zip.
                                 Dim NombreFicheroClase As String = ("Quarter " + (idAccion - 1).ToString + " " + Clase.Descripcion.Replace(":", " ").Replace("\", " ").Replace("/", " ") + ".xlsx")
-                                ' Two classes of one teacher whose cleaned descriptions match give
-                                ' the same key, and Add throws; the outer Catch then stops the
-                                ' teachers still to be processed.
+                                ' Two classes of one teacher whose cleaned descriptions match would
+                                ' give the same key, so the later one also takes its class id.
+                                If listCLASES.ContainsKey(NombreFicheroClase) Then NombreFicheroClase = NombreFicheroClase.Substring(0, NombreFicheroClase.Length - 5) + " " + Clase.idClase.ToString + ".xlsx"
                                 listCLASES.Add(NombreFicheroClase, GeneraExcelNotasTrimestre(idAccion - 1, Clase))
                             Next
 
@@ -192,6 +192,7 @@ Public Class ucClases
                                 ' The date in yyyy-MM-dd form keeps the file names sortable and
                                 ' tells one day's sending from another's.
                                 Dim NombreFicheroClase As String = (Grupo.Descripcion.Replace(":", " ").Replace("\", " ").Replace("/", " ") + " Day " + Now.ToString("yyyy-MM-dd") + ".xlsx")
+                                If Clase.ContainsKey(NombreFicheroClase) Then NombreFicheroClase = NombreFicheroClase.Substring(0, NombreFicheroClase.Length - 5) + " " + Grupo.idClase.ToString + ".xlsx"
                                 Clase.Add(NombreFicheroClase, GeneraExcelClase(Grupo))
                             Next
 
@@ -229,15 +230,15 @@ Public Class ucClases
         ' matter.
         Select Case Celda.Column.FieldName.ToLower
             Case "profesor"
-                ' Opens the teacher of the first selected row, not necessarily the clicked one.
-                Dim idProfesor As Integer = CType(gc.SelectedItems(0), clases).idProfesor.Value
+                ' Opens the teacher of the clicked row.
+                Dim idProfesor As Integer = CType(Celda.RowData.Row, clases).idProfesor.Value
 
                 Dim ctrl As New ucProfesor
                 Dim wori As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
                 AbrirUcCL(ctrl, wori.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idProfesor, True)
 
             Case Else
-                Dim idClase As Integer = gc.SelectedItems(0).idClase
+                Dim idClase As Integer = CType(Celda.RowData.Row, clases).idClase
                 Dim ctrl As New ucClase
                 Dim wori As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
                 AbrirUcCL(ctrl, wori.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idClase, True)
@@ -280,10 +281,9 @@ Public Class ucClases
                     If cbIncluirTodas.IsChecked Then
                         consulta = From c In bd.clases Where idCentros.Contains(c.idCentroAcademico) Or c.idProfesor = idProfesor Select c Order By c.Descripcion
                     Else
-                        ' And binds tighter than Or here, so the FechaBaja check applies only to
-                        ' the teacher's own classes, while classes of the user's centres are
-                        ' listed even when dropped, as long as their course has not ended.
-                        consulta = From c In bd.clases Where (idCentros.Contains(c.idCentroAcademico) Or c.idProfesor = idProfesor And c.FechaBaja.HasValue = False) And c.cursos.FechaFin >= ahora Select c Order By c.Descripcion
+                        ' Classes of the user's centres and the teacher's own classes are listed
+                        ' when they have no drop date and their course has not ended.
+                        consulta = From c In bd.clases Where (idCentros.Contains(c.idCentroAcademico) Or c.idProfesor = idProfesor) And c.FechaBaja.HasValue = False And c.cursos.FechaFin >= ahora Select c Order By c.Descripcion
                     End If
 
 
@@ -422,11 +422,11 @@ Public Class ucClases
 
     Private Function ObtieneDataSource() As List(Of bdGarlaVan.clases)
 
-        ' In selection mode only the rows ticked in the Seleccionar column are used. An empty grid
-        ' throws, while a grid with nothing ticked returns an empty list.
+        ' In selection mode only the rows ticked in the Seleccionar column are used. It throws
+        ' when no row is ticked.
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             Dim lSel = CType(gc.DataContext, List(Of bdGarlaVan.clases))
-            If lSel.Count = 0 Then Throw New System.Exception("Marque primero las clases que quiere imprimir (Columna Seleccionar)")
+            If Not lSel.Any(Function(clase) ApLineas.ElementosSeleccionados.GetIsSelected(clase.idClase)) Then Throw New System.Exception("Marque primero las clases que quiere imprimir (Columna Seleccionar)")
 
             Dim ids = (From clase In lSel.ToList Where ApLineas.ElementosSeleccionados.GetIsSelected(clase.idClase)).Select(Function(t) t.idClase).ToList
 
