@@ -129,10 +129,10 @@ Public Class ucGeneracionfacturas
             ' Writes any Importe still being edited into the row before it is copied below.
             gcfras.View.CommitEditing()
 
+            If gcfras.SelectedItems.Count = 0 Then Throw New Exception("Seleccione alguna factura que guardar")
             ' This is only switched back on by a new generation, so a batch can't be saved twice,
             ' even after a failed save.
             bi.IsEnabled = False
-            If gcfras.SelectedItems.Count = 0 Then Throw New Exception("Seleccione alguna factura que guardar")
 
             For Each f As facturasSeleccionable In gcfras.SelectedItems
                 ' The possibly edited Importe becomes the base, the first detail line's price and
@@ -150,6 +150,9 @@ Public Class ucGeneracionfacturas
             DXMessageBox.Show(gcfras.SelectedItems.Count.ToString & " Facturas Generadas.", "Generación de facturas")
             bd.Connection.Close()
         Catch ex As Exception
+            For Each pendiente In bd.ObjectStateManager.GetObjectStateEntries(System.Data.EntityState.Added).ToList
+                If pendiente.Entity IsNot Nothing Then bd.Detach(pendiente.Entity)
+            Next
             If DevExpress.Xpf.Core.DXSplashScreen.IsActive Then DevExpress.Xpf.Core.DXSplashScreen.Close()
             DXMessageBox.Show(Me, ex.Message, "Error")
         End Try
