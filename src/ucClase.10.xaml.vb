@@ -56,7 +56,7 @@ Partial Public Class ucClase
                 End If
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
@@ -83,6 +83,7 @@ Partial Public Class ucClase
             Dim re As programacion = gcProgramacion.CurrentItem
             IniciaFichero(re.Fichero, re.NombreFichero)
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
     Private Sub VerDocumentoexpediente(sender As Object, e As RoutedEventArgs)
@@ -101,6 +102,7 @@ Partial Public Class ucClase
             Return
 
         Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 #End Region
