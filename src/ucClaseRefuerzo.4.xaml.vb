@@ -201,7 +201,7 @@ Partial Public Class ucClaseRefuerzo
                 ' A type of reinforcement takes precedence, then a group whose name has "EXAMEN"
                 ' (case-sensitive), then "trinity" in the description or group name (any case).
                 cabecera = "English Skills " & Ra.enumeraciones.ValorAlfabetico2 & " " & Ra.Fecha.Value.ToString("dd/MM/yyyy") & " " & Ra.HoraInicio.Value.ToString("hh\:mm") & " - " & Ra.HoraFin.Value.ToString("hh\:mm") & Salon
-            ElseIf Ra.idGrupo.HasValue AndAlso Ra.gruporefuerzo.Nombre.Contains("EXAMEN") Then
+            ElseIf Ra.idGrupo.HasValue AndAlso Ra.gruporefuerzo.Nombre.NothingAVacio.Contains("EXAMEN") Then
                 cabecera = "English Skills Trinity Exam Preparation Class " & Ra.Fecha.Value.ToString("dd/MM/yyyy") & " " & Ra.HoraInicio.Value.ToString("hh\:mm") & " - " & Ra.HoraFin.Value.ToString("hh\:mm") & Salon
             ElseIf Ra.Descripcion.NothingAVacio.ToLower.Contains("trinity") OrElse (Ra.idGrupo.HasValue AndAlso Ra.gruporefuerzo.Nombre.NothingAVacio.ToLower.Contains("trinity")) Then
                 cabecera = "English Skills Trinity Preparation Class " & Ra.Fecha.Value.ToString("dd/MM/yyyy") & " " & Ra.HoraInicio.Value.ToString("hh\:mm") & " - " & Ra.HoraFin.Value.ToString("hh\:mm") & Salon
