@@ -29,6 +29,7 @@ Public Class ucClientes
         Else
             Select Case Celda.Column.FieldName.ToLower
                 Case "email1"
+                    If Celda.Value Is Nothing Then Exit Select
                     Dim strMailTo = "mailto:" & Celda.Value.ToString
                     Try
                         ' Errors are swallowed, so if no mail handler is registered, nothing
