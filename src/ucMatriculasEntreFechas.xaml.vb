@@ -42,8 +42,8 @@ Partial Public Class ucMatriculasEntreFechas
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
         If Defecto Then
-            ' The default action opens the student of the first selected row only.
-            Dim idAlumno As Integer = Me.gc.SelectedItems(0).idAlumno
+            ' The default action opens the student of the clicked row.
+            Dim idAlumno As Integer = Celda.RowData.Row.idAlumno
             Dim uc As New ucAlumno
 
             Dim Inicio As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
@@ -51,6 +51,7 @@ Partial Public Class ucMatriculasEntreFechas
         Else
             Select Case CType(Celda, GridColumnData).Column.FieldName.ToLower
                 Case "alumnos.email1"
+                    If CType(Celda, EditGridCellData).Value Is Nothing Then Exit Select
                     Dim sWebSite$ = "mailto:" & CType(Celda, EditGridCellData).Value.ToString
                     ' Any failure to start the mail handler is swallowed and nothing is reported.
                     Try
