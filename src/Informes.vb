@@ -67,10 +67,12 @@ Public Class Informes
                 Dim r2 As New Windows.Rect(New Windows.Point(0, 0), New Windows.Point(cELLWIDTH * 4 / 3, cELLHEIGHT * 4 / 3))
                 o.Arrange(r2)
                 bm.Render(o)
+                If asigna.alumnos.ficheros IsNot Nothing AndAlso asigna.alumnos.ficheros.Fichero IsNot Nothing Then
                 Dim ms As New IO.MemoryStream(asigna.alumnos.ficheros.Fichero)
                 Dim si As SpreadsheetImageSource = DevExpress.Spreadsheet.SpreadsheetImageSource.FromStream(ms)
                 ms.Position = 0
                 Dim PictureFromStream As Picture = d.Worksheets(0).Pictures.AddPicture(si, r, True)
+                End If
                 d.Worksheets(0).Cells("B" & fila.ToString).Value = asigna.alumnos.NombreCompletoMayusculas
                 d.Worksheets(0).Cells("B" & fila.ToString).FillColor = Color.SkyBlue
                 d.Worksheets(0).Cells("C" & fila.ToString).Value = asigna.alumnos.email1
@@ -150,10 +152,12 @@ Public Class Informes
                 Dim r2 As New Windows.Rect(New Windows.Point(0, 0), New Windows.Point(cELLWIDTH * 4 / 3, cELLHEIGHT * 4 / 3))
                 o.Arrange(r2)
                 bm.Render(o)
+                If asigna.alumnos.ficheros IsNot Nothing AndAlso asigna.alumnos.ficheros.Fichero IsNot Nothing Then
                 Dim ms As New IO.MemoryStream(asigna.alumnos.ficheros.Fichero)
                 Dim si As SpreadsheetImageSource = DevExpress.Spreadsheet.SpreadsheetImageSource.FromStream(ms)
                 ms.Position = 0
                 Dim PictureFromStream As Picture = d.Worksheets(0).Pictures.AddPicture(si, r, True)
+                End If
                 d.Worksheets(0).Cells("B" & fila.ToString).Value = asigna.alumnos.NombreCompletoMayusculas
                 d.Worksheets(0).Cells("B" & fila.ToString).FillColor = Color.SkyBlue
                 ' Columns D to J are the entry cells on each student row. Everything else stays
