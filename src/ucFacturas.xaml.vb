@@ -55,13 +55,13 @@ Public Class ucFacturas
     End Property
 
     ''' <summary>
-    ''' With Defecto, opens the first selected invoice. Otherwise the clicked column decides what
+    ''' With Defecto, opens the clicked invoice. Otherwise the clicked column decides what
     ''' opens. Any exception is discarded without a message.
     ''' </summary>
     Private Sub ApLineas_Enlazar(ByVal Celda As EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
         Try
             If Defecto Then
-                Dim idFactura As Integer = gc.SelectedItems(0).idFactura
+                Dim idFactura As Integer = Celda.RowData.Row.idFactura
                 Comun.AbrirUcCL(New GarlaVan.ucFactura(), CType(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idFactura, True)
 
             Else
@@ -599,6 +599,7 @@ Public Class ucFacturas
     End Sub
 
     Private Sub btEnviarCorreos_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim defuentesdatos As List(Of bdGarlaVan.alumnos) = ObtieneDataSource()
         GarlaVan.Comun.EnviaCorreos2(bd _
         , tbAsuntoCorreo.Text.NothingAVacio _
@@ -612,9 +613,13 @@ Public Class ucFacturas
         , Nothing _
         , True _
         )
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub btEnviarMensaje_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim defuentesdatos As List(Of bdGarlaVan.alumnos) = ObtieneDataSource()
         GarlaVan.Comun.EnviaMensaje(bd _
         , tbAsunto.Text.NothingAVacio _
@@ -623,15 +628,17 @@ Public Class ucFacturas
         , Nothing _
         , True _
         )
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
     Private Function ObtieneDataSource() As List(Of bdGarlaVan.alumnos)
         'Si se ha marcado el botón Seleccionar devolvemos los alumnos de todas las facturas marcadas. (Las marcas con el check de la rejilla)
         'en caso contrario se procesa el alumno de la factura seleccionada
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             Dim ldata As List(Of facturaConDetalle) = Me.gc.DataContext
-            ' This checks the whole list, not the marked rows. If nothing is marked, an empty list
-            ' is returned without an exception.
-            If ldata.Count = 0 Then Throw New Exception("Marque primero las facturas")
+            ' It throws when no row is marked.
+            If Not ldata.Any(Function(x) ApLineas.ElementosSeleccionados.GetIsSelected(x.idFactura)) Then Throw New Exception("Marque primero las facturas")
             ' In marked mode a student appears once per marked invoice. The other branch returns
             ' each student once, because it filters bd.alumnos by id.
             Dim qalumnos As List(Of bdGarlaVan.alumnos) = (From x In ldata Where x.idAlumno IsNot Nothing AndAlso ApLineas.ElementosSeleccionados.GetIsSelected(x.idFactura) Select x.Factura.alumnos).ToList
