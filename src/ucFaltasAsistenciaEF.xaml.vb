@@ -222,14 +222,22 @@ Public Class ucFaltasAsistenciaEF
     End Sub
 
     Private Sub btEnviarCorreos_Click(sender As Object, e As RoutedEventArgs)
+        Try
 
         Dim l As List(Of alumnos) = ObtieneDataSource()
         Comun.EnviaCorreos2(bd, tbAsuntoCorreo.Text.NothingAVacio, tbCuerpo.Text.NothingAVacio, cbPlantilla.EditValue, RutaDocumentoAdjunto.Text.NothingAVacio, l, ApLineas.dsc.idUsuario,, "FACTURAS",, True)
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub btEnviarMensaje_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim l As List(Of alumnos) = ObtieneDataSource()
         Comun.EnviaMensaje(bd, tbAsunto.Text.NothingAVacio, l, "FACTURAS",, True)
+        Catch ex As Exception
+            DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Function ObtieneDataSource() As List(Of alumnos)
@@ -237,8 +245,8 @@ Public Class ucFaltasAsistenciaEF
         ' taken. Group rows are skipped, and rows inside collapsed groups are not visible.
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             Dim l As List(Of FaltaAsistencia) = gc.DataContext
-            ' Throws only when the grid has no rows. An empty selection returns an empty list.
-            If l.Count = 0 Then Throw New Exception("Marque primero las faltas")
+            ' Throws when no row is marked.
+            If Not l.Any(Function(x) ApLineas.ElementosSeleccionados.GetIsSelected(x.id)) Then Throw New Exception("Marque primero las faltas")
             Dim la = (From x As FaltaAsistencia In l Where ApLineas.ElementosSeleccionados.GetIsSelected(x.id) Select x.Alumno).ToList
             Return la
         Else
