@@ -126,9 +126,13 @@ Partial Public Class ucMatriculasEntreFechas
     End Function
 
     Private Sub btEnviarCorreos_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim l = ObtieneDataSource()
         EnviaCorreos2(bd, tbAsuntoCorreo.Text.NothingAVacio, tbCuerpo.Text.NothingAVacio, cbPlantilla.EditValue, RutaDocumentoAdjunto.Text.NothingAVacio, l, ApLineas.dsc.idUsuario, Nothing, "MATRICULAS", Nothing, True)
 
+        Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Function ObtieneDataSource() As List(Of alumnos)
@@ -139,8 +143,8 @@ Partial Public Class ucMatriculasEntreFechas
         If ApLineas.ContenedorL.btSeleccionar.IsChecked Then
             'Obtiene las personas sleccionadas
             l1 = gc.ItemsSource
-            ' An empty grid throws here, before any selection is checked.
-            If l1.Count = 0 Then Throw New Exception("Marque primero los alumnos que quiere imprimir (Columna Seleccionar)")
+            ' It throws when no row is ticked.
+            If Not l1.Any(Function(m) ApLineas.ElementosSeleccionados.GetIsSelected(m.idmatricula)) Then Throw New Exception("Marque primero los alumnos que quiere imprimir (Columna Seleccionar)")
             Dim sl = l1.Where(Function(m) ApLineas.ElementosSeleccionados.GetIsSelected(m.idmatricula)).Select(Function(m) m.idmatricula).ToList
             Dim l = bd.matriculas.Where(Function(m) sl.Contains(m.idmatricula)).ToList
             ' There is one entry per selected enrolment, so a student with two selected enrolments
@@ -180,8 +184,12 @@ Partial Public Class ucMatriculasEntreFechas
     End Sub
 
     Private Sub btEnviarMensaje_Click(sender As Object, e As RoutedEventArgs)
+        Try
         Dim l = ObtieneDataSource()
         EnviaMensaje(bd, tbAsunto.Text.NothingAVacio, l, "MATRICULAS", Nothing, True)
+        Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
+        End Try
     End Sub
 
     Private Sub ApLineas_ImprimirPlantilla(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idPlantilla As Integer) Handles ApLineas.ImprimirPlantilla
