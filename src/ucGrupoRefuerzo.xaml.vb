@@ -278,7 +278,7 @@ Public Partial Class ucGrupoRefuerzo
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
@@ -302,7 +302,7 @@ Public Partial Class ucGrupoRefuerzo
                 End If
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
     End Sub
@@ -344,7 +344,7 @@ Public Partial Class ucGrupoRefuerzo
             End If
 
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
