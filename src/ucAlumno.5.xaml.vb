@@ -30,7 +30,7 @@ Partial Public Class ucAlumno
                     Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
                         ' This check runs only for a logged-in teacher (idProfesor > 0) whose
                         ' authorised centres do not include the student's centre.
-                        If Not Comun.idCentros.Contains(alu.idCentroAcademico.Value) AndAlso Comun.idProfesor > 0 Then
+                        If (Not alu.idCentroAcademico.HasValue OrElse Not Comun.idCentros.Contains(alu.idCentroAcademico.Value)) AndAlso Comun.idProfesor > 0 Then
                             If Not alu.alumnosclases.Any(Function(x) x.clases.idProfesor = Comun.idProfesor) Then
                                 Throw New Exception("El alumno no pertenece actualmente a sus centros académicos autorizados. Permiso Denegado")
                             End If
