@@ -233,19 +233,20 @@ Public Class ucGrupoTransportes
 
     Private Sub gcAlumnos_AntesEliminar(gc As tsWPF.tsGridControl, ByRef Cancelar As Boolean) Handles gcAlumnos.AntesEliminar
         ' The grid delete is cancelled so the enrollment itself survives. Removing a student means
-        ' clearing all ten weekday transport slots instead.
+        ' clearing the weekday transport slots that point to this route's stops instead.
         Cancelar = True
         Dim cl As bdGarlaVan.alumnosclases = gc.CurrentItem
-        cl.idTransporteRecogidaLunes = Nothing
-        cl.idTransporteRecogidaMartes = Nothing
-        cl.idTransporteRecogidaMiercoles = Nothing
-        cl.idTransporteRecogidaJueves = Nothing
-        cl.idTransporteRecogidaViernes = Nothing
-        cl.idTransporteEntregaLunes = Nothing
-        cl.idTransporteEntregaMartes = Nothing
-        cl.idTransporteEntregaMiercoles = Nothing
-        cl.idTransporteEntregaJueves = Nothing
-        cl.idTransporteEntregaViernes = Nothing
+        Dim ids = CType(apCL.DataContext, bdGarlaVan.grupostransportes).transportes.Select(Function(t) t.idTransporte).ToList
+        If cl.idTransporteRecogidaLunes.HasValue AndAlso ids.Contains(cl.idTransporteRecogidaLunes.Value) Then cl.idTransporteRecogidaLunes = Nothing
+        If cl.idTransporteRecogidaMartes.HasValue AndAlso ids.Contains(cl.idTransporteRecogidaMartes.Value) Then cl.idTransporteRecogidaMartes = Nothing
+        If cl.idTransporteRecogidaMiercoles.HasValue AndAlso ids.Contains(cl.idTransporteRecogidaMiercoles.Value) Then cl.idTransporteRecogidaMiercoles = Nothing
+        If cl.idTransporteRecogidaJueves.HasValue AndAlso ids.Contains(cl.idTransporteRecogidaJueves.Value) Then cl.idTransporteRecogidaJueves = Nothing
+        If cl.idTransporteRecogidaViernes.HasValue AndAlso ids.Contains(cl.idTransporteRecogidaViernes.Value) Then cl.idTransporteRecogidaViernes = Nothing
+        If cl.idTransporteEntregaLunes.HasValue AndAlso ids.Contains(cl.idTransporteEntregaLunes.Value) Then cl.idTransporteEntregaLunes = Nothing
+        If cl.idTransporteEntregaMartes.HasValue AndAlso ids.Contains(cl.idTransporteEntregaMartes.Value) Then cl.idTransporteEntregaMartes = Nothing
+        If cl.idTransporteEntregaMiercoles.HasValue AndAlso ids.Contains(cl.idTransporteEntregaMiercoles.Value) Then cl.idTransporteEntregaMiercoles = Nothing
+        If cl.idTransporteEntregaJueves.HasValue AndAlso ids.Contains(cl.idTransporteEntregaJueves.Value) Then cl.idTransporteEntregaJueves = Nothing
+        If cl.idTransporteEntregaViernes.HasValue AndAlso ids.Contains(cl.idTransporteEntregaViernes.Value) Then cl.idTransporteEntregaViernes = Nothing
         ' The cleared slots must be saved before reloading. ObtieneAlumnos queries bd, and the
         ' query would still match the student until they are saved.
         apCL.Guardar(Nothing, Nothing, False, False)
