@@ -28,8 +28,8 @@ Public Class ucseriesfacturas
     Dim WithEvents ApLineas As tsWPF.ApLineas
 
     Private Sub ApLineas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Opens the editor on the first selected row only.
-        Dim id As Integer = gc.SelectedItems(0).idSerieFactura
+        ' Opens the editor on the clicked row.
+        Dim id As Integer = Celda.RowData.Row.idSerieFactura
         Dim uc As New ucSerieFacturas
         Dim wp = CType(Window.GetWindow(Me), dxwInicio)
         AbrirUcCL(uc, wp.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, id, True)

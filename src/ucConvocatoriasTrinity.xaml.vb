@@ -16,8 +16,7 @@ Public Class ucConvocatoriasTrinity
     End Property
 
     Private Sub ApLineas_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Needs at least one selected row in the grid; with none this line throws.
-        Dim idConvocatoria As Integer = DirectCast(gc.SelectedItems(0), convocatoriastrinity).idConvocatoria
+        Dim idConvocatoria As Integer = DirectCast(Celda.RowData.Row, convocatoriastrinity).idConvocatoria
 
         Dim vPanUserControl As New ucConvocatoriaTrinity
 

@@ -20,8 +20,8 @@ Public ReadOnly Property Titulo As String Implements IApLineas.Titulo
 End Property
 Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
     Dim id As Integer
-    ' Only the first selected row is opened, identified by its idCuenta.
-    id = CType(gc.SelectedItems(0), bdGarlaVan.cuentascorreo).idCuenta
+    ' The clicked row is opened, identified by its idCuenta.
+    id = CType(Celda.RowData.Row, bdGarlaVan.cuentascorreo).idCuenta
     Dim c = New ucCuentaCorreo
     Dim doc As dxwInicio = Window.GetWindow(Me)
     AbrirUcCL(c, doc.grupodoc, , ApLineas.dcfg, ApLineas.dcn, , ApLineas.dsc, "NOMAYUSCULIZAR", id)

@@ -21,8 +21,8 @@ Public Class ucEvaluacionesPersonalizadas : Implements IApLineas
     End Property
 
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Only the first selected row is used.
-        Dim d As evaluacionespersonalizadas = gc.SelectedItems(0)
+        ' The clicked row is used.
+        Dim d As evaluacionespersonalizadas = Celda.RowData.Row
         Dim id As Integer
         ' Field names are lower-cased so the match ignores case. Only these columns open a linked
         ' screen, and clicks on any other column do nothing.

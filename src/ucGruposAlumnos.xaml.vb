@@ -20,8 +20,8 @@ Public Class ucGruposAlumnos: Implements IApLineas
 #End Region
 
     Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Opens the first selected row and requires at least one selected row.
-        Dim idGrupo = CType(gc.SelectedItems(0), bdGarlaVan.gruposalumnos).idGrupo
+        ' Opens the clicked row.
+        Dim idGrupo = CType(Celda.RowData.Row, bdGarlaVan.gruposalumnos).idGrupo
         Dim uccl As New ucGrupoAlumnos
         Dim ventana As dxwInicio = Window.GetWindow(Me)
         Comun.AbrirUcCL(uccl, ventana.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idGrupo, True)

@@ -52,8 +52,8 @@ Public Class ucNivelesTrinity: Implements tsWPF.IApLineas
 
       Dim idNivel As Integer
 
-      ' The first selected level is opened, with its idNivel passed as the record to edit.
-      idNivel = CType(gc.SelectedItems(0), nivelestrinity).idNivel
+      ' The clicked level is opened, with its idNivel passed as the record to edit.
+      idNivel = CType(Celda.RowData.Row, nivelestrinity).idNivel
       Dim uc As New ucNivelTrinity
       Dim wPrin As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)
       AbrirUcCL(uc, wPrin.grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idNivel, True)

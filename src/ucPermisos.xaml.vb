@@ -23,8 +23,8 @@ Public Class ucPermisos : Implements IApLineas
 
 #Region "Eventos"
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Only the first selected row is opened. The index throws when nothing is selected.
-        Dim IdPermiso As Integer = gc.SelectedItems(0).idPermiso
+        ' The clicked row is opened.
+        Dim IdPermiso As Integer = Celda.RowData.Row.idPermiso
         Dim uc As New ucPermiso()
         ' The control must be hosted in a dxwInicio window, because grupodoc is read from it.
         Dim win As dxwInicio = CType(Window.GetWindow(Me), dxwInicio)

@@ -27,9 +27,8 @@ Public Class ucPreEvaluaciones
     Private Sub ApLineas_Enlazar(ByVal Celda As DevEx.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
         Dim pre As preevaluaciones
         Dim id As Integer
-        ' Always acts on the first selected row, not on the row of the clicked cell, so at least
-        ' one row must be selected.
-        pre = gc.SelectedItems(0)
+        ' Acts on the row of the clicked cell.
+        pre = Celda.RowData.Row
 
         ' Field names are lowercased first, so every Case label must be written in lowercase. For
         ' example, "idpreevaluacion" matches the field idPreEvaluacion.

@@ -16,8 +16,8 @@ Partial Public Class ucPreparacionesExamenes
     End Property
 
     Private Sub ApLineas_Enlazar(ByVal Celda As DevExpress.Xpf.Grid.EditGridCellData, ByVal Defecto As Boolean) Handles ApLineas.Enlazar
-        ' Opens the first selected row, so at least one row must be selected.
-        Dim idPreparacion As Integer = CType(gc.SelectedItems(0), preparacionesexamenes).idPreparacionExamen
+        ' Opens the clicked row.
+        Dim idPreparacion As Integer = CType(Celda.RowData.Row, preparacionesexamenes).idPreparacionExamen
 
         Dim uc As New ucPreparacionExamen
         Dim Wi As dxwInicio = Window.GetWindow(Me)

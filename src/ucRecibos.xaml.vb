@@ -26,12 +26,12 @@ Partial Public Class ucRecibos
 	Private WithEvents ApLineas As ApLineas
 
 	''' <summary>
-	''' Defecto opens the invoice of the first selected row. Otherwise only the link columns
+	''' Defecto opens the invoice of the clicked row. Otherwise only the link columns
 	''' below open one.
 	''' </summary>
 	Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
 		If Defecto = True Then
-			Dim idFactura As Integer = gc.SelectedItems(0).idFactura
+			Dim idFactura As Integer = Celda.RowData.Row.idFactura
 			Comun.AbrirUcCL(New ucFactura, DirectCast(Window.GetWindow(Me), dxwInicio).grupodoc, Nothing, ApLineas.dcfg, ApLineas.dcn, 0, ApLineas.dsc, ApLineas.OtrosParametros, idFactura, True)
 
 		Else ' Desde los enlaces

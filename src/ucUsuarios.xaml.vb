@@ -20,8 +20,8 @@ Public ReadOnly Property Titulo As String Implements IApLineas.Titulo
 End Property
 Private Sub ApLineas_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles ApLineas.Enlazar
     Dim id As Integer
-    ' Read late-bound from the first selected row, so that row object must expose idUsuario.
-    id = gc.SelectedItems(0).idUsuario
+    ' Read late-bound from the clicked row, so that row object must expose idUsuario.
+    id = Celda.RowData.Row.idUsuario
     Dim c = New ucUsuario
     Dim doc As dxwInicio = Window.GetWindow(Me)
     AbrirUcCL(c, doc.grupodoc, , ApLineas.dcfg, ApLineas.dcn, , ApLineas.dsc, ApLineas.OtrosParametros, id)
