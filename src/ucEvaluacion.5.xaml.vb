@@ -17,12 +17,12 @@ Partial Public Class ucEvaluacion
             Case 1
                 ' Templates are looked up once by fixed code before the loop, so every record of a
                 ' grading type is merged into the same template.
+                Dim oqc As ObjectQuery(Of plantillas) = bd.plantillas
+                oqc.MergeOption = MergeOption.OverwriteChanges
                 Dim pl As plantillas = bd.plantillas.FirstOrDefault(Function(x) x.Codigo = "CALIF")
                 Dim plr As plantillas = bd.plantillas.FirstOrDefault(Function(x) x.Codigo = "CALIFR")
                 Dim plg As plantillas = bd.plantillas.FirstOrDefault(Function(x) x.Codigo = "CALIFRCG")
                 Dim pls As plantillas = bd.plantillas.FirstOrDefault(Function(x) x.Codigo = "CALIFSG")
-                Dim oqc As ObjectQuery(Of plantillas) = bd.plantillas
-                oqc.MergeOption = MergeOption.OverwriteChanges
                 ' The selection in the main grade grid takes priority. The assistant grid's
                 ' selection is used only when the main grid has nothing selected, so the two
                 ' selections are never combined.
