@@ -142,7 +142,7 @@ Partial Public Class Comun
                     ' then comes from the student's centre, not the invoice's.
                     mtr = rcb.facturas.alumnos.matriculas.OrderByDescending(Function(x) x.Fecha).FirstOrDefault
                 End If
-                If mtr IsNot Nothing AndAlso mtr.cursos IsNot Nothing AndAlso mtr.cursos.Descripcion.ToUpper.Contains("TREE") Then
+                If mtr IsNot Nothing AndAlso rcb.facturas.alumnos.idCentroAcademico.HasValue AndAlso mtr.cursos IsNot Nothing AndAlso mtr.cursos.Descripcion.ToUpper.Contains("TREE") Then
                     CombinacionCorrespondencia.Utilidades.ImprimePlantillaFusionada("RECIBO." & rcb.facturas.alumnos.idCentroAcademico.Value.ToString, CombinacionCorrespondencia.Utilidades.ObtieneCCRecibos(lstRecibo), False)
                 Else
                     ' Invoices with a Mes print with "RECIBOSI"; all others print with "RECIBO".
