@@ -315,8 +315,8 @@ Public Class ucFacturas
                         For Each factura As bdGarlaVan.facturas In qfacturas
                             Dim CentroAcademicoEnCaja As Boolean = True
                             If factura.idAlumno IsNot Nothing Then
-                                If Not factura.alumnos.centrosacademicos.cajas.Any(Function(c) c.idCaja = idAccion) _
-                                        And Not ((factura.alumnos.centrosacademicos.Descripcion.Contains("MARIBAÑEZ") Or
+                                If (factura.alumnos.centrosacademicos Is Nothing OrElse Not factura.alumnos.centrosacademicos.cajas.Any(Function(c) c.idCaja = idAccion)) _
+                                        AndAlso Not (factura.alumnos.centrosacademicos IsNot Nothing AndAlso (factura.alumnos.centrosacademicos.Descripcion.Contains("MARIBAÑEZ") Or
                                             factura.alumnos.centrosacademicos.Descripcion.Contains("TROBAL") Or
                                             factura.alumnos.centrosacademicos.Descripcion.Contains("MARISMILLAS") Or
                                             factura.alumnos.centrosacademicos.Descripcion.Contains("LA NANA") Or
