@@ -32,11 +32,11 @@ Partial Public Class ucFactura
             Else
                 ' Centre names are matched as upper-cased substrings. Students of these centres
                 ' also get the cash desks of the "LOS PALACIOS" centre.
-                If bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("MARIBAÑEZ") Or
+                If bvn.alumnos.centrosacademicos IsNot Nothing AndAlso (bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("MARIBAÑEZ") Or
                     bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("TROBAL") Or
                     bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("LA NANA") Or
                     bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("MARISMILLAS") Or
-                    bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("ISIDRO") Then
+                    bvn.alumnos.centrosacademicos.Descripcion.ToUpper.Contains("ISIDRO")) Then
                     ' First throws if no centre is described exactly as "LOS PALACIOS".
                     Dim vlocioCodigoLocalidad = bd.centrosacademicos.First(Function(X) X.Descripcion = "LOS PALACIOS").idCentroAcademico
                     cajas = bd.cajas.Where(Function(c) c.FechaBaja = Nothing And c.enumeraciones.Codigo <> "TIPCAJ.DIRECTIVOS" And (c.idCentroAcademico Is Nothing Or c.idCentroAcademico = vlocioCodigoLocalidad Or c.idCentroAcademico = bvn.alumnos.idCentroAcademico)).OrderBy(Function(c) c.enumeraciones.ValorNumerico1).ThenBy(Function(c) c.Descripcion).ToList
