@@ -88,7 +88,7 @@ Partial Public Class Comun
                 detalle.Importe = Precio * coeficiente
                 detalle.Concepto = productomen.Descripcion & " " &
                     "Mensualidad " & tsl5.Utilidades.MesCastellano(Annomes Mod 100) & " " &
-                    String.Format("{0:0,0}", Int(Annomes / 100))
+                    String.Format("{0}", Int(Annomes / 100))
 
                 If m.alumnos.idTipoIRPF IsNot Nothing Then
                     ' ValorNumerico1 must hold a value whenever idTipoIRPF is set, because .Value
