@@ -66,7 +66,7 @@ Partial Public Class dxwSeleccionarClase
                 End If
 
 
-            ' A class of an allowed centre or one of the teacher's own is shown, as in Comun.9.
+            ' A class of an allowed centre or one of the teacher's own is shown, as in Comun.Listas.
             Case Else ' es profesor (otro filtro)
 
                 If cbIncluirTodas.IsChecked Then

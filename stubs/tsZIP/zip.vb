@@ -1,5 +1,5 @@
 ' Stand-in for the tsZIP assembly: builds a zip file in memory (System.IO.Compression).
-' Its namespace is the one src/ucAlumno.10.xaml.vb names in "Imports tsZIP = tsZIP5.Classes.Zip.Global";
+' Its namespace is the one src/ucAlumno.Asistentes.xaml.vb names in "Imports tsZIP = tsZIP5.Classes.Zip.Global";
 ' the other files reach it as tsZIP.zip through the same alias at project level (a root namespace
 ' tsZIP would clash with that file's alias, error BC31403).
 Imports System.IO
