@@ -163,10 +163,9 @@ Public Class AgendaAcademia
     Friend Shared Sub ObtieneAgendaAlumnos(ByVal bd As calnoriaEntities, ByVal ListaAlumnos As List(Of Integer), ByVal idProfesor As Integer?, ByVal RegistrosAgenda As BindingList(Of CustomEvent), ByVal schctrl As SchedulerControl, ByVal idPreparacionExamenAExcluir As Integer?, ByVal idClaseRefuerzoAExcluir As Integer?)
         Try
             ' The ToList takes a snapshot before anything is removed, because removing items from
-            ' a BindingList while a query is still enumerating it throws. The numbers compared
-            ' with Tipo must stay in step with CustomEvent.TipoAgenda. Removing the old student
+            ' a BindingList while a query is still enumerating it throws. Removing the old student
             ' entries first keeps repeated calls from stacking duplicates.
-            Dim ClasesAlumno = (From x In RegistrosAgenda Where x.Tipo = 2 Or x.Tipo = 4 Or x.Tipo = 6).ToList 'Eliminamos las clases de alumnos que es lo que más ocupa
+            Dim ClasesAlumno = (From x In RegistrosAgenda Where x.Tipo = CustomEvent.TipoAgenda.CLASE_ORDINARIA_ALUMNOS Or x.Tipo = CustomEvent.TipoAgenda.PREPARACION_EXAMEN_ALUMNOS Or x.Tipo = CustomEvent.TipoAgenda.REFUERZO_ALUMNOS).ToList 'Eliminamos las clases de alumnos que es lo que más ocupa
             For Each r In ClasesAlumno
                 RegistrosAgenda.Remove(r)
             Next
@@ -193,7 +192,7 @@ Public Class AgendaAcademia
                 ' skipped if a Tipo 1 entry with the same id is already in the list, so this only
                 ' deduplicates against teacher classes when ObtieneAgendaProfesor has run first on
                 ' the same list.
-                If idClase IsNot Nothing AndAlso ListaClases.Contains(idClase) = False AndAlso (RegistrosAgenda.Any(Function(x) x.id = idClase AndAlso x.Tipo = 1) = False) AndAlso idClase > 0 Then ListaClases.Add(idClase)
+                If idClase IsNot Nothing AndAlso ListaClases.Contains(idClase) = False AndAlso (RegistrosAgenda.Any(Function(x) x.id = idClase AndAlso x.Tipo = CustomEvent.TipoAgenda.CLASE_ORDINARIA_PROFESOR) = False) AndAlso idClase > 0 Then ListaClases.Add(idClase)
             Next
             'Hacemos las clases
             For Each idClase In ListaClases

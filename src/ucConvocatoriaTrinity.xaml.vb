@@ -139,7 +139,7 @@ Partial Public Class ucConvocatoriaTrinity
                         ' action writes into a blank workbook.
                         If idAccion = 1 Then
                             Dim plantilla As Byte()
-                            If cnv.Tipo = 0 Then
+                            If cnv.Tipo = TipoConvocatoriaEnum.GESE_ISE Then
                                 plantilla = My.Resources.trinity
                             Else
                                 plantilla = My.Resources.trinity_stars
@@ -153,7 +153,7 @@ Partial Public Class ucConvocatoriaTrinity
                         ' Data rows start at 39 for type 0 and at 25 otherwise. Headerless exports
                         ' start at row 1. Rows above the start are left as loaded, so action 1
                         ' keeps the template's header area.
-                        If cnv.Tipo = 0 Then
+                        If cnv.Tipo = TipoConvocatoriaEnum.GESE_ISE Then
                             fila = 39
                         Else
                             fila = 25
@@ -174,7 +174,7 @@ Partial Public Class ucConvocatoriaTrinity
                             ' as "M".
                             wb.Worksheets(0).Cells("I" & fila.ToString.Trim).Value = If(mt.alumnos.Sexo = "MUJER", "F", "M")
 
-                            If cnv.Tipo = 0 Then
+                            If cnv.Tipo = TipoConvocatoriaEnum.GESE_ISE Then
                                 ' For type 0, an enrolment with no level leaves both M and N
                                 ' empty.
                                 If mt.idNivelTrinity.HasValue Then
@@ -238,7 +238,7 @@ Partial Public Class ucConvocatoriaTrinity
                                 End Select
                             End If
 
-                            If cnv.Tipo = 0 Then
+                            If cnv.Tipo = TipoConvocatoriaEnum.GESE_ISE Then
                                 wb.Worksheets(0).Cells("W" & fila.ToString.Trim).Value = "ENGLISH SKILLS"
                                 wb.Worksheets(0).Cells("X" & fila.ToString.Trim).Value = "Y"
                             Else
@@ -246,7 +246,7 @@ Partial Public Class ucConvocatoriaTrinity
                                 wb.Worksheets(0).Cells("X" & fila.ToString.Trim).Value = "Y"
                             End If
 
-                            If cnv.Tipo = 0 Then
+                            If cnv.Tipo = TipoConvocatoriaEnum.GESE_ISE Then
                                 wb.Worksheets(0).Cells("G" & fila.ToString.Trim).Value = mt.ReferenciaTrinity
                             End If
 

@@ -68,7 +68,7 @@ Public Class ucMatricula
                 End If
                 ' A session of Tipo 1 requires a level whose description starts with "STAR" (any
                 ' case), and Tipo 0 requires one that does not. Other Tipo values are not checked.
-                If boi.nivelestrinity IsNot Nothing AndAlso ((boi.convocatoriastrinity.Tipo = 1 And (Not CType(boi.nivelestrinity.Descripcion, String).ToUpper().StartsWith("STAR"))) Or (boi.convocatoriastrinity.Tipo = 0 And CType(boi.nivelestrinity.Descripcion, String).ToUpper().StartsWith("STAR"))) Then
+                If boi.nivelestrinity IsNot Nothing AndAlso ((boi.convocatoriastrinity.Tipo = TipoConvocatoriaEnum.STARS And (Not boi.nivelestrinity.Descripcion.ToUpper().StartsWith("STAR"))) Or (boi.convocatoriastrinity.Tipo = TipoConvocatoriaEnum.GESE_ISE And boi.nivelestrinity.Descripcion.ToUpper().StartsWith("STAR"))) Then
                     If MensajesError Is Nothing Then MensajesError = New Hashtable
                     MensajesError.Add("Almacenar-NivelConvocatoria", "El nivel Trinity no coincide con el nivel de la convocatoria")
                     Cancelar = True
