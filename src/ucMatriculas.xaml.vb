@@ -178,7 +178,7 @@ Partial Public Class ucMatriculas
                             alumnos = alumnos2.Where(Function(x As bdGarlaVan.alumnos) idCentros.Contains(x.idCentroAcademico)).ToList
                         Case Else
                             alumnos = (From a In bd.alumnos
-                                       Where a.centrosacademicos.FechaBaja Is Nothing AndAlso a.alumnosclases.Any(Function(x As bdGarlaVan.alumnosclases) x.clases.idProfesor = idProfesor AndAlso (a.centrosacademicos.FechaBaja Is Nothing AndAlso a.FechaBaja Is Nothing) AndAlso a.FechaBaja >= sCurso2) AndAlso (a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = sCursoAnterior AndAlso m.cursos.CursoAcademico <> cData))
+                                       Where a.centrosacademicos.FechaBaja Is Nothing AndAlso a.alumnosclases.Any(Function(x As bdGarlaVan.alumnosclases) x.clases.idProfesor = idProfesor) AndAlso a.FechaBaja >= sCurso2 AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = sCursoAnterior) AndAlso Not a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList
                     End Select
 
@@ -193,11 +193,11 @@ Partial Public Class ucMatriculas
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
                             alumnos = (From a In bd.alumnos
-                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
+                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing) AndAlso idCentros.Contains(a.idCentroAcademico)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Else
                             alumnos = (From a In bd.alumnos
-                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing)
+                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.Descripcion = cData AndAlso m.FechaBaja Is Nothing) AndAlso a.alumnosclases.Any(Function(x As bdGarlaVan.alumnosclases) x.clases.idProfesor = idProfesor)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                     End Select
 
@@ -210,11 +210,11 @@ Partial Public Class ucMatriculas
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Enumeraciones.TipoFiltroProfesor.FILTRAR_POR_CENTRO_ACADEMICO
                             alumnos = (From a In bd.alumnos
-                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing)
+                                       Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing) AndAlso idCentros.Contains(a.idCentroAcademico)
                                        Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
                         Case Else
                             alumnos = (From a In bd.alumnos
-                                         Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing)
+                                         Where a.FechaBaja Is Nothing AndAlso a.matriculas.Any(Function(m) m.cursos.CursoAcademico = cData AndAlso m.FechaBaja Is Nothing) AndAlso a.alumnosclases.Any(Function(x As bdGarlaVan.alumnosclases) x.clases.idProfesor = idProfesor)
                                          Order By a.Apellidos, a.Nombre).Include("alumnosclases.clases.cursos").Include("centrosescolares").Include("centrosacademicos").Include("facturas").Include("alumnosclases.clases.nivelestrinity").Include("matriculas.centrosescolares").ToList()
 
                     End Select
