@@ -277,7 +277,7 @@ Public Class Utilidades
                             .LibroTexto = Clase.LibroTextoAño
                         End If
                         If Clase.idLibroLectura1 IsNot Nothing Then
-                            .LibroLectura = Clase.libros.Titulo
+                            .LibroLectura = Clase.libros1.Titulo
                         End If
 
                     Catch ex As Exception
@@ -484,8 +484,8 @@ Public Class Utilidades
                 DXSplashScreen.SetState("Preparando informe (" & Actual.ToString & " de " & Total.ToString & " registros)")
                 NuevoCC = New CombinacionCorrespondenciaClases
                 With NuevoCC
-                    ' aulas, centrosacademicos, cursos and the three reading books are read
-                    ' without null checks. A class missing any of them fails the whole list.
+                    ' aulas, centrosacademicos and cursos are read without null checks. A class
+                    ' missing any of them fails the whole list. A missing reading book is left blank.
                     .Aula = Clase.aulas.Identificador
                     .CentroAcademico = Clase.centrosacademicos.Descripcion
                     .Curso = Clase.cursos.Descripcion
@@ -493,9 +493,9 @@ Public Class Utilidades
                     .GrupoAlumnos = Clase.Grupo
 
 
-                    .LibroLectura1 = Clase.libros1.Titulo
-                    .LibroLectura2 = Clase.libros2.Titulo
-                    .LibroLectura3 = Clase.libros3.Titulo
+                    .LibroLectura1 = If(Clase.libros1 Is Nothing, "", Clase.libros1.Titulo)
+                    .LibroLectura2 = If(Clase.libros2 Is Nothing, "", Clase.libros2.Titulo)
+                    .LibroLectura3 = If(Clase.libros3 Is Nothing, "", Clase.libros3.Titulo)
 
                     If Clase.idLibroTexto IsNot Nothing Then
                         .LibroTexto = Clase.LibroTextoAño
@@ -579,12 +579,11 @@ Public Class Utilidades
                     .ImportePendiente = factura.ImportePendiente.ToString("N2")
                     ' The loop builds ", A, B" and Substring(2) then drops the leading separator.
                     ' For example, "Matrícula" and "Octubre" give "Matrícula, Octubre". An invoice
-                    ' with no detail lines leaves Detalle as Nothing, Substring then throws, and
-                    ' the whole invoice list fails.
+                    ' with no detail lines leaves Detalle as Nothing.
                     For Each detalle In factura.detallesfacturas
                         .Detalle = .Detalle + ", " + detalle.Concepto
                     Next
-                    .Detalle = .Detalle.Substring(2)
+                    If .Detalle IsNot Nothing Then .Detalle = .Detalle.Substring(2)
                 End With
                 ListaCombinacionCorrespondencia.Add(NuevoCC)
             Next
