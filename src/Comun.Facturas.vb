@@ -242,7 +242,7 @@ Partial Public Class Comun
         ' With no invoice yet in that year for the series, the counter restarts.
         If ultimaFactura.Count = 0 Then
             serie.AnnoActual = FechaFactura.Year
-            serie.Contador = FechaFactura.Year Mod 100 * 100000
+            serie.Contador = (FechaFactura.Year Mod 100) * 100000
         Else
             ' Within a series and year, dates must not go backwards as numbers grow.
             ' RecalculaFechaFactura moves the ByRef date forward to that invoice's date, which the

@@ -212,9 +212,6 @@ Partial Public Class Comun
             dt.Concepto = prMatricula.Descripcion & " Curso: " & crs.Descripcion
         End If
 
-        ' Set before IRPF is deducted. Example: base 100 with 15% IRPF gives Importe 85 but
-        ' ImportePendiente 100.
-        fc.ImportePendiente = fc.Importe
         If alm.idTipoIRPF IsNot Nothing Then
             fc.PorcentajeIRPF = alm.enumeraciones2.ValorNumerico1.Value
             ' Rounded to cents. Example: 123.45 * 15 / 100 = 18.5175, which gives 18.52.
@@ -224,6 +221,7 @@ Partial Public Class Comun
             fc.IRPF = 0
         End If
         fc.Importe = fc.BaseImponible + fc.ImporteIVA - fc.IRPF
+        fc.ImportePendiente = fc.Importe
 
         fc.detallesfacturas.Add(dt)
 
