@@ -22,7 +22,7 @@ Public Class SaveCommandHandler
     End Sub
 
     Public Sub HandleCommand(command As ReportCommand, args() As Object) Implements ICommandHandler.HandleCommand
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
         If Not Plantilla.idFichero.HasValue Then
             Dim idtipofic = bd.enumeraciones.First(Function(x) x.Codigo = "TIPFIC.PLANTILLA").idEnumeracion
             Plantilla.ficheros = New ficheros With {.idTipo = idtipofic}

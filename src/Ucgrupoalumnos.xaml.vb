@@ -255,7 +255,7 @@ Public Class ucGrupoAlumnos
     ''' are stored on the current programming row.
     ''' </summary>
     Private Sub Guardar(ms As MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
         If Me.expActual.NombreFichero.NothingAVacio = "" Then
             ' InputBox returns an empty string on Cancel, so this keeps asking until some name is
             ' typed.
@@ -275,7 +275,7 @@ Public Class ucGrupoAlumnos
     ''' Same flow as Guardar, but for the current internal documentation row.
     ''' </summary>
     Private Sub GuardarDoc(ms As MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
         If Me.DocActual.NombreFichero.NothingAVacio = "" Then
             Do
                 Me.DocActual.NombreFichero = InputBox("Introduzca Nombre del fichero", "Nombre Fichero")

@@ -169,7 +169,7 @@ Partial Public Class ucClase
     End Sub
 
     Private Sub Guardar(ms As IO.MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True)
+        If apCL.Guardar(Nothing, Nothing, True) Then Exit Sub
         If exp.NombreFichero.NothingAVacio = "" Then
             ' The loop only ends on a non-empty name. An empty reply, as InputBox returns on
             ' cancel, asks again.

@@ -430,7 +430,7 @@ Partial Public Class ucConvocatoriaTrinity
 
 
         ' The sitting is saved through apCL before the document fields are set and saved to bd.
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
 
         If exp.NombreFichero.NothingAVacio = "" Then
             ' InputBox returns an empty string on Cancel, so the prompt repeats until a name is

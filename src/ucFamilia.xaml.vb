@@ -216,7 +216,7 @@ Public Class ucFamilia
     ''' bytes, name and date go into exp and bd.SaveChanges stores them.
     ''' </summary>
     Private Sub Guardar(ms As MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
 
         If exp.NombreFichero.NothingAVacio = "" Then
             ' InputBox returns an empty string on Cancel, so the prompt repeats until a name is

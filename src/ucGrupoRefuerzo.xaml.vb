@@ -160,7 +160,7 @@ Public Partial Class ucGrupoRefuerzo
     ''' bytes are stored.
     ''' </summary>
     Private Sub Guardar(ms As MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
         If exp.ficheros Is Nothing OrElse exp.ficheros.NombreFichero = "" Then
             If exp.ficheros Is Nothing Then
                 exp.ficheros = New ficheros

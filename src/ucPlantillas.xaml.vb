@@ -388,7 +388,7 @@ Public Class ucPlantillas
 
     Private Sub Guardar(ms As MemoryStream)
         'Guardar los datos
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
 
         ' The file name below uses idPlantilla, which is why apCL.Guardar first stores the row. A
         ' template without a file gets a new ficheros record of type TIPFIC.PLANTILLA.
@@ -454,7 +454,7 @@ Public Class ucPlantillas
         End If
         ' The copy only takes the source's bytes. Its ficheros record is new, with its own date
         ' and name.
-        bri.ficheros.Fichero = plantilla.ficheros.Fichero
+        bri.ficheros.Fichero = If(plantilla.ficheros Is Nothing, Nothing, plantilla.ficheros.Fichero)
         bri.ficheros.Fecha = Now
         bri.ficheros.Descripcion = bri.Descripcion
         bri.ficheros.NombreFichero = (bri.idPlantilla.ToString & extensionfichero)

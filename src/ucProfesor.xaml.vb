@@ -260,7 +260,7 @@ Partial Public Class ucProfesor
         End Select
     End Sub
     Private Sub Guardar(ms As MemoryStream)
-        apCL.Guardar(Nothing, Nothing, True, False)
+        If apCL.Guardar(Nothing, Nothing, True, False) Then Exit Sub
         If StringExtensions.NothingAVacio(exp.NombreFichero) = "" Then
             Do
                 exp.NombreFichero = InputBox("Introduzca Nombre del fichero", "Nombre Fichero")
