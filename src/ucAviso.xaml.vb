@@ -131,9 +131,9 @@ Public Class ucAviso
                 Dim alm As Integer = ValorCampoIndice
                 reg = bd.avisos.First(Function(c) c.idAviso = alm)
 
-                ' Notices scheduled later than the database server's clock have not been sent yet,
-                ' so they open read-only. New ones are checked against the local clock instead.
-                If reg.FechaProgramada > AhoraMysql(bd) Then apCL.EstableceSoloLectura()
+                ' Notices whose time has come by the database server's clock have been sent, so
+                ' they open read-only. New ones are checked against the local clock instead.
+                If reg.FechaProgramada <= AhoraMysql(bd) Then apCL.EstableceSoloLectura()
 
             End If
 

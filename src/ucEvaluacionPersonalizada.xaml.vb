@@ -72,10 +72,11 @@ Partial Public Class ucEvaluacionPersonalizada
         'indican más de las pruebas realizadas.
         lcal = DirectCast(gcCalificaciones.ItemsSource, List(Of bdGarlaVan.CalificacionPorAlumno))
         For Each al As CalificacionPorAlumno In lcal
-            For i = 0 To ra.conceptosaevaluar.Count - 1
+            For i = 0 To Math.Min(ra.conceptosaevaluar.Count, 20) - 1
                 Dim d As Double?
                 ' Concept i (zero-based) maps to the property PruebasAcertadas(i+1), so the first
-                ' concept is read from PruebasAcertadas1. Only 20 such columns exist.
+                ' concept is read from PruebasAcertadas1. Only 20 such columns exist, so concepts
+                ' past the 20th are not checked.
                 d = DirectCast(al.GetType.GetProperty("PruebasAcertadas" & (i + 1).ToString).GetValue(al), Double?)
                 If d IsNot Nothing Then
                     ' Blank cells are skipped, so only a typed value above the concept's
@@ -324,7 +325,7 @@ Partial Public Class ucEvaluacionPersonalizada
         lcal = DirectCast(gcCalificaciones.ItemsSource, List(Of bdGarlaVan.CalificacionPorAlumno))
         For Each cal As CalificacionPorAlumno In lcal
             Dim lnc As New List(Of calificacionesporalumnoyconcepto)
-            For i = 0 To cl.conceptosaevaluar.Count - 1
+            For i = 0 To Math.Min(cl.conceptosaevaluar.Count, 20) - 1
                 Dim nc As calificacionesporalumnoyconcepto
                 nc = New bdGarlaVan.calificacionesporalumnoyconcepto
                 nc.idAlumnoClase = cal.idAlumnoClase

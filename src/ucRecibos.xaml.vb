@@ -74,7 +74,7 @@ Partial Public Class ucRecibos
 						Comun.idCajaPredeterminada = Listado.First.idCaja
 					End If
 				End If
-				Dim co As cajas = (From c In bd.cajas Select c Where c.idCaja = Comun.idCajaPredeterminada).First
+				Dim co As cajas = (From c In bd.cajas Select c Where c.idCaja = Comun.idCajaPredeterminada).FirstOrDefault
 			End If
 			' The "* TODAS *" entry is offered only with the Otros right on AP.RECIBOS. Its
 			' idCaja 0 is what ObtieneRecibos reads as "no desk filter".
