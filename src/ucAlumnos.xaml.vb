@@ -991,9 +991,10 @@ Public Class ucAlumnos
                 Dim a = bd.alumnos.First(Function(x) x.idAlumno = ve.idAlumno)
                 a.Codigo = ve.Codigo
                 a.Codigo2 = ve.Codigo2
+                a.Observaciones = ve.Observaciones
 
                 ' The matricula fields are copied only when the row has an enrolment. Without
-                ' one, only Codigo and Codigo2 are stored.
+                ' one, only Codigo, Codigo2 and Observaciones are stored.
                 If ve.idMatricula IsNot Nothing Then
                     Dim m = bd.matriculas.First(Function(x) x.idmatricula = ve.idMatricula)
                     m.ProfesionPadre = ve.ProfesionPadre
